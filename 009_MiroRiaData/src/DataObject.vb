@@ -6,6 +6,13 @@ Public Class DataObject : Implements IDisposable
         [MSSQL]
         [MSAccess]
         [ODBC]
+        ' The names the other parts use for the same kinds
+        [SqlSvr2005] = MSSQL
+        [SQLOLEDB] = MSSQL
+        [SQL_SERVER] = MSSQL
+        [SQLSERVER] = MSSQL
+        [SQL] = MSSQL
+        [ACCESS] = MSAccess
     End Enum
 
     Private m_Db As MiroRia.Data.Database = Nothing

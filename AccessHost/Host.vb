@@ -1,0 +1,358 @@
+Imports System.Linq.Expressions
+Imports System.Reflection
+
+''' <summary>
+''' The example host: it does the Access front end's part and no more. It creates a class by its ProgId
+''' (or full name) as Access's CreateObject does, sets properties and calls members in the order given,
+''' prints each result and every event the object raises, and shows the object in a window when it is
+''' a Control. For what Access hands in itself it passes its own window handle (@hwnd) and objects of a
+''' class it names (new Some.Class(args)).
+'''
+''' Usage: AccessHost ProgId [step] ...
+'''   Prop=expr        set a property          $v=expr     keep a result
+'''   expr             evaluate and print      wait:ms     let events and timers run
+'''   shot:file.png    picture of the window   run         leave the window open until closed
+''' expr: 12  1.5  "text"  #2026-12-14#  true  false  nothing  @hwnd  $v  $me
+'''       Member(args).Member ...  on the object (or $v.Member ...)   new Class.Name(args)
+''' </summary>
+Public Module Host
+
+    Private ReadOnly Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+    Private Window As Form
+
+    Public Function Main(args As String()) As Integer
+        If args.Length = 0 Then
+            Console.WriteLine("usage: AccessHost ProgId [Prop=expr | $v=expr | expr | wait:ms | shot:file.png | run] ...")
+            Return 2
+        End If
+        Try
+            Window = New Form With {.Text = args(0), .Width = 1024, .Height = 720}
+            Dim obj As Object = Create(args(0), New Object() {})
+            Vars("me") = obj
+            Console.WriteLine("created " & obj.GetType().FullName)
+            If TypeOf obj Is Control Then
+                Dim c = DirectCast(obj, Control)
+                c.Dock = DockStyle.Fill
+                Window.Controls.Add(c)
+                Window.Show()
+                Pump(200)
+            End If
+            For Each stepText In args.Skip(1)
+                Console.WriteLine("> " & stepText)
+                Try
+                    RunStep(stepText)
+                Catch ex As Exception
+                    Dim inner = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
+                    Console.WriteLine("error: " & inner.GetType().Name & ": " & inner.Message)
+                    Return 1
+                End Try
+            Next
+            Return 0
+        Catch ex As Exception
+            Console.WriteLine("error: " & ex.ToString())
+            Return 1
+        Finally
+            Console.Out.Flush()
+        End Try
+    End Function
+
+    Private Sub RunStep(s As String)
+        If s.StartsWith("wait:") Then
+            Pump(CInt(s.Substring(5)))
+        ElseIf s.StartsWith("shot:") Then
+            If Not Window.Visible Then Window.Show()
+            Pump(300)
+            Using bmp As New Drawing.Bitmap(Window.Width, Window.Height)
+                Window.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))
+                bmp.Save(s.Substring(5), Drawing.Imaging.ImageFormat.Png)
+            End Using
+            Console.WriteLine("saved " & s.Substring(5))
+        ElseIf s = "run" Then
+            If Not Window.Visible Then Window.Show()
+            Application.Run(Window)
+        Else
+            Dim p As New Parser(s)
+            If s.StartsWith("$") AndAlso p.TryAssignVariable() Then Return
+            Dim result = p.Statement()
+            If Not p.IsAssignment Then Console.WriteLine("= " & Describe(result))
+        End If
+    End Sub
+
+    Public Sub Pump(ms As Integer)
+        Dim until = DateTime.Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While DateTime.Now < until
+    End Sub
+
+    ''' <summary>CreateObject as Access calls it; where COM has no such class, the class of the program's
+    ''' assemblies whose ProgId attribute is the name, or whose full name it is when it has no ProgId.</summary>
+    Public Function Create(name As String, args As Object()) As Object
+        Dim t = FindType(name)
+        Dim obj As Object
+        If t Is Nothing Then
+            obj = CreateObject(name)
+        Else
+            obj = Activator.CreateInstance(t, args)
+        End If
+        WatchEvents(obj)
+        Return obj
+    End Function
+
+    Private Function FindType(name As String) As Type
+        For Each f In IO.Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.dll")
+            Try
+                Assembly.LoadFrom(f)
+            Catch
+            End Try
+        Next
+        Dim byName As Type = Nothing
+        For Each a In AppDomain.CurrentDomain.GetAssemblies()
+            Dim types As Type()
+            Try
+                types = a.GetTypes()
+            Catch ex As ReflectionTypeLoadException
+                types = ex.Types.Where(Function(x) x IsNot Nothing).ToArray()
+            End Try
+            For Each t In types
+                Dim progId = t.GetCustomAttributes(GetType(Runtime.InteropServices.ProgIdAttribute), False)
+                If progId.Length > 0 Then
+                    If String.Equals(DirectCast(progId(0), Runtime.InteropServices.ProgIdAttribute).Value, name, StringComparison.OrdinalIgnoreCase) Then Return t
+                ElseIf byName Is Nothing AndAlso String.Equals(t.FullName, name, StringComparison.OrdinalIgnoreCase) Then
+                    byName = t
+                End If
+            Next
+        Next
+        Return byName
+    End Function
+
+    ''' <summary>Prints every event the object raises, with its arguments.</summary>
+    Private Sub WatchEvents(obj As Object)
+        If obj Is Nothing Then Return
+        Dim report = GetType(Host).GetMethod(NameOf(OnEvent), BindingFlags.Static Or BindingFlags.NonPublic)
+        For Each ev In obj.GetType().GetEvents()
+            Try
+                Dim invoke = ev.EventHandlerType.GetMethod("Invoke")
+                Dim ps = invoke.GetParameters().Select(Function(p) Expression.Parameter(p.ParameterType, p.Name)).ToArray()
+                Dim body As Expression = Expression.Call(report, Expression.Constant(ev.Name),
+                    Expression.NewArrayInit(GetType(Object), ps.Select(Function(p) DirectCast(Expression.Convert(p, GetType(Object)), Expression))))
+                If invoke.ReturnType IsNot GetType(Void) Then body = Expression.Block(body, Expression.Default(invoke.ReturnType))
+                ev.AddEventHandler(obj, Expression.Lambda(ev.EventHandlerType, body, ps).Compile())
+            Catch ex As Exception
+                ' An event whose handler can't be made here is not watched.
+            End Try
+        Next
+    End Sub
+
+    Private Sub OnEvent(name As String, args As Object())
+        Console.WriteLine("event " & name & "(" & String.Join(", ", args.Select(Function(a) Describe(a, True))) & ")")
+    End Sub
+
+    ''' <summary>A value as printed: plain values as they are, objects with their public properties.</summary>
+    Public Function Describe(v As Object, Optional brief As Boolean = False) As String
+        If v Is Nothing Then Return "Nothing"
+        If TypeOf v Is String Then Return """" & CStr(v) & """"
+        Dim t = v.GetType()
+        If t.IsPrimitive OrElse t.IsEnum OrElse TypeOf v Is Decimal OrElse TypeOf v Is Date OrElse TypeOf v Is Guid OrElse TypeOf v Is DBNull Then Return v.ToString()
+        If TypeOf v Is Collections.IEnumerable AndAlso Not TypeOf v Is Control Then
+            Return "[" & String.Join(", ", DirectCast(v, Collections.IEnumerable).Cast(Of Object)().Take(50).Select(Function(x) Describe(x, True))) & "]"
+        End If
+        If brief AndAlso TypeOf v Is Control Then Return t.Name
+        Dim props = t.GetProperties(BindingFlags.Public Or BindingFlags.Instance).
+            Where(Function(p) p.CanRead AndAlso p.GetIndexParameters().Length = 0 AndAlso p.DeclaringType.Assembly Is t.Assembly)
+        Dim parts As New List(Of String)
+        For Each p In props
+            Dim value As String
+            Try
+                Dim pv = p.GetValue(v, Nothing)
+                value = If(pv Is Nothing OrElse pv.GetType().IsPrimitive OrElse TypeOf pv Is String OrElse TypeOf pv Is Date OrElse TypeOf pv Is Decimal OrElse TypeOf pv Is Guid OrElse pv.GetType().IsEnum, If(pv Is Nothing, "Nothing", If(TypeOf pv Is String, """" & CStr(pv) & """", pv.ToString())), pv.GetType().Name)
+            Catch ex As Exception
+                value = "(" & If(ex.InnerException, ex).GetType().Name & ")"
+            End Try
+            parts.Add(p.Name & "=" & value)
+        Next
+        Return t.Name & " {" & String.Join(", ", parts) & "}"
+    End Function
+
+    ''' <summary>Reads one step: literals, variables, member chains with arguments, new objects.</summary>
+    Private Class Parser
+        Private ReadOnly Text As String
+        Private Pos As Integer
+        Public IsAssignment As Boolean
+
+        Public Sub New(s As String)
+            Text = s
+        End Sub
+
+        Public Function TryAssignVariable() As Boolean
+            Dim eq = Text.IndexOf("="c)
+            If eq < 0 Then Return False
+            Dim name = Text.Substring(1, eq - 1).Trim()
+            If name.Length = 0 OrElse Not name.All(Function(c) Char.IsLetterOrDigit(c) OrElse c = "_"c) Then Return False
+            Pos = eq + 1
+            Dim v = Expr()
+            Vars(name) = v
+            Console.WriteLine("$" & name & " = " & Describe(v))
+            Return True
+        End Function
+
+        ''' <summary>expr, or target=expr where target ends in a member.</summary>
+        Public Function Statement() As Object
+            Dim target As Object = Nothing, member As String = Nothing, margs As Object() = Nothing
+            Dim v = Expr(target, member, margs)
+            Skip()
+            If Pos < Text.Length AndAlso Text(Pos) = "="c Then
+                Pos += 1
+                Dim value = Expr()
+                If member Is Nothing Then Throw New ArgumentException("nothing to set in " & Text)
+                Dim all = If(margs, New Object() {}).Concat({value}).ToArray()
+                CompilerServices.NewLateBinding.LateSet(target, Nothing, member, all, Nothing, Nothing)
+                IsAssignment = True
+                Console.WriteLine(member & " set")
+                Return Nothing
+            End If
+            If Pos < Text.Length Then Throw New ArgumentException("can't read """ & Text.Substring(Pos) & """")
+            Return v
+        End Function
+
+        Public Function Expr() As Object
+            Return Expr(Nothing, Nothing, Nothing)
+        End Function
+
+        ''' <summary>Evaluates a chain; for the last member it gives its object, name and arguments too, so
+        ''' that a step can set it instead of reading it.</summary>
+        Public Function Expr(ByRef lastTarget As Object, ByRef lastMember As String, ByRef lastArgs As Object()) As Object
+            Skip()
+            Dim current As Object
+            Dim c = Peek()
+            If c = """"c Then
+                Return ReadString()
+            ElseIf c = "#"c Then
+                Dim e = Text.IndexOf("#"c, Pos + 1)
+                Dim d = Date.Parse(Text.Substring(Pos + 1, e - Pos - 1), Globalization.CultureInfo.InvariantCulture)
+                Pos = e + 1
+                Return d
+            ElseIf Char.IsDigit(c) OrElse c = "-"c Then
+                Return ReadNumber()
+            ElseIf c = "@"c Then
+                Pos += 1
+                Dim w = Ident()
+                If Not w.Equals("hwnd", StringComparison.OrdinalIgnoreCase) Then Throw New ArgumentException("unknown @" & w)
+                Return Window.Handle.ToInt32()
+            ElseIf c = "$"c Then
+                Pos += 1
+                current = Vars(Ident())
+            Else
+                Dim word = Ident()
+                Select Case word.ToLowerInvariant()
+                    Case "true" : Return True
+                    Case "false" : Return False
+                    Case "nothing" : Return Nothing
+                    Case "new"
+                        Skip()
+                        Dim typeName = DottedName()
+                        Return Create(typeName, If(Peek() = "("c, Args(), New Object() {}))
+                End Select
+                current = Invoke(Vars("me"), word, lastTarget, lastMember, lastArgs)
+            End If
+            While Peek() = "."c
+                Pos += 1
+                current = Invoke(current, Ident(), lastTarget, lastMember, lastArgs)
+            End While
+            Return current
+        End Function
+
+        Private Function Invoke(target As Object, member As String, ByRef lastTarget As Object, ByRef lastMember As String, ByRef lastArgs As Object()) As Object
+            Dim a = If(Peek() = "("c, Args(), New Object() {})
+            lastTarget = target : lastMember = member : lastArgs = a
+            Skip()
+            ' A member that is about to be set is not read.
+            If Pos < Text.Length AndAlso Text(Pos) = "="c Then Return Nothing
+            Return CompilerServices.NewLateBinding.LateGet(target, Nothing, member, a, Nothing, Nothing, Nothing)
+        End Function
+
+        Private Function Args() As Object()
+            Dim list As New List(Of Object)
+            Pos += 1
+            Skip()
+            If Peek() = ")"c Then
+                Pos += 1
+                Return list.ToArray()
+            End If
+            Do
+                list.Add(Expr())
+                Skip()
+                Dim c = Peek()
+                Pos += 1
+                If c = ")"c Then Exit Do
+                If c <> ","c Then Throw New ArgumentException("expected , or ) in " & Text)
+            Loop
+            Return list.ToArray()
+        End Function
+
+        Private Function ReadString() As String
+            Dim sb As New Text.StringBuilder()
+            Pos += 1
+            Do
+                If Pos >= Text.Length Then Throw New ArgumentException("unclosed string in " & Text)
+                If Text(Pos) = """"c Then
+                    If Pos + 1 < Text.Length AndAlso Text(Pos + 1) = """"c Then
+                        sb.Append(""""c)
+                        Pos += 2
+                        Continue Do
+                    End If
+                    Pos += 1
+                    Exit Do
+                End If
+                sb.Append(Text(Pos))
+                Pos += 1
+            Loop
+            Return sb.ToString()
+        End Function
+
+        Private Function ReadNumber() As Object
+            Dim start = Pos
+            Pos += 1
+            While Pos < Text.Length AndAlso (Char.IsDigit(Text(Pos)) OrElse Text(Pos) = "."c)
+                Pos += 1
+            End While
+            Dim s = Text.Substring(start, Pos - start)
+            If s.Contains(".") Then Return Double.Parse(s, Globalization.CultureInfo.InvariantCulture)
+            Dim l = Long.Parse(s, Globalization.CultureInfo.InvariantCulture)
+            If l >= Integer.MinValue AndAlso l <= Integer.MaxValue Then Return CInt(l)
+            Return l
+        End Function
+
+        Private Function Ident() As String
+            Skip()
+            Dim start = Pos
+            While Pos < Text.Length AndAlso (Char.IsLetterOrDigit(Text(Pos)) OrElse Text(Pos) = "_"c)
+                Pos += 1
+            End While
+            If Pos = start Then Throw New ArgumentException("expected a name at """ & Text.Substring(start) & """")
+            Return Text.Substring(start, Pos - start)
+        End Function
+
+        Private Function DottedName() As String
+            Dim name = Ident()
+            While Peek() = "."c
+                Pos += 1
+                name &= "." & Ident()
+            End While
+            Return name
+        End Function
+
+        Private Function Peek() As Char
+            Skip()
+            Return If(Pos < Text.Length, Text(Pos), ChrW(0))
+        End Function
+
+        Private Sub Skip()
+            While Pos < Text.Length AndAlso Char.IsWhiteSpace(Text(Pos))
+                Pos += 1
+            End While
+        End Sub
+    End Class
+
+End Module

@@ -1,0 +1,27 @@
+#!/usr/bin/env bash
+# Builds every part and runs all the tests under Mono, with the stand-ins in stubs/ started first.
+set -uo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
+trap 'for s in stubs/*/serve.sh; do [ -f "$s" ] && bash "$s" stop; done' EXIT
+for s in stubs/*/serve.sh; do
+  [ -f "$s" ] || continue
+  bash "$s" start || { echo "stand-in $s did not start"; exit 1; }
+done
+XUNIT="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+passed=0; failed=0
+for dll in tests/*.Tests/bin/*.Tests.dll; do
+  out=$(xvfb-run -a mono "$XUNIT" "$dll" -noshadow 2>&1); rc=$?
+  echo "$out"
+  line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" | tail -1)
+  if [ -z "$line" ]; then echo "no summary from $dll"; failed=$((failed + 1)); continue; fi
+  total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
+  errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
+  fails=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
+  skipped=$(echo "$line" | sed -E 's/.*Skipped: ([0-9]+).*/\1/')
+  passed=$((passed + total - fails - skipped)); failed=$((failed + fails + errors))
+  [ $rc -ne 0 ] && [ $((fails + errors)) -eq 0 ] && failed=$((failed + 1))
+done
+echo "$passed passed, $failed failed"
+[ $failed -eq 0 ]
