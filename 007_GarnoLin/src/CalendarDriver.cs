@@ -53,7 +53,7 @@ namespace GarnoLin
         public event RightClickHandler RightClick;
         public event CalenderDateHandler CalenderDate;
         public event LeftClickHandler LeftClick;
-        public event ColorChangeHandler OnChangeColor;
+        public event ColorChangeHandler ColorChange;
         public event HistoryDblClickHandler HistoryDblClick;
         public event ShowMessageHandler ShowMessage;
         public event DebugOutputHandler DebugOutput;
@@ -63,9 +63,9 @@ namespace GarnoLin
         {
             if (_isRunning)
             {
-                if (OnChangeColor != null)
+                if (ColorChange != null)
                 {
-                    OnChangeColor(ColorScheme);
+                    ColorChange(ColorScheme);
                 }
             }
         }
@@ -258,7 +258,7 @@ namespace GarnoLin
                         // Printing is raised only when the first selected event is a Total. A
                         // missing event or property throws, and that exception is caught and
                         // ignored.
-                        if (ViewEvents.get_ViewEvent(0).Event.CustomProperties.get_Property("EventType").ToString() == "Total")
+                        if (ViewEvents.get_ViewEvent(0).Event.CustomProperties["EventType"].ToString() == "Total")
                         {
                             ShowPrintClick(ViewEvents);
                         }
@@ -598,7 +598,7 @@ namespace GarnoLin
                         CalEvent.Body = data.Body;
                         CalEvent.Subject = data.Subject;
                         CalEvent.Location = data.Location;
-                        CalEvent.CustomProperties.set_Property("EventType", "Day");
+                        CalEvent.CustomProperties["EventType"] = "Day";
 
                         if (data.JobType == Enums.Event_Type.History)
                         {
@@ -643,7 +643,7 @@ namespace GarnoLin
                         // The EventData object travels with the calendar event. Create, update,
                         // delete, click and selection handlers read it back through the "Data"
                         // property.
-                        CalEvent.CustomProperties.set_Property("Data", data);
+                        CalEvent.CustomProperties["Data"] = data;
 
                         EventColor = _color.SchedColor(data, _setupColor);
 
@@ -737,7 +737,7 @@ namespace GarnoLin
                 foreach (EmployeeDTO emp in list)
                 {
                     schedules.AddNewSchedule(emp.UInitial);
-                    schedules[schedules.Count - 1].CustomProperties.set_Property("Id", emp.UserId.ToString());
+                    schedules[schedules.Count - 1].CustomProperties["Id"] = emp.UserId.ToString();
                     _Schedules = _Schedules + Delimiter + emp.UserId.ToString();
                     Delimiter = ",";
                 }
@@ -761,10 +761,10 @@ namespace GarnoLin
                     // ItemGuid holds the employee's integer user id here. GetUserID and
                     // Get_Selected_TimeSlot tell employees from assets by whether this string
                     // parses as an int.
-                    CSM.ItemGuid = schedule.CustomProperties.get_Property("Id").ToString();
+                    CSM.ItemGuid = schedule.CustomProperties["Id"].ToString();
                     CSM.DisplayName = schedule.Name;
                     CSM.DataProvider = Resource.DataProvider;
-                    _ScheduleMap.Add("emp" + schedule.CustomProperties.get_Property("Id").ToString(), CSM);
+                    _ScheduleMap.Add("emp" + schedule.CustomProperties["Id"].ToString(), CSM);
                     Resources.Add((Resource));
                 }
 
@@ -802,7 +802,7 @@ namespace GarnoLin
                 foreach (AssetsDTO emp in list)
                 {
                     schedules.AddNewSchedule(emp.AName);
-                    schedules[schedules.Count - 1].CustomProperties.set_Property("Id", emp.AssetID.ToString());
+                    schedules[schedules.Count - 1].CustomProperties["Id"] = emp.AssetID.ToString();
                     _Schedules = _Schedules + Delimiter + emp.AssetID.ToString();
                     Delimiter = ",";
                 }
@@ -820,10 +820,10 @@ namespace GarnoLin
 
                     CalendarScheduleMap CSM = new CalendarScheduleMap();
                     CSM.ScheduleID = schedule.Id;
-                    CSM.ItemGuid = schedule.CustomProperties.get_Property("Id").ToString();
+                    CSM.ItemGuid = schedule.CustomProperties["Id"].ToString();
                     CSM.DisplayName = schedule.Name;
                     CSM.DataProvider = Resource.DataProvider;
-                    _ScheduleMap.Add("emp" + schedule.CustomProperties.get_Property("Id").ToString(), CSM);
+                    _ScheduleMap.Add("emp" + schedule.CustomProperties["Id"].ToString(), CSM);
                     Resources.Add((Resource));
                 }
 
@@ -886,6 +886,45 @@ namespace GarnoLin
 
         private nint pDll1 = IntPtr.Zero;
         private nint pDll2 = IntPtr.Zero;
+
+        /// <summary>
+        /// Attaches the front end's calendar control: handles its events, makes the DAOs, reads the
+        /// scheduler setup, loads the icons and starts the refresh timer. OdbcConnectionString must
+        /// be set first.
+        /// </summary>
+        public void SetCalendar(CalendarControl Calendar)
+        {
+            try
+            {
+                _Calendar = Calendar;
+                _Calendar.DoCreateEvent += _Calendar_DoCreateEvent;
+                _Calendar.DoUpdateEvent += _Calendar_DoUpdateEvent;
+                _Calendar.DoDeleteEvent += _Calendar_DoDeleteEvent;
+                _Calendar.BeforeEditOperation += _Calendar_BeforeEditOperation;
+                _Calendar.IsEditOperationDisabled += _Calendar_IsEditOperationDisabled;
+                _Calendar.GetItemText += _Calendar_GetItemText;
+                _Calendar.MouseDown += _Calendar_MouseDown;
+                _Calendar.MouseUp += _Calendar_MouseUp;
+                _Calendar.MouseMove += _Calendar_MouseMove;
+                _Calendar.DblClick += _Calendar_DblClick;
+                _Calendar.SelectionChanged += _Calendar_SelectionChanged;
+
+                _employees = new EmployeeDAO(_ConnectionString);
+                _assets = new AssetsDAO(_ConnectionString);
+                _sched = new SchedularSetupDAO(_ConnectionString).GetTop() ?? new SchedularSetupDTO();
+
+                LoadIcons();
+
+                _Timer = new System.Timers.Timer(1000);
+                _Timer.Elapsed += _Timer_Elapsed;
+                _Refresh = DateTime.Now.AddSeconds(_sched.DSchedRefreshRate);
+                _Timer.Enabled = true;
+            }
+            catch (Exception exp)
+            {
+                RaiseError(exp.ToString());
+            }
+        }
 
         public void ChangeDate(IDateBlock dateBlock)
         {
@@ -963,19 +1002,19 @@ namespace GarnoLin
                             CalEvent.ScheduleID = CSM.ScheduleID;
                             CalEvent.StartTime = te.SchDate;
 
-                            CalEvent.CustomProperties.set_Property("EventType", "Total");
-                            CalEvent.CustomProperties.set_Property("JobTotal", te.JobTotal);
-                            CalEvent.CustomProperties.set_Property("ProspectJobTotal", te.ProspectJobTotal);
-                            CalEvent.CustomProperties.set_Property("Count", te.Count);
-                            CalEvent.CustomProperties.set_Property("JobCount", te.JobCount);
-                            CalEvent.CustomProperties.set_Property("ProspectJobCount", te.ProspectJobCount);
-                            CalEvent.CustomProperties.set_Property("PhoneCount", te.PhoneCount);
-                            CalEvent.CustomProperties.set_Property("ReminderCount", te.ReminderCount);
-                            CalEvent.CustomProperties.set_Property("RouteDisplay", CSM.DisplayName);
+                            CalEvent.CustomProperties["EventType"] = "Total";
+                            CalEvent.CustomProperties["JobTotal"] = te.JobTotal;
+                            CalEvent.CustomProperties["ProspectJobTotal"] = te.ProspectJobTotal;
+                            CalEvent.CustomProperties["Count"] = te.Count;
+                            CalEvent.CustomProperties["JobCount"] = te.JobCount;
+                            CalEvent.CustomProperties["ProspectJobCount"] = te.ProspectJobCount;
+                            CalEvent.CustomProperties["PhoneCount"] = te.PhoneCount;
+                            CalEvent.CustomProperties["ReminderCount"] = te.ReminderCount;
+                            CalEvent.CustomProperties["RouteDisplay"] = CSM.DisplayName;
 
                             EventData data = new EventData(CSM.DisplayName, te.SchDate, te.EmpID);
 
-                            CalEvent.CustomProperties.set_Property("Data", data);
+                            CalEvent.CustomProperties["Data"] = data;
                             CalEvent.AllDayEvent = true;
                             // A Free busy status marks total rows apart from jobs, which use
                             // OutOfOffice.
@@ -1031,9 +1070,9 @@ namespace GarnoLin
         {
             try
             {
-                if (pEvent.CustomProperties.get_Property("Data") != null)
+                if (pEvent.CustomProperties["Data"] != null)
                 {
-                    EventData data = pEvent.CustomProperties.get_Property("Data") as EventData;
+                    EventData data = pEvent.CustomProperties["Data"] as EventData;
                     if (data.ID != 0)
                     {
                         if (data.EventType == Enums.Event_Type.CustomDate && isDraggingEvent == true)
@@ -1096,12 +1135,12 @@ namespace GarnoLin
                     CalendarCustomProperties props = ItemParams.ViewEvent.Event.CustomProperties;
                     // Throws when the property is missing, because ToString is called on its
                     // result before the empty check.
-                    string itemType = props.get_Property("EventType").ToString();
+                    string itemType = props["EventType"].ToString();
                     if (!string.IsNullOrEmpty(itemType))
                     {
                         if (itemType == "Total")
                         {
-                            ItemParams.Text = props.get_Property("RouteDisplay").ToString();
+                            ItemParams.Text = props["RouteDisplay"].ToString();
                         }
                     }
                 }
@@ -1218,7 +1257,7 @@ namespace GarnoLin
             // History opens history, and every other type opens the job by CListID.
             if ((HitTestInfo != null) && (HitTestInfo.ViewEvent != null) && (!HitTestInfo.ViewEvent.Event.AllDayEvent))
             {
-                EventData data = HitTestInfo.ViewEvent.Event.CustomProperties.get_Property("Data") as EventData;
+                EventData data = HitTestInfo.ViewEvent.Event.CustomProperties["Data"] as EventData;
 
                 if (data.JobType == Enums.Event_Type.PhoneCall || data.JobType == Enums.Event_Type.Reminder)
                 {
@@ -1248,9 +1287,9 @@ namespace GarnoLin
             {
                 try
                 {
-                    if (pEvent.CustomProperties.get_Property("Data") != null)
+                    if (pEvent.CustomProperties["Data"] != null)
                     {
-                        EventData data = pEvent.CustomProperties.get_Property("Data") as EventData;
+                        EventData data = pEvent.CustomProperties["Data"] as EventData;
                         if (data.ID != 0)
                         {
                             CalendarDAO dao = new CalendarDAO(_ConnectionString);
@@ -1313,7 +1352,7 @@ namespace GarnoLin
                         // Runs for every event that carries data. When data.ID was nonzero, the
                         // saved record's ID is overwritten with the calendar's new event id.
                         data.ID = NewEventID;
-                        pEvent.CustomProperties.set_Property("Data", data);
+                        pEvent.CustomProperties["Data"] = data;
                     }
                 }
                 catch (Exception exp)
@@ -1442,7 +1481,7 @@ namespace GarnoLin
                     }
                     else
                     {
-                        EventData data = ViewEvents.get_ViewEvent(ViewEvents.Count - 1).Event.CustomProperties.get_Property("Data") as EventData;
+                        EventData data = ViewEvents.get_ViewEvent(ViewEvents.Count - 1).Event.CustomProperties["Data"] as EventData;
                         if (data.JobType == Enums.Event_Type.PhoneCall || data.JobType == Enums.Event_Type.Reminder)
                         {
                             RaiseShowCorrespondenceClick(data.EventID.ToString(), data.CustomerID.ToString());
@@ -1487,7 +1526,7 @@ namespace GarnoLin
                     bDisableOperation = true;
                     return;
                 }
-                EventData data = Selected.get_ViewEvent(0).Event.CustomProperties.get_Property("Data") as EventData;
+                EventData data = Selected.get_ViewEvent(0).Event.CustomProperties["Data"] as EventData;
                 switch (OpParams.Operation)
                 {
                     case CalendarEditOperation.xtpCalendarEO_DragMove:
@@ -1533,9 +1572,9 @@ namespace GarnoLin
 
                 try
                 {
-                    if (pEvent.CustomProperties.get_Property("Data") != null)
+                    if (pEvent.CustomProperties["Data"] != null)
                     {
-                        EventData data = pEvent.CustomProperties.get_Property("Data") as EventData;
+                        EventData data = pEvent.CustomProperties["Data"] as EventData;
                         if (data.ID != 0)
                         {
                             CalendarDAO dao = new CalendarDAO(_ConnectionString);
@@ -1592,7 +1631,7 @@ namespace GarnoLin
                             isDraggingEvent = false;
                         }
 
-                        pEvent.CustomProperties.set_Property("Data", data);
+                        pEvent.CustomProperties["Data"] = data;
                     }
                 }
                 catch (Exception exp)

@@ -32,6 +32,10 @@ namespace XtremeCalendarControl
         xtpCalendarHitTestDayViewScrollUp = 0x10000,
         xtpCalendarHitTestDayViewTimeScale = 0x1000,
         xtpCalendarHitTestEvent_Mask = 0xff0,
+        /// <summary>
+        /// Any part of an event: the same bits as Event_Mask, for a test with &amp;.
+        /// </summary>
+        xtpCalendarHitTestEvent = 0xff0,
         xtpCalendarHitTestEventDragArea = 0x10,
         /// <summary>
         /// ResizeArea_Mask 0x300 covers both VArea 0x100 and HArea 0x200; Begin and End fall

@@ -37,5 +37,9 @@ namespace XtremeCalendarControl
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
 		[DispId(4)]
 		public virtual extern void RemoveAll();
+		[DispId(5), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		public virtual extern bool AddIcon([ComAliasName("stdole.OLE_HANDLE")] int hIcon, int nID);
+		[DispId(6)]
+		public virtual extern int Count { [DispId(6), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] get; }
 	}
 }

@@ -28,5 +28,7 @@ namespace XtremeCalendarControl
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
 		[DispId(103)]
 		public virtual extern void DoPropExchange([MarshalAs(UnmanagedType.Interface)][In] PropExchange pPX);
+		[DispId(101)]
+		public virtual extern CalendarThemeImageList CustomIcons { [DispId(101), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
 	}
 }

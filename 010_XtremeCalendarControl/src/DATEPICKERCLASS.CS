@@ -58,6 +58,30 @@ using System.Runtime.InteropServices;
             public virtual extern string GetMonthName(int nMonth);
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall), DispId(45)]
             public virtual extern void SetMonthName(int nMonth, [MarshalAs(UnmanagedType.BStr)] string sMonthName);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_SelectionChanged(_DDatePickerEvents_SelectionChangedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_SelectionChanged(_DDatePickerEvents_SelectionChangedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_DayMetrics(_DDatePickerEvents_DayMetricsEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_DayMetrics(_DDatePickerEvents_DayMetricsEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_MonthChanged(_DDatePickerEvents_MonthChangedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_MonthChanged(_DDatePickerEvents_MonthChangedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_MouseMove(_DDatePickerEvents_MouseMoveEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_MouseMove(_DDatePickerEvents_MouseMoveEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_KeyDown(_DDatePickerEvents_KeyDownEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_KeyDown(_DDatePickerEvents_KeyDownEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void add_ReCreated(_DDatePickerEvents_ReCreatedEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        public virtual extern void remove_ReCreated(_DDatePickerEvents_ReCreatedEventHandler handler);
     
     }
 }

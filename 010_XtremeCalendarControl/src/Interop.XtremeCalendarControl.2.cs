@@ -141,6 +141,57 @@ namespace XtremeCalendarControl
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         [DispId(0x132)]
         public virtual extern void ResetTodayDateOverride();
+        [DispId(1)]
+        public virtual extern CalendarViewType ViewType { [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] get; [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] set; }
+        [DispId(2)]
+        public virtual extern CalendarDayView DayView { [DispId(2), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(3)]
+        public virtual extern CalendarMonthView MonthView { [DispId(3), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(4)]
+        public virtual extern CalendarView ActiveView { [DispId(4), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(5)]
+        public virtual extern CalendarDataProvider DataProvider { [DispId(5), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(6)]
+        public virtual extern CalendarResources MultipleResources { [DispId(6), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(10)]
+        public virtual extern CalendarPrintOptions PrintOptions { [DispId(10), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        public virtual extern event _DCalendarControlEvents_BeforeEditOperationEventHandler BeforeEditOperation;
+        public virtual extern event _DCalendarControlEvents_DblClickEventHandler DblClick;
+        public virtual extern event _DCalendarControlEvents_DoCreateEventEventHandler DoCreateEvent;
+        public virtual extern event _DCalendarControlEvents_DoDeleteEventEventHandler DoDeleteEvent;
+        public virtual extern event _DCalendarControlEvents_DoRemoveAllEventsEventHandler DoRemoveAllEvents;
+        public virtual extern event _DCalendarControlEvents_DoRetrieveDayEventsEventHandler DoRetrieveDayEvents;
+        public virtual extern event _DCalendarControlEvents_DoUpdateEventEventHandler DoUpdateEvent;
+        public virtual extern event _DCalendarControlEvents_DoUpdateEventVEventHandler DoUpdateEventV;
+        public virtual extern event _DCalendarControlEvents_DoUpdateRPatternEventHandler DoUpdateRPattern;
+        public virtual extern event _DCalendarControlEvents_DoUpdateRPatternVEventHandler DoUpdateRPatternV;
+        public virtual extern event _DCalendarControlEvents_EventAddedEventHandler EventAdded;
+        public virtual extern event _DCalendarControlEvents_EventAddedExEventHandler EventAddedEx;
+        public virtual extern event _DCalendarControlEvents_EventChangedEventHandler EventChanged;
+        public virtual extern event _DCalendarControlEvents_EventChangedExEventHandler EventChangedEx;
+        public virtual extern event _DCalendarControlEvents_EventDeletedEventHandler EventDeleted;
+        public virtual extern event _DCalendarControlEvents_EventDeletedExEventHandler EventDeletedEx;
+        public virtual extern event _DCalendarControlEvents_ExpandButtonClickEventHandler ExpandButtonClick;
+        public virtual extern event _DCalendarControlEvents_GetItemTextEventHandler GetItemText;
+        public virtual extern event _DCalendarControlEvents_IsEditOperationDisabledEventHandler IsEditOperationDisabled;
+        public virtual extern event _DCalendarControlEvents_IsEditOperationDisabledVEventHandler IsEditOperationDisabledV;
+        public virtual extern event _DCalendarControlEvents_KeyDownEventHandler KeyDown;
+        public virtual extern event _DCalendarControlEvents_KeyDownVEventHandler KeyDownV;
+        public virtual extern event _DCalendarControlEvents_MouseDownEventHandler MouseDown;
+        public virtual extern event _DCalendarControlEvents_MouseMoveEventHandler MouseMove;
+        public virtual extern event _DCalendarControlEvents_MouseUpEventHandler MouseUp;
+        public virtual extern event _DCalendarControlEvents_OnRemindersEventHandler OnReminders;
+        public virtual extern event _DCalendarControlEvents_OnUserActionEventHandler OnUserAction;
+        public virtual extern event _DCalendarControlEvents_OptionsChangedEventHandler OptionsChanged;
+        public virtual extern event _DCalendarControlEvents_PatternAddedEventHandler PatternAdded;
+        public virtual extern event _DCalendarControlEvents_PatternChangedEventHandler PatternChanged;
+        public virtual extern event _DCalendarControlEvents_PatternDeletedEventHandler PatternDeleted;
+        public virtual extern event _DCalendarControlEvents_PrePopulateEventHandler PrePopulate;
+        public virtual extern event _DCalendarControlEvents_PrePopulateDayEventHandler PrePopulateDay;
+        public virtual extern event _DCalendarControlEvents_ReCreatedEventHandler ReCreated;
+        public virtual extern event _DCalendarControlEvents_SelectionChangedEventHandler SelectionChanged;
+        public virtual extern event _DCalendarControlEvents_TimeScaleChangedEventHandler TimeScaleChanged;
+        public virtual extern event _DCalendarControlEvents_ViewChangedEventHandler ViewChanged;
     }
     [Guid("C0DE1850-B2B5-4F62-BEC5-E4CC8055807B")]
     public enum CalendarCurrentTimeMarkFlags

@@ -154,4 +154,28 @@ public interface _DCalendarControl
     [DispId(15)]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
     void EnableReminders(bool Enable);
+
+    /// <summary>
+    /// The control's views, data and print settings.
+    /// </summary>
+    [DispId(1)]
+    CalendarViewType ViewType { [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] get; [DispId(1), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] set; }
+
+    [DispId(2)]
+    CalendarDayView DayView { [DispId(2), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+
+    [DispId(3)]
+    CalendarMonthView MonthView { [DispId(3), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+
+    [DispId(4)]
+    CalendarView ActiveView { [DispId(4), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+
+    [DispId(5)]
+    CalendarDataProvider DataProvider { [DispId(5), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+
+    [DispId(6)]
+    CalendarResources MultipleResources { [DispId(6), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+
+    [DispId(10)]
+    CalendarPrintOptions PrintOptions { [DispId(10), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
 }

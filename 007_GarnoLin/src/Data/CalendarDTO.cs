@@ -8,7 +8,7 @@ namespace GarnoLin.Data
     /// One booked calendar entry read from a scheduler result row. Every field has a default, so a
     /// null column leaves the default in place instead of failing.
     /// </summary>
-    public class CalendarDTO
+    public partial class EventData
     {
         private int _SchedUserId;
         private bool _SchedCallAhead;
@@ -58,8 +58,8 @@ namespace GarnoLin.Data
         private string _TimeStampValue = string.Empty;
 
 
-        public CalendarDTO(){ }
-        public CalendarDTO(DataRow row)
+        public EventData(){ }
+        public EventData(DataRow row)
         {
             CreateItem(row);
         }

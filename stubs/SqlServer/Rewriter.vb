@@ -1,0 +1,575 @@
+' Part of the SQL Server stand-in (see Program.vb): rewrites one T-SQL statement's tokens into
+' SQLite's dialect: qualified names (dbo., db..), catalog views (sys.*, sysobjects,
+' INFORMATION_SCHEMA.*) as temporary tables, TOP as LIMIT, + between strings as ||, @@ values,
+' ISNULL, CAST/CONVERT, DATEADD-style date parts, OBJECT_ID and friends, table hints.
+
+Public Class Rewriter
+
+    Public ReadOnly Catalog As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Public ReadOnly VarNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly m_S As SqlSession
+
+    Private Shared ReadOnly Hints As New HashSet(Of String)(New String() {"NOLOCK", "READUNCOMMITTED", "UPDLOCK", "ROWLOCK", "HOLDLOCK", "READPAST",
+        "TABLOCK", "TABLOCKX", "XLOCK", "PAGLOCK", "NOWAIT", "SERIALIZABLE", "READCOMMITTED", "REPEATABLEREAD", "INDEX", "FORCESEEK", "NOEXPAND"})
+    Private Shared ReadOnly StringFuncs As New HashSet(Of String)(New String() {"LTRIM", "RTRIM", "TRIM", "UPPER", "LOWER", "SUBSTRING", "SUBSTR",
+        "REPLACE", "TSQL_LEFT", "TSQL_RIGHT", "REPLICATE", "SPACE", "CHAR", "NCHAR", "STR", "QUOTENAME", "CONCAT", "FORMAT", "NEWID", "DB_NAME", "HOST_NAME"})
+    Private Shared ReadOnly Keywords As New HashSet(Of String)(New String() {"SELECT", "FROM", "WHERE", "AND", "OR", "NOT", "AS", "THEN", "ELSE", "WHEN",
+        "END", "ON", "SET", "CASE", "IN", "LIKE", "IS", "BETWEEN", "ORDER", "GROUP", "BY", "HAVING", "VALUES", "UNION", "JOIN", "LIMIT", "INTO",
+        "INNER", "LEFT", "RIGHT", "OUTER", "CROSS", "DISTINCT", "ALL", "EXISTS", "NULL", "ASC", "DESC", "RETURNING", "INSERT", "UPDATE", "DELETE", "TOP", "ESCAPE", "COLLATE"})
+
+    Public Sub New(s As SqlSession)
+        m_S = s
+    End Sub
+
+    Public Function Rewrite(toks As List(Of Tok)) As String
+        Return Lexer.Emit(Transform(toks))
+    End Function
+
+    Public Function Transform(toks As List(Of Tok)) As List(Of Tok)
+        Dim t As List(Of Tok) = Normalize(toks, 0, toks.Count)
+        Do_Top(t)
+        Do_Concat(t)
+        Return t
+    End Function
+
+    ''' <summary>Statement-level forms of INSERT/UPDATE/DELETE, then Transform.</summary>
+    Public Function Rewrite_Dml(st As List(Of Tok)) As String
+        Dim toks As New List(Of Tok)(st)
+        Select Case toks(0).Up
+            Case "INSERT"
+                If toks.Count > 1 AndAlso toks(1).Kw("TOP") Then Remove_Top_Arg(toks, 1)
+                If Not toks(1).Kw("INTO") Then toks.Insert(1, New Tok(TK.Word, "INTO"))
+                Dim o As Integer = SqlSession.Top_Level_Index(toks, "OUTPUT")
+                If o > 0 Then
+                    Dim e As Integer = o + 1
+                    Dim depth As Integer = 0
+                    While e < toks.Count AndAlso Not (depth = 0 AndAlso toks(e).Kw("VALUES", "SELECT", "DEFAULT"))
+                        If toks(e).IsOp("(") Then depth += 1
+                        If toks(e).IsOp(")") Then depth -= 1
+                        e += 1
+                    End While
+                    Dim cols As New List(Of Tok)
+                    For Each c As Tok In toks.GetRange(o + 1, e - o - 1)
+                        cols.Add(c)
+                    Next
+                    ' INSERTED.x -> x
+                    For k As Integer = cols.Count - 2 To 0 Step -1
+                        If cols(k).Kw("INSERTED") AndAlso cols(k + 1).IsOp(".") Then cols.RemoveRange(k, 2)
+                    Next
+                    toks.RemoveRange(o, e - o)
+                    If toks(toks.Count - 1).IsOp(";") Then toks.RemoveAt(toks.Count - 1)
+                    toks.Add(New Tok(TK.Word, "RETURNING"))
+                    toks.AddRange(cols)
+                End If
+            Case "DELETE"
+                If toks.Count > 1 AndAlso toks(1).Kw("TOP") Then Remove_Top_Arg(toks, 1)
+                If Not toks(1).Kw("FROM") Then toks.Insert(1, New Tok(TK.Word, "FROM"))
+                ' DELETE FROM target FROM source ... -> DELETE FROM table WHERE rowid IN (SELECT target.rowid FROM source ...)
+                Dim k As Integer = 2
+                Dim target As String = Lexer.Object_Name(toks, k)
+                If k < toks.Count AndAlso toks(k).Kw("FROM") Then
+                    Dim src As List(Of Tok) = toks.GetRange(k + 1, toks.Count - k - 1)
+                    Dim table As String = Alias_Table(src, target)
+                    Dim nt As New List(Of Tok) From {New Tok(TK.Word, "DELETE"), New Tok(TK.Word, "FROM"), New Tok(TK.Quoted, table),
+                        New Tok(TK.Word, "WHERE"), New Tok(TK.Word, "rowid"), New Tok(TK.Word, "IN"), New Tok(TK.Op, "("), New Tok(TK.Word, "SELECT"),
+                        New Tok(TK.Quoted, target), New Tok(TK.Op, "."), New Tok(TK.Word, "rowid"), New Tok(TK.Word, "FROM")}
+                    nt.AddRange(src)
+                    nt.Add(New Tok(TK.Op, ")"))
+                    toks = nt
+                End If
+            Case "UPDATE"
+                If toks.Count > 1 AndAlso toks(1).Kw("TOP") Then Remove_Top_Arg(toks, 1)
+                ' SET a.col = ... -> SET col = ...
+                Dim s As Integer = SqlSession.Top_Level_Index(toks, "SET")
+                If s > 0 Then
+                    Dim k As Integer = s + 1
+                    Dim depth As Integer = 0
+                    Dim itemStart As Boolean = True
+                    While k < toks.Count
+                        If toks(k).IsOp("(") Then depth += 1
+                        If toks(k).IsOp(")") Then depth -= 1
+                        If depth = 0 AndAlso toks(k).Kw("FROM", "WHERE", "OUTPUT") Then Exit While
+                        If depth = 0 AndAlso itemStart AndAlso k + 3 < toks.Count AndAlso toks(k).IsName AndAlso toks(k + 1).IsOp(".") AndAlso toks(k + 3).IsOp("=") Then
+                            toks.RemoveRange(k, 2)
+                        End If
+                        itemStart = depth = 0 AndAlso toks(k).IsOp(",")
+                        k += 1
+                    End While
+                End If
+        End Select
+        Return Rewrite(toks)
+    End Function
+
+    Private Shared Sub Remove_Top_Arg(toks As List(Of Tok), p As Integer)
+        Dim e As Integer = p + 2
+        If toks(p + 1).IsOp("(") Then e = Close_Paren(toks, p + 1) + 1
+        If e < toks.Count AndAlso toks(e).Kw("PERCENT") Then e += 1
+        toks.RemoveRange(p, e - p)
+    End Sub
+
+    ''' <summary>The table an alias stands for in a FROM list (the alias itself when it is a table).</summary>
+    Private Shared Function Alias_Table(src As List(Of Tok), aliasName As String) As String
+        For k As Integer = 1 To src.Count - 1
+            If src(k).IsName AndAlso String.Equals(src(k).Text, aliasName, StringComparison.OrdinalIgnoreCase) AndAlso Not src(k).Kw("ON", "WHERE", "JOIN") Then
+                Dim p As Integer = k - 1
+                If src(p).Kw("AS") Then p -= 1
+                If p >= 0 AndAlso src(p).IsName AndAlso Not Keywords.Contains(src(p).Up) Then Return src(p).Text
+            End If
+        Next
+        Return aliasName
+    End Function
+
+    Public Shared Function Close_Paren(toks As List(Of Tok), open As Integer) As Integer
+        Dim depth As Integer = 0
+        For j As Integer = open To toks.Count - 1
+            If toks(j).IsOp("(") Then depth += 1
+            If toks(j).IsOp(")") Then
+                depth -= 1
+                If depth = 0 Then Return j
+            End If
+        Next
+        Return toks.Count - 1
+    End Function
+
+    ''' <summary>Splits toks(start..endEx) at commas outside parentheses.</summary>
+    Public Shared Function Split_Args(toks As List(Of Tok), start As Integer, endEx As Integer) As List(Of List(Of Tok))
+        Dim res As New List(Of List(Of Tok))
+        Dim cur As New List(Of Tok)
+        Dim depth As Integer = 0
+        For j As Integer = start To endEx - 1
+            Dim t As Tok = toks(j)
+            If t.IsOp("(") Then depth += 1
+            If t.IsOp(")") Then depth -= 1
+            If depth = 0 AndAlso t.IsOp(",") Then
+                res.Add(cur)
+                cur = New List(Of Tok)
+            Else
+                cur.Add(t)
+            End If
+        Next
+        If cur.Count > 0 OrElse res.Count > 0 Then res.Add(cur)
+        Return res
+    End Function
+
+    Private Shared Function W(s As String) As Tok
+        Return New Tok(TK.Word, s)
+    End Function
+    Private Shared Function O(s As String) As Tok
+        Return New Tok(TK.Op, s)
+    End Function
+
+    Private Shared Function Catalog_Word(name As String) As String
+        Select Case name.ToUpperInvariant()
+            Case "SYSOBJECTS" : Return "sys_sysobjects"
+            Case "SYSCOLUMNS" : Return "sys_syscolumns"
+            Case "SYSDATABASES" : Return "sys_sysdatabases"
+            Case "SYSINDEXES" : Return "sys_indexes"
+            Case "SYSCOMMENTS" : Return "sys_sql_modules"
+        End Select
+        Return Nothing
+    End Function
+
+    Private Function Normalize(toks As List(Of Tok), start As Integer, endEx As Integer) As List(Of Tok)
+        Dim out As New List(Of Tok)
+        Dim i As Integer = start
+        While i < endEx
+            Dim t As Tok = toks(i)
+            Dim nxt As Tok = If(i + 1 < endEx, toks(i + 1), Nothing)
+
+            ' qualified names
+            If t.IsName AndAlso nxt IsNot Nothing AndAlso nxt.IsOp(".") AndAlso Not (out.Count > 0 AndAlso out(out.Count - 1).IsOp(".")) Then
+                Dim parts As New List(Of Tok) From {t}
+                Dim j As Integer = i + 1
+                While j < endEx AndAlso toks(j).IsOp(".")
+                    If j + 1 < endEx AndAlso toks(j + 1).IsOp(".") Then
+                        parts.Add(Nothing)
+                        j += 1
+                        Continue While
+                    End If
+                    If j + 1 < endEx AndAlso (toks(j + 1).IsName OrElse toks(j + 1).IsOp("*")) Then
+                        parts.Add(toks(j + 1))
+                        j += 2
+                    Else
+                        Exit While
+                    End If
+                End While
+                Dim last As Tok = parts(parts.Count - 1)
+                Dim up0 As String = parts(0).Text.ToUpperInvariant()
+                Dim prevPart As Tok = If(parts.Count >= 2, parts(parts.Count - 2), Nothing)
+                Dim prevUp As String = If(prevPart Is Nothing, "", prevPart.Text.ToUpperInvariant())
+                If parts.Count >= 2 AndAlso (up0 = "SYS" OrElse prevUp = "SYS") AndAlso last.IsName Then
+                    Dim c As String = "sys_" & last.Text.ToLowerInvariant()
+                    If c = "sys_all_objects" OrElse c = "sys_system_objects" Then c = "sys_objects"
+                    If c = "sys_all_columns" Then c = "sys_columns"
+                    Catalog.Add(c)
+                    out.Add(W(c))
+                ElseIf parts.Count >= 2 AndAlso (up0 = "INFORMATION_SCHEMA" OrElse prevUp = "INFORMATION_SCHEMA") AndAlso last.IsName Then
+                    Dim c As String = "information_schema_" & last.Text.ToLowerInvariant()
+                    Catalog.Add(c)
+                    out.Add(W(c))
+                ElseIf parts.Count >= 3 OrElse prevPart Is Nothing OrElse prevUp = "DBO" Then
+                    Dim c As String = If(last.IsName, Catalog_Word(last.Text), Nothing)
+                    If c IsNot Nothing Then
+                        Catalog.Add(c)
+                        out.Add(W(c))
+                    Else
+                        out.Add(last)
+                    End If
+                Else
+                    out.Add(parts(0))
+                    out.Add(O("."))
+                    out.Add(last)
+                End If
+                i = j
+                Continue While
+            End If
+
+            If t.Kind = TK.Var Then
+                If t.Text.StartsWith("@@") Then
+                    Select Case t.Up
+                        Case "@@IDENTITY" : out.AddRange({W("last_insert_rowid"), O("("), O(")")})
+                        Case "@@ROWCOUNT" : out.Add(New Tok(TK.Num, m_S.LastRowCount.ToString()))
+                        Case "@@TRANCOUNT" : out.Add(New Tok(TK.Num, m_S.TranCount.ToString()))
+                        Case "@@SPID" : out.Add(New Tok(TK.Num, m_S.Spid.ToString()))
+                        Case "@@ERROR" : out.Add(New Tok(TK.Num, "0"))
+                        Case "@@FETCH_STATUS" : out.Add(New Tok(TK.Num, "-1"))
+                        Case "@@DATEFIRST" : out.Add(New Tok(TK.Num, "7"))
+                        Case "@@VERSION" : out.Add(New Tok(TK.Str, "Microsoft SQL Server 2019 (stand-in on SQLite)"))
+                        Case "@@SERVERNAME" : out.Add(New Tok(TK.Str, Environment.MachineName.ToUpperInvariant()))
+                        Case Else : out.Add(W("NULL"))
+                    End Select
+                Else
+                    VarNames.Add(t.Text)
+                    out.Add(t)
+                End If
+                i += 1
+                Continue While
+            End If
+
+            If t.Kind = TK.Word AndAlso nxt IsNot Nothing AndAlso nxt.IsOp("(") Then
+                Dim close As Integer = Close_Paren(toks, i + 1)
+                If close >= endEx Then close = endEx - 1
+                Dim args As List(Of List(Of Tok)) = Split_Args(toks, i + 2, close)
+                Dim handled As Boolean = True
+                Select Case t.Up
+                    Case "ISNULL" : out.Add(W("IFNULL")) : handled = False
+                    Case "LEFT" : out.Add(W("TSQL_LEFT")) : handled = False
+                    Case "RIGHT" : out.Add(W("TSQL_RIGHT")) : handled = False
+                    Case "COUNT_BIG" : out.Add(W("count")) : handled = False
+                    Case "CEILING" : out.Add(W("ceil")) : handled = False
+                    Case "SCOPE_IDENTITY" : out.AddRange({W("last_insert_rowid"), O("("), O(")")})
+                    Case "DATEADD", "DATEDIFF", "DATEPART", "DATENAME"
+                        out.Add(W(If(t.Up = "DATENAME", "DATEPART", t.Up)))
+                        out.Add(O("("))
+                        If args.Count > 0 AndAlso args(0).Count = 1 Then
+                            out.Add(New Tok(TK.Str, args(0)(0).Text))
+                            i += 3
+                            Continue While
+                        End If
+                        i += 2
+                        Continue While
+                    Case "CONVERT", "TRY_CONVERT"
+                        If args.Count >= 2 Then
+                            Convert_Call(out, args(0), args(1), If(args.Count > 2, args(2), Nothing))
+                        Else
+                            handled = False
+                            out.Add(t)
+                        End If
+                    Case "CAST", "TRY_CAST"
+                        Dim inner As List(Of Tok) = toks.GetRange(i + 2, close - i - 2)
+                        Dim asIdx As Integer = -1
+                        Dim depth As Integer = 0
+                        For k As Integer = 0 To inner.Count - 1
+                            If inner(k).IsOp("(") Then depth += 1
+                            If inner(k).IsOp(")") Then depth -= 1
+                            If depth = 0 AndAlso inner(k).Kw("AS") Then asIdx = k
+                        Next
+                        If asIdx > 0 Then
+                            Convert_Call(out, inner.GetRange(asIdx + 1, inner.Count - asIdx - 1), inner.GetRange(0, asIdx), Nothing)
+                        Else
+                            handled = False
+                            out.Add(t)
+                        End If
+                    Case "OBJECT_ID"
+                        Catalog.Add("sys_objects")
+                        out.AddRange({O("("), W("SELECT"), W("object_id"), W("FROM"), W("sys_objects"), W("WHERE"), W("object_id"), O("="), W("TSQL_OBJNAME"), O("(")})
+                        out.AddRange(Transform(args(0)))
+                        out.Add(O(")"))
+                        If args.Count > 1 Then
+                            out.AddRange({W("AND"), W("type"), O("="), W("rtrim"), O("(")})
+                            out.AddRange(Transform(args(1)))
+                            out.Add(O(")"))
+                        End If
+                        out.Add(O(")"))
+                    Case "OBJECT_NAME"
+                        Catalog.Add("sys_objects")
+                        out.AddRange({O("("), W("SELECT"), W("name"), W("FROM"), W("sys_objects"), W("WHERE"), W("object_id"), O("="), O("(")})
+                        out.AddRange(Transform(args(0)))
+                        out.AddRange({O(")"), O(")")})
+                    Case "OBJECTPROPERTY"
+                        Catalog.Add("sys_objects")
+                        Dim prop As String = If(args.Count > 1 AndAlso args(1).Count = 1, args(1)(0).Text.ToUpperInvariant(), "")
+                        Dim types As String() = Nothing
+                        Select Case prop
+                            Case "ISUSERTABLE", "ISTABLE" : types = {"U"}
+                            Case "ISPROCEDURE" : types = {"P"}
+                            Case "ISVIEW" : types = {"V"}
+                            Case "ISTRIGGER" : types = {"TR"}
+                            Case "ISFOREIGNKEY" : types = {"F"}
+                            Case "ISPRIMARYKEY" : types = {"PK"}
+                            Case "ISDEFAULTCNST" : types = {"D"}
+                            Case "ISCHECKCNST" : types = {"C"}
+                            Case "ISUNIQUECNST" : types = {"UQ"}
+                            Case "ISCONSTRAINT" : types = {"PK", "UQ", "F", "C", "D"}
+                            Case "ISSCALARFUNCTION" : types = {"FN"}
+                            Case "ISINLINEFUNCTION" : types = {"IF"}
+                            Case "ISTABLEFUNCTION" : types = {"IF", "TF"}
+                            Case Else : types = {}
+                        End Select
+                        out.AddRange({O("("), W("SELECT"), W("CASE"), W("WHEN"), W("type"), W("IN"), O("(")})
+                        If types.Length = 0 Then out.Add(New Tok(TK.Str, "-"))
+                        For k As Integer = 0 To types.Length - 1
+                            If k > 0 Then out.Add(O(","))
+                            out.Add(New Tok(TK.Str, types(k)))
+                        Next
+                        out.AddRange({O(")"), W("THEN"), New Tok(TK.Num, "1"), W("ELSE"), New Tok(TK.Num, "0"), W("END"), W("FROM"), W("sys_objects"), W("WHERE"), W("object_id"), O("="), O("(")})
+                        out.AddRange(Transform(args(0)))
+                        out.AddRange({O(")"), O(")")})
+                    Case "COL_LENGTH"
+                        Catalog.Add("sys_columns")
+                        out.AddRange({O("("), W("SELECT"), W("max_length"), W("FROM"), W("sys_columns"), W("WHERE"), W("object_id"), O("="), W("TSQL_OBJNAME"), O("(")})
+                        out.AddRange(Transform(args(0)))
+                        out.AddRange({O(")"), W("AND"), W("name"), O("="), O("(")})
+                        out.AddRange(Transform(args(1)))
+                        out.AddRange({O(")"), W("COLLATE"), W("NOCASE"), O(")")})
+                    Case "TYPE_NAME"
+                        out.Add(O("("))
+                        out.AddRange(Transform(args(0)))
+                        out.Add(O(")"))
+                    Case "SCHEMA_NAME" : out.Add(New Tok(TK.Str, "dbo"))
+                    Case "SCHEMA_ID", "IDENT_SEED", "IDENT_INCR" : out.Add(New Tok(TK.Num, "1"))
+                    Case "USER_NAME", "SUSER_SNAME", "SUSER_NAME", "ORIGINAL_LOGIN" : out.Add(New Tok(TK.Str, "sa"))
+                    Case "HOST_NAME" : out.Add(New Tok(TK.Str, Environment.MachineName))
+                    Case "APP_NAME" : out.Add(New Tok(TK.Str, ""))
+                    Case "DB_NAME"
+                        If args.Count = 0 Then
+                            out.Add(New Tok(TK.Str, m_S.Database))
+                        Else
+                            Catalog.Add("sys_databases")
+                            out.AddRange({O("("), W("SELECT"), W("name"), W("FROM"), W("sys_databases"), W("WHERE"), W("database_id"), O("="), O("(")})
+                            out.AddRange(Transform(args(0)))
+                            out.AddRange({O(")"), O(")")})
+                        End If
+                    Case "DB_ID"
+                        Catalog.Add("sys_databases")
+                        out.AddRange({O("("), W("SELECT"), W("database_id"), W("FROM"), W("sys_databases"), W("WHERE"), W("name"), O("="), O("(")})
+                        If args.Count = 0 Then out.Add(New Tok(TK.Str, m_S.Database)) Else out.AddRange(Transform(args(0)))
+                        out.AddRange({O(")"), W("COLLATE"), W("NOCASE"), O(")")})
+                    Case "IDENT_CURRENT"
+                        If m_S.Query_Rows("SELECT 1 FROM sqlite_master WHERE name = 'sqlite_sequence'").Count = 0 Then
+                            out.Add(W("NULL"))
+                        Else
+                            out.AddRange({O("("), W("SELECT"), W("seq"), W("FROM"), W("sqlite_sequence"), W("WHERE"), W("name"), O("="), W("TSQL_OBJNAME"), O("(")})
+                            out.AddRange(Transform(args(0)))
+                            out.AddRange({O(")"), W("COLLATE"), W("NOCASE"), O(")")})
+                        End If
+                    Case Else
+                        handled = False
+                        out.Add(t)
+                End Select
+                If handled Then
+                    i = close + 1
+                Else
+                    i += 1
+                End If
+                Continue While
+            End If
+
+            If t.Kind = TK.Word Then
+                Select Case t.Up
+                    Case "CURRENT_TIMESTAMP"
+                        out.AddRange({W("GETDATE"), O("("), O(")")})
+                        i += 1
+                        Continue While
+                    Case "SYSTEM_USER", "SESSION_USER", "CURRENT_USER"
+                        out.Add(New Tok(TK.Str, "sa"))
+                        i += 1
+                        Continue While
+                    Case "COLLATE"
+                        out.Add(W("COLLATE"))
+                        out.Add(W(If(nxt IsNot Nothing AndAlso nxt.Text.ToUpperInvariant().Contains("_CS"), "BINARY", "NOCASE")))
+                        i += 2
+                        Continue While
+                End Select
+                Dim c As String = Catalog_Word(t.Text)
+                If c IsNot Nothing Then
+                    Catalog.Add(c)
+                    out.Add(W(c))
+                    i += 1
+                    Continue While
+                End If
+            End If
+
+            ' table hints: WITH (NOLOCK), (NOLOCK)
+            If t.IsOp("(") AndAlso nxt IsNot Nothing AndAlso nxt.Kind = TK.Word AndAlso Hints.Contains(nxt.Up) AndAlso out.Count > 0 AndAlso
+               (out(out.Count - 1).IsName) Then
+                If out(out.Count - 1).Kw("WITH") Then out.RemoveAt(out.Count - 1)
+                i = Close_Paren(toks, i) + 1
+                Continue While
+            End If
+
+            out.Add(t)
+            i += 1
+        End While
+        Return out
+    End Function
+
+    Private Sub Convert_Call(out As List(Of Tok), typeToks As List(Of Tok), expr As List(Of Tok), style As List(Of Tok))
+        Dim typeText As String = String.Join("", typeToks.Select(Function(x) x.Text)).ToLowerInvariant()
+        out.AddRange({W("TSQL_CONVERT"), O("("), New Tok(TK.Str, typeText), O(",")})
+        out.AddRange(Transform(expr))
+        out.Add(O(","))
+        If style Is Nothing OrElse style.Count = 0 Then out.Add(W("NULL")) Else out.AddRange(Transform(style))
+        out.Add(O(")"))
+    End Sub
+
+    ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT ... LIMIT n.</summary>
+    Private Shared Sub Do_Top(t As List(Of Tok))
+        Do
+            Dim found As Boolean = False
+            For s As Integer = 0 To t.Count - 2
+                If Not t(s).Kw("SELECT") Then Continue For
+                Dim p As Integer = s + 1
+                If t(p).Kw("DISTINCT", "ALL") Then p += 1
+                If p >= t.Count OrElse Not t(p).Kw("TOP") Then Continue For
+                Dim arg As List(Of Tok)
+                Dim e As Integer
+                If t(p + 1).IsOp("(") Then
+                    Dim c As Integer = Close_Paren(t, p + 1)
+                    arg = t.GetRange(p + 1, c - p)
+                    e = c + 1
+                Else
+                    arg = New List(Of Tok) From {t(p + 1)}
+                    e = p + 2
+                End If
+                If e < t.Count AndAlso t(e).Kw("PERCENT") Then e += 1
+                If e + 1 < t.Count AndAlso t(e).Kw("WITH") AndAlso t(e + 1).Kw("TIES") Then e += 2
+                t.RemoveRange(p, e - p)
+                Dim depth As Integer = 0
+                Dim ins As Integer = t.Count
+                For j As Integer = p To t.Count - 1
+                    If t(j).IsOp("(") Then depth += 1
+                    If t(j).IsOp(")") Then
+                        If depth = 0 Then
+                            ins = j
+                            Exit For
+                        End If
+                        depth -= 1
+                    End If
+                    If depth = 0 AndAlso t(j).IsOp(";") Then
+                        ins = j
+                        Exit For
+                    End If
+                Next
+                Dim lim As New List(Of Tok) From {W("LIMIT")}
+                lim.AddRange(arg)
+                t.InsertRange(ins, lim)
+                found = True
+                Exit For
+            Next
+            If Not found Then Exit Do
+        Loop
+    End Sub
+
+    ''' <summary>+ between strings becomes ||, for a whole chain of + once one operand is a string.</summary>
+    Private Sub Do_Concat(t As List(Of Tok))
+        Dim chains As New Stack(Of List(Of Integer))
+        Dim flags As New Stack(Of Boolean)
+        chains.Push(New List(Of Integer))
+        flags.Push(False)
+        Dim Finish = Sub()
+                         Dim ch As List(Of Integer) = chains.Pop()
+                         Dim f As Boolean = flags.Pop()
+                         If f Then
+                             For Each k As Integer In ch
+                                 t(k) = O("||")
+                             Next
+                         End If
+                     End Sub
+        For j As Integer = 0 To t.Count - 1
+            Dim x As Tok = t(j)
+            If x.IsOp("(") Then
+                chains.Push(New List(Of Integer))
+                flags.Push(False)
+            ElseIf x.IsOp(")") Then
+                Finish()
+                If chains.Count = 0 Then
+                    chains.Push(New List(Of Integer))
+                    flags.Push(False)
+                End If
+            ElseIf x.IsOp("+") Then
+                chains.Peek().Add(j)
+                If Not flags.Peek() AndAlso (Stringy_Before(t, j - 1) OrElse Stringy_After(t, j + 1)) Then
+                    flags.Pop()
+                    flags.Push(True)
+                End If
+            ElseIf (x.Kind = TK.Op AndAlso (x.Text = "," OrElse x.Text = ";" OrElse x.Text = "=" OrElse x.Text = "<" OrElse x.Text = ">" OrElse x.Text = "<>" OrElse
+                    x.Text = "!=" OrElse x.Text = ">=" OrElse x.Text = "<=")) OrElse (x.Kind = TK.Word AndAlso Keywords.Contains(x.Up)) Then
+                Finish()
+                chains.Push(New List(Of Integer))
+                flags.Push(False)
+            End If
+        Next
+        While chains.Count > 0
+            Finish()
+        End While
+    End Sub
+
+    Private Function Stringy_Before(t As List(Of Tok), j As Integer) As Boolean
+        If j < 0 Then Return False
+        Dim x As Tok = t(j)
+        If x.Kind = TK.Str Then Return True
+        If x.Kind = TK.Var Then Return m_S.Has_Var(x.Text) AndAlso TypeOf m_S.Get_Var(x.Text) Is String
+        If x.IsOp(")") Then
+            Dim depth As Integer = 0
+            For m As Integer = j To 0 Step -1
+                If t(m).IsOp(")") Then depth += 1
+                If t(m).IsOp("(") Then
+                    depth -= 1
+                    If depth = 0 Then
+                        If m > 0 AndAlso t(m - 1).Kind = TK.Word AndAlso Not Keywords.Contains(t(m - 1).Up) Then Return Stringy_Call(t, m - 1)
+                        Return Stringy_After(t, m + 1)
+                    End If
+                End If
+            Next
+            Return False
+        End If
+        If x.IsName Then Return Text_Column(x.Text)
+        Return False
+    End Function
+
+    Private Function Stringy_After(t As List(Of Tok), j As Integer) As Boolean
+        If j >= t.Count Then Return False
+        Dim x As Tok = t(j)
+        If x.Kind = TK.Str Then Return True
+        If x.Kind = TK.Var Then Return m_S.Has_Var(x.Text) AndAlso TypeOf m_S.Get_Var(x.Text) Is String
+        If x.IsOp("(") Then Return Stringy_After(t, j + 1)
+        If x.Kind = TK.Word AndAlso j + 1 < t.Count AndAlso t(j + 1).IsOp("(") Then Return Stringy_Call(t, j)
+        If x.IsName AndAlso j + 2 < t.Count AndAlso t(j + 1).IsOp(".") Then Return Text_Column(t(j + 2).Text)
+        If x.IsName Then Return Text_Column(x.Text)
+        Return False
+    End Function
+
+    Private Shared Function Stringy_Call(t As List(Of Tok), f As Integer) As Boolean
+        If StringFuncs.Contains(t(f).Up) Then Return True
+        If t(f).Up = "TSQL_CONVERT" AndAlso f + 2 < t.Count AndAlso t(f + 2).Kind = TK.Str Then
+            Return Values.Column_From_Declared("", t(f + 2).Text).SqlType = "nvarchar"
+        End If
+        Return False
+    End Function
+
+    Private Function Text_Column(name As String) As Boolean
+        Return Catalog.Count = 0 AndAlso SchemaInfo.Is_Text_Column(m_S, name)
+    End Function
+
+End Class

@@ -1,0 +1,916 @@
+' Part of the SQL Server stand-in (see Program.vb): one SqlSession per TDS connection. It runs
+' T-SQL batches statement by statement against one SQLite file per database: control flow (IF,
+' ELSE, BEGIN...END, WHILE), variables (DECLARE, SET, SELECT @v =), USE, transactions, and each
+' statement rewritten by Rewriter. CREATE PROCEDURE/FUNCTION/TRIGGER are kept by name in the
+' table __objects of the database and not run; so are constraints SQLite cannot add afterwards.
+Imports Mono.Data.Sqlite
+
+Public Class SqlSession
+
+    Public Property Database As String = "master"
+    Public TransactionNumber As Integer
+    Private ReadOnly m_Spid As Integer
+    Private ReadOnly m_Conns As New Dictionary(Of String, SqliteConnection)(StringComparer.OrdinalIgnoreCase)
+    Private m_TranDepth As Integer
+    Private m_TranConn As SqliteConnection
+    Private m_NoCount As Boolean
+    Private m_FmtOnly As Boolean
+    Private m_Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+    Private m_LastRowCount As Long
+    Private m_BulkTable As String
+    Private ReadOnly m_CatalogCache As New Dictionary(Of String, String)
+
+    Private Class ReturnSignal
+        Inherits Exception
+    End Class
+
+    Public Sub New(spid As Integer)
+        m_Spid = spid
+    End Sub
+
+    Public ReadOnly Property Spid As Integer
+        Get
+            Return m_Spid
+        End Get
+    End Property
+
+    ' ---------------------------------------------------------------- databases
+
+    Public Shared Function Database_File(name As String) As String
+        Return Path.Combine(Program.DataFolder, name.ToLowerInvariant() & ".sqlite")
+    End Function
+
+    Public Shared Function Database_Exists(name As String) As Boolean
+        Return name.Equals("master", StringComparison.OrdinalIgnoreCase) OrElse File.Exists(Database_File(name))
+    End Function
+
+    Public Sub Use_Database(name As String)
+        If Not Database_Exists(name) Then Throw New SqlFailure("Database '" & name & "' does not exist. Make sure that the name is entered correctly.", 911)
+        Database = name
+        Conn()
+    End Sub
+
+    Public Function Conn() As SqliteConnection
+        Return Conn_For(Database)
+    End Function
+
+    Private Function Conn_For(db As String) As SqliteConnection
+        Dim c As SqliteConnection = Nothing
+        If m_Conns.TryGetValue(db, c) Then Return c
+        c = New SqliteConnection("Data Source=" & Database_File(db) & ";Version=3;BinaryGUID=False;Journal Mode=WAL;Default Timeout=30;")
+        c.Open()
+        Raw(c, "PRAGMA busy_timeout=20000")
+        Raw(c, "CREATE TABLE IF NOT EXISTS __objects (name TEXT PRIMARY KEY COLLATE NOCASE, type TEXT, parent TEXT COLLATE NOCASE, definition TEXT, extra TEXT)")
+        m_Conns(db) = c
+        Return c
+    End Function
+
+    Private Shared Sub Raw(c As SqliteConnection, sql As String, ParamArray args As Object())
+        Using cmd As New SqliteCommand(sql, c)
+            For i As Integer = 0 To args.Length - 1
+                cmd.Parameters.Add(New SqliteParameter("@p" & i, Values.To_Storage(args(i))))
+            Next
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Private Shared Function Query(c As SqliteConnection, sql As String, ParamArray args As Object()) As List(Of Object())
+        Dim rows As New List(Of Object())
+        Using cmd As New SqliteCommand(sql, c)
+            For i As Integer = 0 To args.Length - 1
+                cmd.Parameters.Add(New SqliteParameter("@p" & i, Values.To_Storage(args(i))))
+            Next
+            Using rd As SqliteDataReader = cmd.ExecuteReader()
+                While rd.Read()
+                    Dim r(rd.FieldCount - 1) As Object
+                    For i As Integer = 0 To rd.FieldCount - 1
+                        r(i) = Safe_Value(rd, i)
+                    Next
+                    rows.Add(r)
+                End While
+            End Using
+        End Using
+        Return rows
+    End Function
+
+    Private Shared Function Safe_Value(rd As SqliteDataReader, i As Integer) As Object
+        Try
+            Return rd.GetValue(i)
+        Catch ex As Exception
+            Try
+                Return rd.GetString(i)
+            Catch ex2 As Exception
+                Return DBNull.Value
+            End Try
+        End Try
+    End Function
+
+    Public Sub Close()
+        For Each c In m_Conns.Values
+            Try
+                c.Close()
+            Catch
+            End Try
+        Next
+        m_Conns.Clear()
+    End Sub
+
+    ''' <summary>Closes this session's connections to a database (before it is dropped).</summary>
+    Private Sub Forget(db As String)
+        Dim c As SqliteConnection = Nothing
+        If m_Conns.TryGetValue(db, c) Then
+            c.Close()
+            m_Conns.Remove(db)
+        End If
+    End Sub
+
+    Public Sub Bump_Objects()
+        Dim v As Long = Convert.ToInt64(Query(Conn(), "PRAGMA user_version")(0)(0))
+        Raw(Conn(), "PRAGMA user_version=" & (v + 1))
+    End Sub
+
+    ' ---------------------------------------------------------------- transactions
+
+    Public Sub Begin_Transaction(why As String)
+        If m_TranDepth = 0 Then
+            Raw(Conn(), "BEGIN")
+            m_TranConn = Conn()
+            TransactionNumber += 1
+        End If
+        m_TranDepth += 1
+        Program.Log(m_Spid, "transaction", why & " (depth " & m_TranDepth & ")")
+    End Sub
+
+    Public Sub Commit_Transaction(why As String)
+        If m_TranDepth = 0 Then Throw New SqlFailure("The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3902)
+        m_TranDepth -= 1
+        If m_TranDepth = 0 Then Raw(m_TranConn, "COMMIT")
+        Program.Log(m_Spid, "transaction", why & " (depth " & m_TranDepth & ")")
+    End Sub
+
+    Public Sub Rollback_Transaction(why As String)
+        If m_TranDepth = 0 Then Throw New SqlFailure("The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.", 3903)
+        m_TranDepth = 0
+        Raw(m_TranConn, "ROLLBACK")
+        m_CatalogCache.Clear()
+        Program.Log(m_Spid, "transaction", why)
+    End Sub
+
+    ' ---------------------------------------------------------------- entry points
+
+    ''' <summary>Runs a batch. pParams are the sp_executesql parameters (name with @), or Nothing.</summary>
+    Public Sub Execute_Batch(text As String, pParams As Dictionary(Of String, Object), outs As List(Of Outcome), kind As String)
+        m_Vars = If(pParams, New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase))
+        Dim logText As String = kind & ": " & text.Trim()
+        If pParams IsNot Nothing AndAlso pParams.Count > 0 Then
+            logText &= vbLf & "    params: " & String.Join(", ", pParams.Select(Function(kv) kv.Key & "=" & Values.To_Log(kv.Value)))
+        End If
+        Program.Log(m_Spid, "[" & Database & "] received", logText)
+        Dim toks As List(Of Tok) = Lexer.Tokenize(text)
+        Dim i As Integer = 0
+        Try
+            Exec_Range(toks, i, toks.Count, outs)
+        Catch ex As ReturnSignal
+        End Try
+    End Sub
+
+    Public Function Execute_Rpc(procName As String, pars As List(Of RpcParam), outs As List(Of Outcome)) As Integer
+        Dim name As String = Plain_Name(procName)
+        Select Case name.ToLowerInvariant()
+            Case "sp_executesql"
+                Dim stmt As String = If(pars.Count > 0, Values.To_Text(pars(0).Value), "")
+                Dim d As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+                For k As Integer = 2 To pars.Count - 1
+                    d(pars(k).Name) = pars(k).Value
+                Next
+                Execute_Batch(stmt, d, outs, "sp_executesql")
+                For k As Integer = 2 To pars.Count - 1
+                    If pars(k).IsOutput AndAlso m_Vars.ContainsKey(pars(k).Name) Then pars(k).Value = m_Vars(pars(k).Name)
+                Next
+                Return 0
+        End Select
+        Dim text As String = "rpc " & procName & " " & String.Join(", ", pars.Select(Function(p) p.Name & "=" & Values.To_Log(p.Value) & If(p.IsOutput, " OUTPUT", "")))
+        Program.Log(m_Spid, "[" & Database & "] received", text)
+        Call_Procedure(name, pars.Select(Function(p) p.Value).ToList(), outs)
+        Return 0
+    End Function
+
+    ''' <summary>A stored procedure call: system procedures the code uses run; others are kept, not run.</summary>
+    Private Sub Call_Procedure(name As String, args As List(Of Object), outs As List(Of Outcome))
+        Select Case name.ToLowerInvariant()
+            Case "sp_tablecollations_100", "sp_tablecollations_90", "sp_tablecollations"
+                Dim tbl As String = Last_Part(Values.To_Text(args(0)))
+                Program.Log(m_Spid, "  ran", name & " for " & tbl)
+                outs.Add(Table_Collations(tbl))
+            Case "sp_rename"
+                Dim oldName As String = Values.To_Text(args(0)).Replace("[", "").Replace("]", "")
+                Dim newName As String = Values.To_Text(args(1)).Replace("[", "").Replace("]", "")
+                Dim kind As String = If(args.Count > 2 AndAlso Not SqlFunctions.IsNull(args(2)), Values.To_Text(args(2)).ToUpperInvariant(), "")
+                Dim parts As String() = oldName.Split("."c)
+                If kind = "COLUMN" Then
+                    Dim tbl As String = parts(parts.Length - 2), col As String = parts(parts.Length - 1)
+                    Run_Logged("ALTER TABLE " & Q(tbl) & " RENAME COLUMN " & Q(col) & " TO " & Q(newName))
+                ElseIf kind = "INDEX" OrElse kind = "OBJECT" AndAlso Object_Type(parts(parts.Length - 1)) <> "" Then
+                    Raw(Conn(), "UPDATE __objects SET name = @p0 WHERE name = @p1", newName, parts(parts.Length - 1))
+                    Bump_Objects()
+                    Program.Log(m_Spid, "  kept", "sp_rename of object " & oldName & " to " & newName)
+                Else
+                    Run_Logged("ALTER TABLE " & Q(parts(parts.Length - 1)) & " RENAME TO " & Q(newName))
+                End If
+            Case Else
+                Dim t As String = Object_Type(name)
+                Program.Log(m_Spid, "  not run", "procedure " & name & If(t = "", " (no such procedure here)", " (kept by name, not run)") & "; answered as done")
+        End Select
+    End Sub
+
+    Private Function Table_Collations(tbl As String) As Outcome
+        Dim rs As New ResultSet
+        rs.Columns.Add(New ColumnInfo("colid", "int"))
+        rs.Columns.Add(New ColumnInfo("name", "nvarchar"))
+        rs.Columns.Add(New ColumnInfo("tds_collation", "varbinary"))
+        rs.Columns.Add(New ColumnInfo("collation", "nvarchar"))
+        Dim k As Integer = 1
+        For Each r In Query(Conn(), "SELECT name FROM pragma_table_info(@p0)", tbl)
+            rs.Rows.Add(New Object() {k, r(0), DBNull.Value, DBNull.Value})
+            k += 1
+        Next
+        Return New Outcome With {.Result = rs, .RowCount = rs.Rows.Count}
+    End Function
+
+    Public Function Bulk_Insert(cols As List(Of ColumnInfo), rows As List(Of Object())) As Integer
+        If m_BulkTable Is Nothing Then Throw New SqlFailure("Bulk load data came without an INSERT BULK statement.")
+        Dim sql As String = "INSERT INTO " & Q(m_BulkTable) & " (" & String.Join(", ", cols.Select(Function(c) Q(c.Name))) & ") VALUES (" &
+            String.Join(", ", Enumerable.Range(0, cols.Count).Select(Function(k) "@p" & k)) & ")"
+        Dim own As Boolean = m_TranDepth = 0
+        If own Then Raw(Conn(), "BEGIN")
+        Try
+            For Each r As Object() In rows
+                Raw(Conn(), sql, r)
+            Next
+            If own Then Raw(Conn(), "COMMIT")
+        Catch
+            If own Then Raw(Conn(), "ROLLBACK")
+            Throw
+        End Try
+        Program.Log(m_Spid, "  ran", "bulk load of " & rows.Count & " rows into " & m_BulkTable & " (" & String.Join(", ", cols.Select(Function(c) c.Name)) & ")")
+        m_BulkTable = Nothing
+        Return rows.Count
+    End Function
+
+    ' ---------------------------------------------------------------- control flow
+
+    Private Shared ReadOnly StartWords As New HashSet(Of String)(New String() {"SELECT", "INSERT", "UPDATE", "DELETE", "SET", "CREATE", "DROP", "ALTER",
+        "DECLARE", "IF", "WHILE", "EXEC", "EXECUTE", "PRINT", "BEGIN", "COMMIT", "ROLLBACK", "USE", "TRUNCATE", "RETURN", "RAISERROR", "GRANT",
+        "WITH", "MERGE", "GO", "DBCC", "CHECKPOINT", "DENY", "REVOKE", "SAVE", "THROW", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "BREAK", "CONTINUE"})
+
+    Private Sub Exec_Range(toks As List(Of Tok), ByRef i As Integer, endIdx As Integer, outs As List(Of Outcome))
+        While i < endIdx
+            Dim t As Tok = toks(i)
+            If t.IsOp(";") OrElse t.Kw("GO") Then
+                i += 1
+                Continue While
+            End If
+            If t.Kw("IF") Then
+                i += 1
+                Dim condEnd As Integer = Condition_End(toks, i, endIdx)
+                Dim cond As Boolean = Eval_Condition(toks.GetRange(i, condEnd - i))
+                i = condEnd
+                Dim thenStart As Integer = i
+                Dim thenEnd As Integer = Statement_Extent(toks, i, endIdx)
+                Dim j As Integer = thenEnd
+                While j < endIdx AndAlso toks(j).IsOp(";")
+                    j += 1
+                End While
+                Dim elseStart As Integer = -1, elseEnd As Integer = -1
+                If j < endIdx AndAlso toks(j).Kw("ELSE") Then
+                    elseStart = j + 1
+                    elseEnd = Statement_Extent(toks, elseStart, endIdx)
+                    j = elseEnd
+                Else
+                    j = thenEnd
+                End If
+                If cond Then
+                    Dim k As Integer = thenStart
+                    Exec_Range(toks, k, thenEnd, outs)
+                ElseIf elseStart >= 0 Then
+                    Dim k As Integer = elseStart
+                    Exec_Range(toks, k, elseEnd, outs)
+                End If
+                i = j
+            ElseIf t.Kw("WHILE") Then
+                i += 1
+                Dim condEnd As Integer = Condition_End(toks, i, endIdx)
+                Dim condToks As List(Of Tok) = toks.GetRange(i, condEnd - i)
+                Dim bodyEnd As Integer = Statement_Extent(toks, condEnd, endIdx)
+                Dim guard As Integer = 0
+                While Eval_Condition(condToks) AndAlso guard < 100000
+                    Dim k As Integer = condEnd
+                    Exec_Range(toks, k, bodyEnd, outs)
+                    guard += 1
+                End While
+                i = bodyEnd
+            ElseIf t.Kw("BEGIN") AndAlso i + 1 < endIdx AndAlso toks(i + 1).Kw("TRY") Then
+                Dim tryEnd As Integer = Matching_End(toks, i)
+                Dim catchStart As Integer = tryEnd + 2
+                Dim catchEnd As Integer = catchStart
+                If catchStart + 1 < endIdx AndAlso toks(catchStart).Kw("BEGIN") AndAlso toks(catchStart + 1).Kw("CATCH") Then
+                    catchEnd = Matching_End(toks, catchStart)
+                End If
+                Try
+                    Dim k As Integer = i + 2
+                    Exec_Range(toks, k, tryEnd, outs)
+                Catch ex As SqlFailure
+                    Program.Log(m_Spid, "  caught", ex.Message)
+                    Dim k As Integer = catchStart + 2
+                    Exec_Range(toks, k, catchEnd, outs)
+                End Try
+                i = If(catchEnd > catchStart, catchEnd + 2, tryEnd + 2)
+            ElseIf t.Kw("BEGIN") AndAlso Not (i + 1 < endIdx AndAlso toks(i + 1).Kw("TRAN", "TRANSACTION", "DISTRIBUTED")) Then
+                Dim e As Integer = Matching_End(toks, i)
+                Dim k As Integer = i + 1
+                Exec_Range(toks, k, e, outs)
+                i = e + 1
+            ElseIf t.Kw("RETURN") Then
+                Throw New ReturnSignal()
+            ElseIf t.Kw("BREAK", "CONTINUE") Then
+                i += 1
+            Else
+                Dim e As Integer = Statement_End(toks, i, endIdx)
+                Exec_Statement(toks.GetRange(i, e - i), outs)
+                i = e
+            End If
+        End While
+    End Sub
+
+    ''' <summary>Index of the END that closes the BEGIN (or CASE) at i.</summary>
+    Private Shared Function Matching_End(toks As List(Of Tok), i As Integer) As Integer
+        Dim depth As Integer = 0
+        For j As Integer = i To toks.Count - 1
+            Dim t As Tok = toks(j)
+            If t.Kw("BEGIN") AndAlso Not (j + 1 < toks.Count AndAlso toks(j + 1).Kw("TRAN", "TRANSACTION", "DISTRIBUTED")) Then
+                depth += 1
+            ElseIf t.Kw("CASE") Then
+                depth += 1
+            ElseIf t.Kw("END") Then
+                depth -= 1
+                If depth = 0 Then Return j
+            End If
+        Next
+        Throw New SqlFailure("Incorrect syntax: BEGIN without END.", 102)
+    End Function
+
+    Private Function Condition_End(toks As List(Of Tok), i As Integer, endIdx As Integer) As Integer
+        Dim depth As Integer = 0
+        For j As Integer = i To endIdx - 1
+            Dim t As Tok = toks(j)
+            If t.IsOp("(") Then
+                depth += 1
+            ElseIf t.IsOp(")") Then
+                depth -= 1
+            ElseIf depth = 0 AndAlso j > i AndAlso t.Kind = TK.Word AndAlso StartWords.Contains(t.Up) Then
+                Return j
+            End If
+        Next
+        Return endIdx
+    End Function
+
+    ''' <summary>End (exclusive) of the statement or block starting at i, an IF with its ELSE included.</summary>
+    Private Function Statement_Extent(toks As List(Of Tok), i As Integer, endIdx As Integer) As Integer
+        While i < endIdx AndAlso toks(i).IsOp(";")
+            i += 1
+        End While
+        If i >= endIdx Then Return endIdx
+        Dim t As Tok = toks(i)
+        If t.Kw("BEGIN") AndAlso Not (i + 1 < endIdx AndAlso toks(i + 1).Kw("TRAN", "TRANSACTION", "DISTRIBUTED")) Then
+            Dim e As Integer = Matching_End(toks, i) + 1
+            If t.Kw("BEGIN") AndAlso i + 1 < endIdx AndAlso toks(i + 1).Kw("TRY") Then
+                e += 1
+                If e + 1 < endIdx AndAlso toks(e).Kw("BEGIN") AndAlso toks(e + 1).Kw("CATCH") Then e = Matching_End(toks, e) + 2
+            End If
+            Return e
+        End If
+        If t.Kw("IF") OrElse t.Kw("WHILE") Then
+            Dim c As Integer = Condition_End(toks, i + 1, endIdx)
+            Dim e As Integer = Statement_Extent(toks, c, endIdx)
+            If t.Kw("IF") Then
+                Dim j As Integer = e
+                While j < endIdx AndAlso toks(j).IsOp(";")
+                    j += 1
+                End While
+                If j < endIdx AndAlso toks(j).Kw("ELSE") Then e = Statement_Extent(toks, j + 1, endIdx)
+            End If
+            Return e
+        End If
+        Return Statement_End(toks, i, endIdx)
+    End Function
+
+    ''' <summary>End (exclusive) of the single statement starting at i.</summary>
+    Private Function Statement_End(toks As List(Of Tok), i As Integer, endIdx As Integer) As Integer
+        Dim first As String = toks(i).Up
+        If first = "CREATE" OrElse first = "ALTER" Then
+            Dim k As Integer = i + 1
+            If k + 1 < endIdx AndAlso toks(k).Kw("OR") Then k += 2
+            If k < endIdx AndAlso toks(k).Kw("PROC", "PROCEDURE", "FUNCTION", "TRIGGER", "VIEW") Then Return endIdx
+        End If
+        Dim depth As Integer = 0, caseDepth As Integer = 0
+        Dim seenValues As Boolean = False, seenSet As Boolean = False, seenMain As Boolean = False
+        For j As Integer = i + 1 To endIdx - 1
+            Dim t As Tok = toks(j)
+            If t.IsOp("(") Then depth += 1 : Continue For
+            If t.IsOp(")") Then depth -= 1 : Continue For
+            If depth > 0 Then Continue For
+            If t.IsOp(";") Then Return j
+            If t.Kind <> TK.Word Then Continue For
+            Dim prev As String = If(toks(j - 1).Kind = TK.Word, toks(j - 1).Up, toks(j - 1).Text)
+            Select Case t.Up
+                Case "CASE" : caseDepth += 1 : Continue For
+                Case "END"
+                    If caseDepth > 0 Then caseDepth -= 1 : Continue For
+                    Return j
+                Case "ELSE"
+                    If caseDepth > 0 Then Continue For
+                    Return j
+                Case "VALUES" : seenValues = True : Continue For
+            End Select
+            If Not StartWords.Contains(t.Up) Then Continue For
+            Dim cont As Boolean = False
+            Select Case t.Up
+                Case "SELECT"
+                    cont = prev = "UNION" OrElse prev = "ALL" OrElse prev = "EXCEPT" OrElse prev = "INTERSECT" OrElse
+                        (first = "INSERT" AndAlso Not seenValues) OrElse (first = "WITH" AndAlso Not seenMain) OrElse
+                        (first = "DECLARE" AndAlso prev = "FOR")
+                    If first = "WITH" Then seenMain = True
+                Case "INSERT", "UPDATE", "DELETE"
+                    cont = prev = "ON" OrElse prev = "FOR" OrElse prev = "AFTER" OrElse prev = "," OrElse prev = "THEN" OrElse prev = "OF" OrElse
+                        (first = "WITH" AndAlso Not seenMain) OrElse prev = "GRANT"
+                    If first = "WITH" Then seenMain = True
+                Case "SET"
+                    cont = (first = "UPDATE" AndAlso Not seenSet) OrElse prev = "DELETE" OrElse prev = "UPDATE" OrElse first = "MERGE" OrElse first = "ALTER" OrElse
+                        (first = "WITH" AndAlso seenMain AndAlso Not seenSet)
+                    seenSet = True
+                Case "DROP", "ALTER"
+                    cont = first = "ALTER"
+                Case "EXEC", "EXECUTE"
+                    cont = first = "INSERT" OrElse prev = "GRANT" OrElse prev = "DENY" OrElse prev = "REVOKE" OrElse prev = ","
+                Case "WITH"
+                    cont = Not (j + 2 < endIdx AndAlso toks(j + 1).IsName AndAlso (toks(j + 2).Kw("AS") OrElse toks(j + 2).IsOp("(")) AndAlso Not toks(j + 1).Kw("CHECK", "NOCHECK"))
+                Case "IF"
+                    cont = prev = "TABLE" OrElse prev = "VIEW" OrElse prev = "PROCEDURE" OrElse prev = "PROC" OrElse prev = "FUNCTION" OrElse prev = "INDEX" OrElse prev = "TRIGGER" OrElse prev = "DATABASE"
+                Case "CLOSE", "OPEN"
+                    cont = first = "ALTER" OrElse prev = "SET"
+                Case "BEGIN", "COMMIT", "ROLLBACK", "SAVE"
+                    cont = False
+            End Select
+            If Not cont Then Return j
+        Next
+        Return endIdx
+    End Function
+
+    Private Function Eval_Condition(cond As List(Of Tok)) As Boolean
+        Dim rw As New Rewriter(Me)
+        Dim sql As String = "SELECT CASE WHEN (" & rw.Rewrite(cond) & ") THEN 1 ELSE 0 END"
+        Dim o As Outcome = Run_Sqlite(sql, rw, True)
+        Dim v As Object = o.Result.Rows(0)(0)
+        Dim result As Boolean = Not SqlFunctions.IsNull(v) AndAlso Values.To_Long(v) = 1
+        Program.Log(m_Spid, "  condition", Lexer.Emit(cond) & " -> " & result)
+        Return result
+    End Function
+
+    ' ---------------------------------------------------------------- variables
+
+    Public Function Has_Var(name As String) As Boolean
+        Return m_Vars.ContainsKey(name)
+    End Function
+
+    Public Function Get_Var(name As String) As Object
+        Dim v As Object = Nothing
+        If Not m_Vars.TryGetValue(name, v) Then Throw New SqlFailure("Must declare the scalar variable """ & name & """.", 137)
+        Return v
+    End Function
+
+    Public ReadOnly Property LastRowCount As Long
+        Get
+            Return m_LastRowCount
+        End Get
+    End Property
+
+    Public ReadOnly Property TranCount As Integer
+        Get
+            Return m_TranDepth
+        End Get
+    End Property
+
+    ''' <summary>Value of an expression, evaluated by SQLite.</summary>
+    Private Function Eval(expr As List(Of Tok)) As Object
+        If expr.Count = 0 Then Return DBNull.Value
+        If expr.Count = 1 AndAlso expr(0).Kind = TK.Str Then Return expr(0).Text
+        If expr.Count = 1 AndAlso expr(0).Kind = TK.Var AndAlso Not expr(0).Text.StartsWith("@@") Then Return Get_Var(expr(0).Text)
+        Dim rw As New Rewriter(Me)
+        Dim o As Outcome = Run_Sqlite("SELECT " & rw.Rewrite(expr), rw, True)
+        If o.Result.Rows.Count = 0 Then Return DBNull.Value
+        Return o.Result.Rows(0)(0)
+    End Function
+
+    ' ---------------------------------------------------------------- statements
+
+    Private Sub Exec_Statement(st As List(Of Tok), outs As List(Of Outcome))
+        If st.Count = 0 Then Return
+        Dim text As String = Lexer.Emit(st)
+        Try
+            Dispatch(st, outs)
+        Catch ex As SqlFailure
+            Program.Log(m_Spid, "  error", ex.Message & " <- " & text)
+            Throw
+        Catch ex As SqliteException
+            Program.Log(m_Spid, "  error", ex.Message & " <- " & text)
+            Throw New SqlFailure(Sqlite_Message(ex), 50000)
+        Catch ex As ReturnSignal
+            Throw
+        Catch ex As Exception
+            Program.Log(m_Spid, "  error", ex.ToString() & " <- " & text)
+            Throw New SqlFailure(ex.Message, 50000)
+        End Try
+    End Sub
+
+    Private Shared Function Sqlite_Message(ex As SqliteException) As String
+        Dim m As String = ex.Message.Replace(vbCr, " ").Replace(vbLf, " ")
+        If m.Contains("UNIQUE constraint failed") Then Return "Violation of PRIMARY KEY or UNIQUE constraint. Cannot insert duplicate key. (" & m & ")"
+        If m.Contains("NOT NULL constraint failed") Then Return "Cannot insert the value NULL into column; column does not allow nulls. (" & m & ")"
+        If m.Contains("no such table") Then Return "Invalid object name. (" & m & ")"
+        If m.Contains("no such column") Then Return "Invalid column name. (" & m & ")"
+        If m.Contains("already exists") Then Return "There is already an object with that name in the database. (" & m & ")"
+        Return m
+    End Function
+
+    Private Sub Dispatch(st As List(Of Tok), outs As List(Of Outcome))
+        Dim first As String = st(0).Up
+        Dim second As String = If(st.Count > 1, st(1).Up, "")
+        Select Case first
+            Case "USE"
+                Dim k As Integer = 1
+                Dim db As String = Lexer.Object_Name(st, k)
+                Use_Database(db)
+                Program.Log(m_Spid, "  ran", "USE " & db)
+            Case "SET"
+                Exec_Set(st, outs)
+            Case "DECLARE"
+                Exec_Declare(st)
+            Case "PRINT"
+                Program.Log(m_Spid, "  ran", "PRINT " & Values.To_Text(Eval(st.GetRange(1, st.Count - 1))))
+            Case "BEGIN"
+                Begin_Transaction("BEGIN TRANSACTION")
+            Case "COMMIT"
+                Commit_Transaction("COMMIT")
+            Case "ROLLBACK"
+                Rollback_Transaction("ROLLBACK")
+            Case "SAVE"
+                Program.Log(m_Spid, "  ran", "SAVE TRANSACTION (no effect)")
+            Case "RAISERROR", "THROW"
+                Dim msg As String = "Error raised by the batch."
+                Dim k As Integer = If(st.Count > 1 AndAlso st(1).IsOp("("), 2, 1)
+                If first = "THROW" Then k = 5
+                If k < st.Count AndAlso st(k).Kind = TK.Str Then msg = st(k).Text
+                If k < st.Count AndAlso st(k).Kind = TK.Var AndAlso Has_Var(st(k).Text) Then msg = Values.To_Text(Get_Var(st(k).Text))
+                Throw New SqlFailure(msg, 50000)
+            Case "EXEC", "EXECUTE"
+                Exec_Exec(st, outs)
+            Case "CREATE", "ALTER", "DROP", "TRUNCATE"
+                Ddl.Execute(Me, st, outs)
+            Case "GRANT", "DENY", "REVOKE", "DBCC", "CHECKPOINT", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "MERGE"
+                Program.Log(m_Spid, "  not run", Lexer.Emit(st) & " (answered as done)")
+                outs.Add(New Outcome)
+            Case "INSERT"
+                If second = "BULK" Then
+                    Dim k As Integer = 2
+                    m_BulkTable = Lexer.Object_Name(st, k)
+                    Program.Log(m_Spid, "  ran", "INSERT BULK into " & m_BulkTable & " (rows follow)")
+                    outs.Add(New Outcome)
+                Else
+                    Exec_Dml(st, outs)
+                End If
+            Case "SELECT", "WITH", "UPDATE", "DELETE"
+                Exec_Dml(st, outs)
+            Case Else
+                If st(0).IsName AndAlso st(0).Text.StartsWith("sp_", StringComparison.OrdinalIgnoreCase) Then
+                    Dim ex As New List(Of Tok) From {New Tok(TK.Word, "EXEC")}
+                    ex.AddRange(st)
+                    Exec_Exec(ex, outs)
+                Else
+                    Throw New SqlFailure("Incorrect syntax near '" & st(0).Text & "'.", 102)
+                End If
+        End Select
+    End Sub
+
+    Private Sub Exec_Set(st As List(Of Tok), outs As List(Of Outcome))
+        If st.Count >= 3 AndAlso st(1).Kind = TK.Var Then
+            ' SET @v = expr, or SET @v += expr
+            Dim name As String = st(1).Text
+            Get_Var(name)
+            Dim expr As List(Of Tok) = st.GetRange(3, st.Count - 3)
+            If st(2).Kind = TK.Op AndAlso st(2).Text.Length = 2 AndAlso st(2).Text.EndsWith("=") Then
+                Dim e As New List(Of Tok) From {st(1), New Tok(TK.Op, st(2).Text.Substring(0, 1)), New Tok(TK.Op, "(")}
+                e.AddRange(expr)
+                e.Add(New Tok(TK.Op, ")"))
+                expr = e
+            End If
+            m_Vars(name) = Eval(expr)
+            Program.Log(m_Spid, "  ran", "SET " & name & " = " & Values.To_Log(m_Vars(name)))
+            Return
+        End If
+        Dim opt As String = If(st.Count > 1, st(1).Up, "")
+        Dim onOff As Boolean = st.Count > 0 AndAlso st(st.Count - 1).Kw("ON")
+        Select Case opt
+            Case "NOCOUNT" : m_NoCount = onOff
+            Case "FMTONLY" : m_FmtOnly = onOff
+        End Select
+        Program.Log(m_Spid, "  ran", Lexer.Emit(st) & If(opt = "NOCOUNT" OrElse opt = "FMTONLY", "", " (no effect here)"))
+    End Sub
+
+    Private Sub Exec_Declare(st As List(Of Tok))
+        ' DECLARE @a type [= expr], @b type ...
+        Dim i As Integer = 1
+        While i < st.Count
+            If st(i).Kind <> TK.Var Then
+                i += 1
+                Continue While
+            End If
+            Dim name As String = st(i).Text
+            m_Vars(name) = DBNull.Value
+            Dim j As Integer = i + 1
+            Dim depth As Integer = 0
+            Dim eq As Integer = -1
+            While j < st.Count
+                If st(j).IsOp("(") Then depth += 1
+                If st(j).IsOp(")") Then depth -= 1
+                If depth = 0 AndAlso st(j).IsOp("=") AndAlso eq < 0 Then eq = j
+                If depth = 0 AndAlso st(j).IsOp(",") Then Exit While
+                j += 1
+            End While
+            If st(i + 1).Kw("CURSOR") Then Throw New SqlFailure("Cursors are not supported by the stand-in.")
+            If eq > 0 Then m_Vars(name) = Eval(st.GetRange(eq + 1, j - eq - 1))
+            Program.Log(m_Spid, "  ran", "DECLARE " & name & " = " & Values.To_Log(m_Vars(name)))
+            i = j + 1
+        End While
+    End Sub
+
+    Private Sub Exec_Exec(st As List(Of Tok), outs As List(Of Outcome))
+        Dim k As Integer = 1
+        ' EXEC @rc = proc ...
+        Dim rcVar As String = Nothing
+        If k + 1 < st.Count AndAlso st(k).Kind = TK.Var AndAlso st(k + 1).IsOp("=") Then
+            rcVar = st(k).Text
+            k += 2
+        End If
+        If k < st.Count AndAlso st(k).IsOp("(") Then
+            ' EXEC ('dynamic sql') / EXEC (@sql)
+            Dim inner As List(Of Tok) = st.GetRange(k + 1, st.Count - k - 2)
+            Dim sql As String = Values.To_Text(Eval(inner))
+            Dim saved = m_Vars
+            Execute_Batch(sql, Nothing, outs, "dynamic sql")
+            m_Vars = saved
+            Return
+        End If
+        Dim name As String = Lexer.Object_Name(st, k)
+        ' arguments: [@name =] value [OUTPUT], ...
+        Dim args As New List(Of Object)
+        Dim names As New List(Of String)
+        While k < st.Count
+            Dim e As Integer = k
+            Dim depth As Integer = 0
+            While e < st.Count AndAlso Not (depth = 0 AndAlso st(e).IsOp(","))
+                If st(e).IsOp("(") Then depth += 1
+                If st(e).IsOp(")") Then depth -= 1
+                e += 1
+            End While
+            Dim a As List(Of Tok) = st.GetRange(k, e - k)
+            If a.Count > 0 AndAlso a(a.Count - 1).Kw("OUTPUT", "OUT") Then a.RemoveAt(a.Count - 1)
+            Dim pname As String = Nothing
+            If a.Count >= 2 AndAlso a(0).Kind = TK.Var AndAlso a(1).IsOp("=") Then
+                pname = a(0).Text
+                a = a.GetRange(2, a.Count - 2)
+            End If
+            names.Add(pname)
+            If a.Count = 1 AndAlso a(0).Kind = TK.Word AndAlso Not a(0).Kw("NULL", "DEFAULT") Then
+                args.Add(a(0).Text)
+            Else
+                args.Add(If(a.Count = 0, DBNull.Value, Eval(a)))
+            End If
+            k = e + 1
+        End While
+        If name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+            Dim d As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+            For p As Integer = 2 To args.Count - 1
+                If names(p) IsNot Nothing Then d(names(p)) = args(p)
+            Next
+            Dim saved = m_Vars
+            Execute_Batch(Values.To_Text(args(0)), d, outs, "sp_executesql")
+            m_Vars = saved
+            Return
+        End If
+        Program.Log(m_Spid, "  exec", name & " " & String.Join(", ", args.Select(Function(a) Values.To_Log(a))))
+        Call_Procedure(name, args, outs)
+        If rcVar IsNot Nothing Then m_Vars(rcVar) = 0L
+        outs.Add(New Outcome)
+    End Sub
+
+    ''' <summary>SELECT, INSERT, UPDATE, DELETE (and WITH): rewritten and run by SQLite.</summary>
+    Private Sub Exec_Dml(st As List(Of Tok), outs As List(Of Outcome))
+        Dim first As String = st(0).Up
+        ' SELECT @a = expr, @b = expr FROM ...: variable assignment
+        If first = "SELECT" AndAlso st.Count > 2 AndAlso st(1).Kind = TK.Var AndAlso st(2).IsOp("=") Then
+            Exec_Select_Assign(st)
+            Return
+        End If
+        If m_FmtOnly AndAlso first <> "SELECT" Then
+            Program.Log(m_Spid, "  not run", Lexer.Emit(st) & " (FMTONLY)")
+            Return
+        End If
+        ' SELECT ... INTO newtable FROM ...
+        If first = "SELECT" Then
+            Dim into As Integer = Top_Level_Index(st, "INTO")
+            If into > 0 Then
+                Dim k As Integer = into + 1
+                Dim target As String = Lexer.Object_Name(st, k)
+                Dim sel As New List(Of Tok)(st.GetRange(0, into))
+                sel.AddRange(st.GetRange(k, st.Count - k))
+                Dim rw0 As New Rewriter(Me)
+                Dim sql0 As String = "CREATE " & If(target.StartsWith("#"), "TEMP ", "") & "TABLE " & Q(target) & " AS " & rw0.Rewrite(sel)
+                Dim o0 As Outcome = Run_Sqlite(sql0, rw0, False)
+                o0.RowCount = Convert.ToInt64(Query(Conn(), "SELECT count(*) FROM " & Q(target))(0)(0))
+                Add_Outcome(outs, o0)
+                Return
+            End If
+        End If
+        Dim rw As New Rewriter(Me)
+        Dim sql As String = rw.Rewrite_Dml(st)
+        Dim o As Outcome = Run_Sqlite(sql, rw, first = "SELECT" OrElse first = "WITH")
+        If m_FmtOnly AndAlso o.Result IsNot Nothing Then o.Result.Rows.Clear()
+        Add_Outcome(outs, o)
+    End Sub
+
+    Private Sub Add_Outcome(outs As List(Of Outcome), o As Outcome)
+        m_LastRowCount = Math.Max(0, o.RowCount)
+        If m_NoCount Then o.RowCount = -1
+        outs.Add(o)
+    End Sub
+
+    Private Sub Exec_Select_Assign(st As List(Of Tok))
+        ' turn "@a = expr" items into "expr AS x" and assign from the last row
+        Dim items As New List(Of Tok)
+        Dim targets As New List(Of String)
+        Dim i As Integer = 1
+        Dim depth As Integer = 0
+        Dim fromIdx As Integer = st.Count
+        Dim cur As New List(Of Tok)
+        Dim Flush = Sub()
+                        If cur.Count >= 2 AndAlso cur(0).Kind = TK.Var AndAlso cur(1).IsOp("=") Then
+                            targets.Add(cur(0).Text)
+                            If items.Count > 0 Then items.Add(New Tok(TK.Op, ","))
+                            items.AddRange(cur.GetRange(2, cur.Count - 2))
+                        End If
+                        cur = New List(Of Tok)
+                    End Sub
+        While i < st.Count
+            Dim t As Tok = st(i)
+            If t.IsOp("(") Then depth += 1
+            If t.IsOp(")") Then depth -= 1
+            If depth = 0 AndAlso t.Kw("FROM", "WHERE", "ORDER", "GROUP", "UNION") Then
+                fromIdx = i
+                Exit While
+            End If
+            If depth = 0 AndAlso t.IsOp(",") Then
+                Flush()
+            Else
+                cur.Add(t)
+            End If
+            i += 1
+        End While
+        Flush()
+        Dim sel As New List(Of Tok) From {New Tok(TK.Word, "SELECT")}
+        sel.AddRange(items)
+        sel.AddRange(st.GetRange(fromIdx, st.Count - fromIdx))
+        Dim rw As New Rewriter(Me)
+        Dim o As Outcome = Run_Sqlite(rw.Rewrite_Dml(sel), rw, True)
+        If o.Result.Rows.Count > 0 Then
+            Dim last As Object() = o.Result.Rows(o.Result.Rows.Count - 1)
+            For k As Integer = 0 To targets.Count - 1
+                m_Vars(targets(k)) = last(k)
+            Next
+        End If
+        m_LastRowCount = o.Result.Rows.Count
+        Program.Log(m_Spid, "  ran", "assigned " & String.Join(", ", targets.Select(Function(t) t & "=" & If(m_Vars.ContainsKey(t), Values.To_Log(m_Vars(t)), "?"))))
+    End Sub
+
+    Public Shared Function Top_Level_Index(st As List(Of Tok), word As String, Optional start As Integer = 0) As Integer
+        Dim depth As Integer = 0
+        For j As Integer = start To st.Count - 1
+            If st(j).IsOp("(") Then depth += 1
+            If st(j).IsOp(")") Then depth -= 1
+            If depth = 0 AndAlso st(j).Kw(word) Then Return j
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>Runs one SQLite statement with the batch variables it names bound as parameters.</summary>
+    Public Function Run_Sqlite(sql As String, rw As Rewriter, isQuery As Boolean) As Outcome
+        If rw IsNot Nothing AndAlso rw.Catalog.Count > 0 Then Catalog.Refresh(Me, Conn(), rw.Catalog, m_CatalogCache)
+        Dim o As New Outcome
+        Using cmd As New SqliteCommand(sql, Conn())
+            If rw IsNot Nothing Then
+                For Each v As String In rw.VarNames
+                    cmd.Parameters.Add(New SqliteParameter(v, Values.To_Storage(Get_Var(v))))
+                Next
+            End If
+            Using rd As SqliteDataReader = cmd.ExecuteReader()
+                If rd.FieldCount > 0 Then
+                    Dim rs As New ResultSet
+                    Dim decls As New List(Of String)
+                    For i As Integer = 0 To rd.FieldCount - 1
+                        Dim decl As String = ""
+                        Try
+                            decl = rd.GetDataTypeName(i)
+                        Catch
+                        End Try
+                        decls.Add(decl)
+                    Next
+                    While rd.Read()
+                        Dim r(rd.FieldCount - 1) As Object
+                        For i As Integer = 0 To rd.FieldCount - 1
+                            r(i) = Safe_Value(rd, i)
+                        Next
+                        rs.Rows.Add(r)
+                    End While
+                    For i As Integer = 0 To rd.FieldCount - 1
+                        Dim c As ColumnInfo = Values.Column_From_Declared(rd.GetName(i), decls(i))
+                        c.IsIdentity = decls(i) = "Integer"
+                        Values.Fit_Column(c, rs.Rows, i)
+                        rs.Columns.Add(c)
+                    Next
+                    o.Result = rs
+                    o.RowCount = rs.Rows.Count
+                End If
+                rd.Close()
+                If o.Result Is Nothing Then o.RowCount = If(isQuery, -1, Math.Max(0, rd.RecordsAffected))
+            End Using
+        End Using
+        Program.Log(m_Spid, "  ran", sql & If(o.Result IsNot Nothing, " -> " & o.Result.Rows.Count & " rows", If(o.RowCount >= 0, " -> " & o.RowCount & " affected", "")))
+        Return o
+    End Function
+
+    ''' <summary>Runs SQLite text made here (DDL), logged.</summary>
+    Public Sub Run_Logged(sql As String)
+        Raw(Conn(), sql)
+        Program.Log(m_Spid, "  ran", sql)
+    End Sub
+
+    Public Sub Run_Raw(sql As String, ParamArray args As Object())
+        Raw(Conn(), sql, args)
+    End Sub
+
+    Public Function Query_Rows(sql As String, ParamArray args As Object()) As List(Of Object())
+        Return Query(Conn(), sql, args)
+    End Function
+
+    Public Function Object_Type(name As String) As String
+        Dim rows = Query(Conn(), "SELECT type FROM __objects WHERE name = @p0", name)
+        If rows.Count > 0 Then Return CStr(rows(0)(0))
+        rows = Query(Conn(), "SELECT type FROM sqlite_master WHERE name = @p0 COLLATE NOCASE AND type IN ('table','view')", name)
+        If rows.Count > 0 Then Return If(CStr(rows(0)(0)) = "table", "U", "V")
+        Return ""
+    End Function
+
+    Public Sub Create_Database(name As String)
+        If Database_Exists(name) Then Throw New SqlFailure("Database '" & name & "' already exists. Choose a different database name.", 1801)
+        Conn_For(name)
+        Program.Log(m_Spid, "  ran", "CREATE DATABASE " & name & " -> " & Database_File(name))
+    End Sub
+
+    Public Sub Drop_Database(name As String)
+        If Not Database_Exists(name) OrElse name.Equals("master", StringComparison.OrdinalIgnoreCase) Then Throw New SqlFailure("Cannot drop the database '" & name & "', because it does not exist or you do not have permission.", 3701)
+        If Database.Equals(name, StringComparison.OrdinalIgnoreCase) Then Throw New SqlFailure("Cannot drop database """ & name & """ because it is currently in use.", 3702)
+        Forget(name)
+        SqliteConnection.ClearAllPools()
+        For Each suffix In {"", "-wal", "-shm", "-journal"}
+            If File.Exists(Database_File(name) & suffix) Then File.Delete(Database_File(name) & suffix)
+        Next
+        Program.Log(m_Spid, "  ran", "DROP DATABASE " & name)
+    End Sub
+
+    Public Shared Function Q(name As String) As String
+        Return """" & name.Replace("""", """""") & """"
+    End Function
+
+    ''' <summary>The last part of a dotted name, without brackets or quotes.</summary>
+    Public Shared Function Last_Part(name As String) As String
+        Dim t As String = name.Replace("[", "").Replace("]", "").Replace("""", "")
+        Return t.Substring(t.LastIndexOf("."c) + 1).Trim()
+    End Function
+
+    Public Shared Function Plain_Name(name As String) As String
+        Dim toks = Lexer.Tokenize(name)
+        If toks.Count = 0 Then Return name
+        Dim k As Integer = 0
+        Return Lexer.Object_Name(toks, k)
+    End Function
+
+End Class
