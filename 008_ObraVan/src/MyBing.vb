@@ -113,7 +113,7 @@ Public Module MyBing
 
 
                 Dim l As New BingLocation(New BingCustomerAddress(custOut.ServiceAddress), byZipOnly)
-                gc = l.GeoCoordinates(sessionKey)
+                gc = l.Coordinates(sessionKey)
 
                 If (gc IsNot Nothing AndAlso Not byZipOnly) Then
                     custOut.GeoData.Longitude = gc.Longitude

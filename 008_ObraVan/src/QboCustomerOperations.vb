@@ -321,7 +321,7 @@ retry:
           ' The local term name is mapped to the service's term Id. When no local list entry
           ' matches, the Id is left as it was.
           If anyValueChanged AndAlso Not String.IsNullOrWhiteSpace(cust.SalesTermRef.name) Then
-            Dim qboListTypeAsString As String = CShort(QboListType.Term).ToString
+            Dim qboListTypeAsString As String = CShort(QB_LIST_TYPE.Terms_Ref).ToString
             Dim newTermId As String
             newTermId = db.Execute_Scalar_String_Fast(String.Format("select top 1 QBListID from dbo.tblQBLists where ListType = {0} and QBName = '{1}'", qboListTypeAsString, cust.SalesTermRef.name.Replace("'", "''")))
             If Not String.IsNullOrWhiteSpace(newTermId) Then

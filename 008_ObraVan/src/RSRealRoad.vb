@@ -77,31 +77,31 @@ Public Class RSRealRoad
 
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpOutputLegs()
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpOutputLocations()
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpRealInputLocations()
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpSetAsideInputLocations()
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpBacStops()
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpInputLocations()
     End Sub
 
-    <Diagnostics.Conditional("DEBUG")>
+    <System.Diagnostics.Conditional("DEBUG")>
     Private Sub DumpMembers()
     End Sub
 

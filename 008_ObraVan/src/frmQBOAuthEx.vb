@@ -108,7 +108,7 @@ Public Class frmQBOAuthEx
     Try
       Dim v = GetParam("realmId")
       If Not String.IsNullOrWhiteSpace(v) Then
-        Dim realmId As String = SSEncrypt.CryptographyHelper.DecryptData(v, "")
+        Dim realmId As String = SSEncrypt.CryptographyHelper.DecryptData(v, "ENCRYPTION_KEY_PLACEHOLDER")
         If Not String.IsNullOrWhiteSpace(realmId) Then
           CylerexQboWebCommunicationsEx.GetKeysFromServer(realmId)
           ' if we have a valid realmId, a refreshtoken, and an access token
@@ -127,7 +127,7 @@ Public Class frmQBOAuthEx
         Try
           v = GetParam("revokeId")
           If Not String.IsNullOrWhiteSpace(v) Then
-            Dim realmId As String = SSEncrypt.CryptographyHelper.DecryptData(v, "")
+            Dim realmId As String = SSEncrypt.CryptographyHelper.DecryptData(v, "ENCRYPTION_KEY_PLACEHOLDER")
             If Not String.IsNullOrWhiteSpace(realmId) Then
               Using db As MiroRia.Data.Database = Get_Database()
                 Using cmd As New SqlClient.SqlCommand

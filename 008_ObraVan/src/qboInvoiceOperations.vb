@@ -645,7 +645,7 @@ Public Class qboInvoiceOperations
 
         If Not iMod.TermsRef Is Nothing AndAlso iMod.TermsRef.FullName.IsSet AndAlso
                Not String.IsNullOrWhiteSpace(iMod.TermsRef.FullName.GetValue) Then
-            Dim pListType As String = CShort(ListIdType.Terms).ToString
+            Dim pListType As String = CShort(QB_LIST_TYPE.Terms_Ref).ToString
             Dim termsListId As String = db.Execute_Scalar_String_Fast("select top 1 QBListID from dbo.tblQBLists where ListType = " & pListType &
                                                                       " and QBName = '" & iMod.TermsRef.FullName.GetValue.Replace("'", "''") & "'")
             qboItem.SalesTermRef.ObjectOrNew.Value = termsListId
@@ -658,7 +658,7 @@ Public Class qboInvoiceOperations
 
         If ClassTrackingPerTxn AndAlso iMod.ClassRef IsNot Nothing AndAlso iMod.ClassRef.FullName.IsSet AndAlso
                 Not String.IsNullOrWhiteSpace(iMod.ClassRef.FullName.GetValue) Then
-            Dim pListType As String = CShort(ListIdType.ClassList).ToString
+            Dim pListType As String = CShort(QB_LIST_TYPE.Cust_Class).ToString
             Dim classListId As String = db.Execute_Scalar_String_Fast("select top 1 QBListID from dbo.tblQBLists where ListType = " & pListType &
                                                                       " and QBName = '" & iMod.ClassRef.FullName.GetValue.Replace("'", "''") & "'")
             If Not String.IsNullOrWhiteSpace(classListId) Then qboItem.ClassRef.ObjectOrNew.Value = classListId
@@ -1043,7 +1043,7 @@ Public Class qboInvoiceOperations
 
         If Not iAdd.TermsRef Is Nothing AndAlso iAdd.TermsRef.FullName.IsSet AndAlso
                Not String.IsNullOrWhiteSpace(iAdd.TermsRef.FullName.GetValue) Then
-            Dim pListType As String = CShort(ListIdType.Terms).ToString
+            Dim pListType As String = CShort(QB_LIST_TYPE.Terms_Ref).ToString
             Dim termsListId As String = db.Execute_Scalar_String_Fast("select top 1 QBListID from dbo.tblQBLists where ListType = " & pListType &
                                                                       " and QBName = '" & iAdd.TermsRef.FullName.GetValue.Replace("'", "''") & "'")
             qboItem.SalesTermRef.ObjectOrNew.Value = termsListId
@@ -1051,7 +1051,7 @@ Public Class qboInvoiceOperations
 
         If ClassTrackingPerTxn AndAlso iAdd.ClassRef IsNot Nothing AndAlso iAdd.ClassRef.FullName.IsSet AndAlso
                 Not String.IsNullOrWhiteSpace(iAdd.ClassRef.FullName.GetValue) Then
-            Dim pListType As String = CShort(ListIdType.ClassList).ToString
+            Dim pListType As String = CShort(QB_LIST_TYPE.Cust_Class).ToString
             Dim classListId As String = db.Execute_Scalar_String_Fast("select top 1 QBListID from dbo.tblQBLists where ListType = " & pListType &
                                                                       " and QBName = '" & iAdd.ClassRef.FullName.GetValue.Replace("'", "''") & "'")
             If Not String.IsNullOrWhiteSpace(classListId) Then qboItem.ClassRef.ObjectOrNew.Value = classListId
@@ -1088,7 +1088,7 @@ Public Class qboInvoiceOperations
 
     End Function
 
-    Private Function GetInvoiceItemsCmd(su As Setup) As SqlClient.SqlCommand
+    Friend Function GetInvoiceItemsCmd(su As Setup) As SqlClient.SqlCommand
 
         Dim cmd As SqlClient.SqlCommand
 
@@ -1164,7 +1164,7 @@ Public Class qboInvoiceOperations
     ''' <summary>
     ''' ModifyInvoice rejects any other table name before this runs.
     ''' </summary>
-    Private Function GetModifyInvoiceItemsCmd(su As Setup) As SqlClient.SqlCommand
+    Friend Function GetModifyInvoiceItemsCmd(su As Setup) As SqlClient.SqlCommand
 
         Dim cmd As SqlClient.SqlCommand
         Dim sql As String = String.Empty

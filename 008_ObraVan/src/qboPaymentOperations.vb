@@ -39,7 +39,7 @@ Public Class qboPaymentOperations
 
             ' A null payment id becomes an empty string. Single quotes are doubled to keep the
             ' literal intact.
-            sql1 = String.Format(sql1, If(paymentId, "").Replace("'", "''"), CType(ListType.PaymentMethod, Short).ToString)
+            sql1 = String.Format(sql1, If(paymentId, "").Replace("'", "''"), CType(QB_LIST_TYPE.Payment_Method, Short).ToString)
 
             Using cn As Database = Get_Database(),
                 r1 As IDataReader = cn.Execute_DataReader(sql1, CommandBehavior.Default)
@@ -188,7 +188,7 @@ Public Class qboPaymentOperations
             '  c. PaymentMethodRef lookup the QBO List ID based on the PaymentMEthod name saved in the local table.
             If iAdd.PaymentMethodRef IsNot Nothing AndAlso iAdd.PaymentMethodRef.FullName.IsSet AndAlso Not String.IsNullOrWhiteSpace(iAdd.PaymentMethodRef.FullName.GetValue) Then
                 Dim sql As String = "select top 1 QBListID from dbo.tblQBLists where ListType = {0} and QBName = '{1}'"
-                Dim QBType As String = CType(ListType.PaymentMethod, Short).ToString
+                Dim QBType As String = CType(QB_LIST_TYPE.Payment_Method, Short).ToString
                 Dim PymntMethod As String = cn.Execute_Scalar_String(String.Format(sql, QBType, iAdd.PaymentMethodRef.FullName.GetValue.Replace("'", "''")))
                 pRec.PaymentMethodRef.ObjectOrNew.Value = PymntMethod
             End If

@@ -7,7 +7,25 @@ Namespace MyQbo
 
     Public Module MyQboModule
 
-        Public IsQBOnline As Boolean = False
+        ''' <summary>
+        ''' USysInfo.qb_mode 1 is QuickBooks Online, anything else the desktop edition. Read once for
+        ''' each connection string the front end hands in; without one it is the desktop edition.
+        ''' </summary>
+        Public ReadOnly Property IsQBOnline As Boolean
+            Get
+                Dim cs As String = ConnectionString
+                If String.IsNullOrWhiteSpace(cs) Then Return False
+                If cs <> mQbModeConnectionString Then
+                    Using db As Database = Get_Database()
+                        mIsQBOnline = db.Execute_Scalar_Integer_Fast("select top 1 qb_mode from dbo.USysInfo;") = 1
+                    End Using
+                    mQbModeConnectionString = cs
+                End If
+                Return mIsQBOnline
+            End Get
+        End Property
+        Private mIsQBOnline As Boolean = False
+        Private mQbModeConnectionString As String = Nothing
 
         Public QboEmailId As String = Nothing
         Public RealmId As String = Nothing
@@ -452,7 +470,7 @@ Namespace MyQbo
         Public ReadOnly Property QboLogsDir() As IO.DirectoryInfo
             Get
                 Try
-                    Dim imagesDir As IO.DirectoryInfo = ObraVan.MyQbo.ImagesDir
+                    Dim imagesDir As IO.DirectoryInfo = Global.ObraVan.MyQbo.ImagesDir
                     If imagesDir IsNot Nothing AndAlso imagesDir.Exists Then
                         Return imagesDir.CreateSubdirectory("QboLogs")
                     End If

@@ -96,8 +96,8 @@ Namespace OTStopOpt
     <System.Diagnostics.DebuggerStepThrough(),  _
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")>  _
     Public Class OnTerraStopOptClient
-        Inherits System.ServiceModel.ClientBase(Of ObraVan.OTStopOpt.IOnTerraStopOpt)
-        Implements ObraVan.OTStopOpt.IOnTerraStopOpt
+        Inherits System.ServiceModel.ClientBase(Of Global.ObraVan.OTStopOpt.IOnTerraStopOpt)
+        Implements Global.ObraVan.OTStopOpt.IOnTerraStopOpt
         
         ''' <summary>
         ''' Uses the single endpoint configured for this contract, and throws if the configuration
@@ -127,7 +127,7 @@ Namespace OTStopOpt
             MyBase.New(binding, remoteAddress)
         End Sub
         
-        Public Function GetStopOpt(ByVal Locations() As ObraVan.OTStopOpt.Location, ByVal Parameters As RouteParameter) As ObraVan.OTStopOpt.RouteOutput Implements ObraVan.OTStopOpt.IOnTerraStopOpt.GetStopOpt
+        Public Function GetStopOpt(ByVal Locations() As Global.ObraVan.OTStopOpt.Location, ByVal Parameters As RouteParameter) As Global.ObraVan.OTStopOpt.RouteOutput Implements Global.ObraVan.OTStopOpt.IOnTerraStopOpt.GetStopOpt
             Return MyBase.Channel.GetStopOpt(Locations, Parameters)
         End Function
         
@@ -135,11 +135,11 @@ Namespace OTStopOpt
         ''' Takes the route type as a plain Integer and returns raw text, so nothing here checks
         ''' either value against the typed contract.
         ''' </summary>
-        Public Function GetStopOptString(ByVal Locations As String, ByVal AppId As String, ByVal RouteType As Integer, ByVal StartLocation As String, ByVal EndLocation As String) As String Implements ObraVan.OTStopOpt.IOnTerraStopOpt.GetStopOptString
+        Public Function GetStopOptString(ByVal Locations As String, ByVal AppId As String, ByVal RouteType As Integer, ByVal StartLocation As String, ByVal EndLocation As String) As String Implements Global.ObraVan.OTStopOpt.IOnTerraStopOpt.GetStopOptString
             Return MyBase.Channel.GetStopOptString(Locations, AppId, RouteType, StartLocation, EndLocation)
         End Function
         
-        Public Function GetOptimizedRoute(ByVal Locations As String, ByVal AppId As String, ByVal RouteType As Integer, ByVal StartLocation As String, ByVal EndLocation As String) As ObraVan.OTStopOpt.RouteOutput Implements ObraVan.OTStopOpt.IOnTerraStopOpt.GetOptimizedRoute
+        Public Function GetOptimizedRoute(ByVal Locations As String, ByVal AppId As String, ByVal RouteType As Integer, ByVal StartLocation As String, ByVal EndLocation As String) As Global.ObraVan.OTStopOpt.RouteOutput Implements Global.ObraVan.OTStopOpt.IOnTerraStopOpt.GetOptimizedRoute
             Return MyBase.Channel.GetOptimizedRoute(Locations, AppId, RouteType, StartLocation, EndLocation)
         End Function
     End Class

@@ -250,7 +250,7 @@ Public Class CYLEREXEmail
             graphJSON = Convert.ToBase64String(mStream.ToArray())
         End Using
         Using client As New HttpClient()
-            client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", MicrosoftAuth.AccessToken)
+            client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", SSEncrypt.MicrosoftAuth.AccessToken)
             Dim content As New StringContent(graphJSON, Encoding.UTF8, "text/plain")
             response = client.PostAsync("https://graph.microsoft.com/v1.0/me/sendMail", content).Result
         End Using
@@ -503,7 +503,7 @@ Public Class CYLEREXEmail
         Catch
         End Try
         Using client As New HttpClient()
-            client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", MicrosoftAuth.AccessToken)
+            client.DefaultRequestHeaders.Authorization = New AuthenticationHeaderValue("Bearer", SSEncrypt.MicrosoftAuth.AccessToken)
             Dim content As New StringContent(graphJSON, Encoding.UTF8, "text/plain")
             response = Await client.PostAsync("https://graph.microsoft.com/v1.0/me/sendMail", content)
         End Using

@@ -294,15 +294,17 @@ Public Class SSFile
     End Function
 
     Public Function Delete(ByVal pSilent As Boolean) As Int32 Implements ISSFile.Delete
+        ' Delete and Recycle call FileIO.FileSystem directly: Mono's My.Computer.FileSystem.DeleteFile
+        ' with UI options deletes a directory of that name instead of the file.
 
         If pSilent Then
             ' Silent still shows error dialogs; the file is removed permanently, not sent to the
             ' Recycle Bin.
-            My.Computer.FileSystem.DeleteFile(m_FullPathAndName, _
+            Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(m_FullPathAndName, _
                 Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
                 Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
         Else
-            My.Computer.FileSystem.DeleteFile(m_FullPathAndName, _
+            Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(m_FullPathAndName, _
                 Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, _
                 Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
         End If
@@ -360,11 +362,11 @@ Public Class SSFile
         If pSilent Then
             ' Same as Delete except the file goes to the Recycle Bin; silent still shows error
             ' dialogs.
-            My.Computer.FileSystem.DeleteFile(m_FullPathAndName, _
+            Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(m_FullPathAndName, _
                 Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
                 Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
         Else
-            My.Computer.FileSystem.DeleteFile(m_FullPathAndName, _
+            Microsoft.VisualBasic.FileIO.FileSystem.DeleteFile(m_FullPathAndName, _
                 Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, _
                 Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
         End If

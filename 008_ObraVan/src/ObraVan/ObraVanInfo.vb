@@ -58,6 +58,10 @@ Namespace ObraVan
         ''' approvedName is ByRef and comes back to the caller alongside the String result.
         ''' </summary>
         <DispId(24)> Function CheckDbName(ByVal targetDbName As String, ByRef approvedName As String, ByVal overrideWarning As Boolean) As String
+        ''' <summary>
+        ''' Uploads one table to the hosted database that CheckDbName approved; returns the mover's report.
+        ''' </summary>
+        <DispId(25)> Function UploadTable(ByVal tableName As String, ByVal resetTable As Boolean) As String
 
     End Interface
 

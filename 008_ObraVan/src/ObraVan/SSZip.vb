@@ -18,13 +18,13 @@ Public Class SSZip
         Dim c As Type = pSourceFileNameCollection.GetType
         ' The collection is late-bound. It needs a Count member and an Item member that takes a
         ' 1-based index, as the loop below uses.
-        Dim FileCount As Integer = CInt(c.InvokeMember("Count", Reflection.BindingFlags.InvokeMethod, Nothing, pSourceFileNameCollection, Nothing))
+        Dim FileCount As Integer = CInt(c.InvokeMember("Count", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, Nothing))
         Dim ReturnValue As Integer = 0
         Dim zipFileStream As IO.FileStream = IO.File.Create(pZipFileName)
         Dim ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zipFileStream)
 
         For I As Integer = 1 To FileCount
-            Dim aSourceFileName As String = CStr(c.InvokeMember("Item", Reflection.BindingFlags.InvokeMethod, Nothing, pSourceFileNameCollection, New Object() {I}))
+            Dim aSourceFileName As String = CStr(c.InvokeMember("Item", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, New Object() {I}))
             zip_File(aSourceFileName, ZipStream)
             ReturnValue += 1
         Next

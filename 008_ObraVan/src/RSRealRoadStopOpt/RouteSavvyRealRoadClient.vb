@@ -9,8 +9,8 @@ Namespace RSRealRoadStopOpt
 	<System.Diagnostics.DebuggerStepThrough(), _
 System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")> _
 	Public Class RouteSavvyRealRoadClient
-		Inherits System.ServiceModel.ClientBase(Of ObraVan.RSRealRoadStopOpt.IRouteSavvyRealRoad)
-		Implements ObraVan.RSRealRoadStopOpt.IRouteSavvyRealRoad
+		Inherits System.ServiceModel.ClientBase(Of Global.ObraVan.RSRealRoadStopOpt.IRouteSavvyRealRoad)
+		Implements Global.ObraVan.RSRealRoadStopOpt.IRouteSavvyRealRoad
 
 		''' <summary>
 		''' Uses the single default endpoint for this contract in the application configuration.

@@ -244,6 +244,13 @@ Namespace ObraVan.DataClasses
             MyBase.Save(pDataObject, pUserId)
         End Sub
 
+        ''' <summary>
+        ''' A geocode result saved on its own, with no user named.
+        ''' </summary>
+        Public Overloads Sub Save(ByVal pDataObject As MiroRia.Data.DataObject)
+            Save(pDataObject, String.Empty)
+        End Sub
+
         Public Property Longitude() As Decimal
             Get
                 Return List("Longitude").ToDecimal

@@ -15,19 +15,19 @@ Public Class QBAmount
         End If
     End Sub
 
-    Public Function IsEmpty() As Boolean
+    Public Function IsEmpty() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsEmpty
         Return (_value = 0.0)
     End Function
 
-    Public Function IsSet() As Boolean
+    Public Function IsSet() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsSet
         Return Not (IsEmpty())
     End Function
 
-    Public Sub SetEmpty()
+    Public Sub SetEmpty() Implements Interop.QBFC16.IBasicPropertyType.SetEmpty
         _value = 0.0
     End Sub
 
-    Public Sub Unset()
+    Public Sub Unset() Implements Interop.QBFC16.IBasicPropertyType.Unset
         SetEmpty()
     End Sub
 
@@ -35,11 +35,11 @@ Public Class QBAmount
         Return _value.ToString
     End Function
 
-    Public Function GetMaxValue() As String
+    Public Function GetMaxValue() As String Implements Interop.QBFC16.IQBAmountType.GetMaxValue
         Return Double.MaxValue.ToString
     End Function
 
-    Public Function GetMinValue() As String
+    Public Function GetMinValue() As String Implements Interop.QBFC16.IQBAmountType.GetMinValue
         Return Double.MinValue.ToString
     End Function
 

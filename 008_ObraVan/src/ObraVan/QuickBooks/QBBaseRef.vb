@@ -22,7 +22,7 @@ Public Class QBBaseRef
         End Get
     End Property
 
-    Public ReadOnly Property Type As Interop.QBFC16.IObjectType Implements Interop.QBFC16.IQBBaseRef.Type
+    Public ReadOnly Property Type As Interop.QBFC16.IObjectType Implements Interop.QBFC16.IQBBaseRef.Type, Interop.QBFC16.IQBBase.Type
         Get
             ' Reading Type always throws.
             Throw New QBNotImplementedException

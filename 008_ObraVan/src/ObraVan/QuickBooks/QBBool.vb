@@ -15,19 +15,19 @@ Public Class QBBool
         End If
     End Sub
 
-    Public Function IsEmpty() As Boolean
+    Public Function IsEmpty() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsEmpty
         Return Not (_value)
     End Function
 
-    Public Function IsSet() As Boolean
+    Public Function IsSet() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsSet
         Return Not (IsEmpty())
     End Function
 
-    Public Sub SetEmpty()
+    Public Sub SetEmpty() Implements Interop.QBFC16.IBasicPropertyType.SetEmpty
         _value = False
     End Sub
 
-    Public Sub Unset()
+    Public Sub Unset() Implements Interop.QBFC16.IBasicPropertyType.Unset
         SetEmpty()
     End Sub
 

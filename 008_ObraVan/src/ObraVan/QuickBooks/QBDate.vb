@@ -14,19 +14,19 @@ Public Class QBDate
         End If
     End Sub
 
-    Public Function IsEmpty() As Boolean
+    Public Function IsEmpty() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsEmpty
         Return (DateTime.Compare(_value, DateTime.MinValue) = 0)
     End Function
 
-    Public Function IsSet() As Boolean
+    Public Function IsSet() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsSet
         Return Not IsEmpty()
     End Function
 
-    Public Sub SetEmpty()
+    Public Sub SetEmpty() Implements Interop.QBFC16.IBasicPropertyType.SetEmpty
         _value = DateTime.MinValue
     End Sub
 
-    Public Sub Unset()
+    Public Sub Unset() Implements Interop.QBFC16.IBasicPropertyType.Unset
         SetEmpty()
     End Sub
 

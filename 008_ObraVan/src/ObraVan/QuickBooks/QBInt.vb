@@ -14,30 +14,30 @@ Public Class QBInt
         End If
     End Sub
 
-    Public Function IsEmpty() As Boolean
+    Public Function IsEmpty() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsEmpty
         Return (_value = 0)
     End Function
 
-    Public Function IsSet() As Boolean
+    Public Function IsSet() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsSet
         Return Not (IsEmpty())
     End Function
 
-    Public Sub SetEmpty()
+    Public Sub SetEmpty() Implements Interop.QBFC16.IBasicPropertyType.SetEmpty
         _value = 0
     End Sub
 
-    Public Sub Unset()
+    Public Sub Unset() Implements Interop.QBFC16.IBasicPropertyType.Unset
         SetEmpty()
     End Sub
 
     ''' <summary>
     ''' The Int32 limits are returned as text and are not part of the interface.
     ''' </summary>
-    Public Function GetMaxValue() As String
+    Public Function GetMaxValue() As String Implements Interop.QBFC16.IQBIntType.GetMaxValue
         Return Integer.MaxValue.ToString
     End Function
 
-    Public Function GetMinValue() As String
+    Public Function GetMinValue() As String Implements Interop.QBFC16.IQBIntType.GetMinValue
         Return Integer.MinValue.ToString
     End Function
 
