@@ -1,3 +1,7 @@
+' The part keeps the front end's connection for the whole process (My.MyExtensions.ConnectionString), as
+' Access hands it in once: the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' CreateObject as the front end calls it: the class whose ProgId attribute is the name.
 ''' </summary>
