@@ -1,15 +1,19 @@
 #!/usr/bin/env bash
 # Builds every part and runs all the tests under Mono, with the stand-ins in stubs/ started first.
+# The stand-ins and tests run in a private network namespace (loopback only): no test reaches past this machine.
 set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
+if [ -z "${IN_TEST_NETNS:-}" ]; then
+  dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
+  exec env IN_TEST_NETNS=1 unshare -n bash -c 'ip link set lo up && exec bash "$0"' "$0"
+fi
 trap 'for s in stubs/*/serve.sh; do [ -f "$s" ] && bash "$s" stop; done' EXIT
 for s in stubs/*/serve.sh; do
   [ -f "$s" ] || continue
   bash "$s" start || { echo "stand-in $s did not start"; exit 1; }
 done
-XUNIT="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+XUNIT="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0; failed=0
 for dll in tests/*.Tests/bin/*.Tests.dll; do
   out=$(xvfb-run -a mono "$XUNIT" "$dll" -noshadow 2>&1); rc=$?

@@ -63,7 +63,10 @@ Public Module Host
             If Not Window.Visible Then Window.Show()
             Pump(300)
             Using bmp As New Drawing.Bitmap(Window.Width, Window.Height)
-                Window.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))
+                ' From the screen: Mono's DrawToBitmap paints the window without its controls.
+                Using g = Drawing.Graphics.FromImage(bmp)
+                    g.CopyFromScreen(Window.Location, Drawing.Point.Empty, bmp.Size)
+                End Using
                 bmp.Save(s.Substring(5), Drawing.Imaging.ImageFormat.Png)
             End Using
             Console.WriteLine("saved " & s.Substring(5))

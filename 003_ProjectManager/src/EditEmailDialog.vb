@@ -114,7 +114,7 @@ Public Class EditEmailDialog
         If Item Is Nothing OrElse Item.DL Is Nothing Then Exit Sub
 
         ' Send is only offered in Full edit mode.
-        If PMC IsNot Nothing AndAlso PMC.EditMode = RoleEditMode.Full Then btnSend.Visible = True
+        If PMC IsNot Nothing AndAlso PMC.EditMode = FormEditMode.DataEntry Then btnSend.Visible = True
 
         txtTo.Text = Item.ToAddress
         txtCC.Text = Item.CC
@@ -135,7 +135,7 @@ Public Class EditEmailDialog
         IgnoreActivated = False
 
         'Send Command to invoke the editor dialog
-        PMC.InteropUserControl_SendMsg(ProjectManagerControl.InteropUserControl.heEmailTemplateEditor, Guid.Empty, String.Empty)
+        PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.EditEmailTemplates, Guid.Empty, String.Empty)
     End Sub
     Private Sub InteropMessageReceived(ByVal msgId As Guid, ByVal msg As String) Handles PMC.InteropUserControl_MessageReceived
         ' Only the reply to this dialog's latest send request is acted on. MyMsgId starts as
@@ -188,7 +188,7 @@ Public Class EditEmailDialog
             MyMsgId = Guid.NewGuid 'Make new message guid - incoming results should match this guid and should be ignored if they do not
             ' For example "<item id>|<customer id>", or "<item id>|" when the project has no
             ' customer.
-            PMC.InteropUserControl_SendMsg(ProjectManagerControl.InteropUserControl.heSendEmail, MyMsgId, String.Format("{0}|{1}", Item.Id.ToString, customerId)) 'Params = email item Id, customer Id
+            PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.SendProjectEmailSync, MyMsgId, String.Format("{0}|{1}", Item.Id.ToString, customerId)) 'Params = email item Id, customer Id
         Finally
             System.Windows.Forms.Cursor.Current = Cursors.Default
         End Try

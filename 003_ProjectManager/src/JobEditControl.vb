@@ -298,7 +298,7 @@ Public Class JobEditControl
                     ' PMC.NewRecordStart_Sub, for the NewRecord message type.
                     ' The reply contains the assigned ID for the record that's being created.
                     Me.MyMsgId = Guid.NewGuid()
-                    Me.PMC.InteropUserControl_SendMsg(InteropUserControlMsgType.NewRecordStart, Me.MyMsgId, String.Empty)
+                    Me.PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.CreateNewJob, Me.MyMsgId, String.Empty)
                 Else    'The picklist selected an item, if any.
                     If Not plDialog.SelectedItem.Equals(Nothing) Then
                         Me.UpdateSaveJob(plDialog.SelectedItem.Key, plDialog.SelectedItem.Value.Name)
@@ -362,7 +362,7 @@ Public Class JobEditControl
             Dim WhereFilter As String = "[CustomerId] = '" & Me.Item.CustomerId.ToString & "'"
 
             'Send a message to PMC to forward this filter to the PMC control that can display it.
-            Me.PMC.InteropUserControl_SendMsg(InteropUserControlMsgType.ShowWindow, Guid.Empty, WhereFilter)
+            Me.PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.OpenCustomerLocationOrJob, Guid.Empty, WhereFilter)
         End If
     End Sub
 #End Region

@@ -146,7 +146,7 @@ Public Class LinkCell
                     Me.SetValue(Me.RowIndex, dlg.LinkText)
 
                     'Update the database
-                    If Me.DataGridView.ParentProjectManagerControl().EditMode = PJEditMode.Edit Then
+                    If Me.DataGridView.ParentProjectManagerControl().EditMode = FormEditMode.DataEntry Then
                         rowItem.Save()
                     End If
                 End If

@@ -110,7 +110,7 @@ Public Class MainProjectForm
             ' Filter text with the customer id in quotes, such as [CustomerId] = '<guid>'.
             Dim args As String = "[CustomerId] = '" & Proj.ProjItem.CustomerId.ToString & "'"
 
-            ParentControl.InteropUserControl_SendMsg(MsgType.OpenCustomer, Guid.Empty, args)
+            ParentControl.InteropUserControl_SendMsg(MsgType.OpenCustomerLocationOrJob, Guid.Empty, args)
 
         End If
 
@@ -171,13 +171,13 @@ Public Class MainProjectForm
 
             'if in data entry mode update instantly, else wait for from save click
 
-            If ParentControl.EditMode = EditMode.DesignEntry Then
+            If ParentControl.EditMode = FormEditMode.Design Then
                 ' In design mode the rename waits for Save. Otherwise it is saved now and the
                 ' container caption is updated through RenameProject.
                 SetEditButtonsEnabled(True)
             Else
                 Proj.ProjItem.Save()
-                ParentControl.InteropUserControl_SendMsg(MsgType.RenameProject, Proj.ProjItem.Id, newProjName)
+                ParentControl.InteropUserControl_SendMsg(MsgType.SetCaption, Proj.ProjItem.Id, newProjName)
             End If
 
         End If
@@ -199,7 +199,7 @@ Public Class MainProjectForm
 
             'tell any other controls
             '
-            ParentControl.InteropUserControl_SendMsg(MsgType.addProject, newGuid, newProjName)
+            ParentControl.InteropUserControl_SendMsg(MsgType.OpenNewCopy, newGuid, newProjName)
 
         End If
 
@@ -254,7 +254,7 @@ Public Class MainProjectForm
                     ' container can then match the tab even if the two differ.
                     Dim saveId As Guid = Proj.ProjItem.Id
                     Proj.Save()
-                    ParentControl.InteropUserControl_SendMsg(MsgType.SaveProject, saveId, Proj.ProjItem.Id.ToString)
+                    ParentControl.InteropUserControl_SendMsg(MsgType.ReplaceProjectId, saveId, Proj.ProjItem.Id.ToString)
 
                 Case MsgBoxResult.No
                     'nothing to do here - just break out of select (and case statement) and proceed
@@ -295,7 +295,7 @@ Public Class MainProjectForm
         AddAllPhases()
         SetEditButtonsEnabled(False)
 
-        ParentControl.InteropUserControl_SendMsg(MsgType.SaveProject, id, Proj.ProjItem.Id.ToString)
+        ParentControl.InteropUserControl_SendMsg(MsgType.ReplaceProjectId, id, Proj.ProjItem.Id.ToString)
 
 
     End Sub
@@ -405,11 +405,11 @@ Public Class MainProjectForm
 
         'toggle the edit mode
 
-        If ParentControl.EditMode = EditMode.ViewEnterData Then
+        If ParentControl.EditMode = FormEditMode.DataEntry Then
 
-            ParentControl.EditMode = EditMode.DesignEntry
+            ParentControl.EditMode = FormEditMode.Design
 
-        ElseIf ParentControl.EditMode = EditMode.DesignEntry Then
+        ElseIf ParentControl.EditMode = FormEditMode.Design Then
 
             'if in save mode (btn enabled) ask if user wants to save or undo
             '
@@ -429,7 +429,7 @@ Public Class MainProjectForm
                 End Select
             End If
 
-            ParentControl.EditMode = EditMode.ViewEnterData
+            ParentControl.EditMode = FormEditMode.DataEntry
 
         End If
 
@@ -504,7 +504,7 @@ Public Class MainProjectForm
             Exit Sub
         End If
 
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
 
             If chkTemplate.Checked Then
 
@@ -596,7 +596,7 @@ Public Class MainProjectForm
         Proj.ProjItem.IsActive = chkActive.Checked
 
         ' Design mode defers the write to Save; data-entry mode saves the project item at once.
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
             SetEditButtonsEnabled(True)
         Else
             Proj.ProjItem.Save()
@@ -750,7 +750,7 @@ Public Class MainProjectForm
 
         End Select
 
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
             SetEditButtonsEnabled(True)
         Else
             ' Phase cells change only in design mode; the labels are read-only and the arrows are
@@ -891,10 +891,13 @@ Public Class MainProjectForm
             'if in design mode send edits to the project without worrying about save status
             'allows full undo on top level undo button
             '
-            If ParentControl.EditMode = EditMode.DesignEntry Then
+            If ParentControl.EditMode = FormEditMode.Design Then
                 Proj.RemoveReplacePreReqs(item, dlg.PreReqs)
                 SetEditButtonsEnabled(True)
             Else
+                For Each oldPreReq As PreReq In Proj.PreReqList(item)
+                    If Not dlg.PreReqs.ContainsKey(New DoubleGuid With {.Guid1 = oldPreReq.ItemId, .Guid2 = oldPreReq.RItemId}) Then ParentControl.DL.DeleteReq(oldPreReq.ItemId, oldPreReq.RItemId)
+                Next
                 Proj.RemoveReplacePreReqs(item, dlg.PreReqs)
                 For Each PreReqItem As PreReq In dlg.PreReqs.Values
                     PreReqItem.Save()
@@ -1261,11 +1264,11 @@ Public Class MainProjectForm
 
                         Case Keys.E
                             'special enter edit mode
-                            ParentControl.EditMode = EditMode.DesignEntry
+                            ParentControl.EditMode = FormEditMode.Design
 
                         Case Keys.D
                             'special enter edit mode
-                            ParentControl.EditMode = EditMode.ViewEnterData
+                            ParentControl.EditMode = FormEditMode.DataEntry
 
                         Case Else
                             'trial and error '"Do You Want to Play a Game? lol!"
@@ -1317,7 +1320,7 @@ Public Class MainProjectForm
 
         'change controls that can be used (or are visible...) depending on view/edit config
 
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
 
             ' Save and Undo are shown but start disabled on every refresh; SetEditButtonsEnabled
             ' turns them on after the next change.
@@ -1354,7 +1357,7 @@ Public Class MainProjectForm
             ' Focus moves to Close so no grid cell stays in edit mode across the mode change.
             btnExit.Select()
 
-        ElseIf ParentControl.EditMode = EditMode.ViewEnterData Then
+        ElseIf ParentControl.EditMode = FormEditMode.DataEntry Then
 
             btnSave.Visible = False
             btnUndo.Visible = False
@@ -1434,7 +1437,7 @@ Public Class MainProjectForm
                 If theForm.InteropResult = MsgType.ReplaceProjectId Then
                     ' Tells the container that the placeholder id was replaced by the chosen
                     ' project's id.
-                    ParentControl.InteropUserControl_SendMsg(MsgType.SaveProject, newGuid, theForm.SelectedProjectId.ToString)
+                    ParentControl.InteropUserControl_SendMsg(MsgType.ReplaceProjectId, newGuid, theForm.SelectedProjectId.ToString)
                 End If
 
                 'new form - load!
@@ -1458,7 +1461,7 @@ Public Class MainProjectForm
         If IsProjectLoading Then Exit Sub
         ' Actions are recorded only in data-entry mode; design-mode changes never queue a job or
         ' email.
-        If ParentControl.EditMode <> EditMode.ViewEnterData Then Exit Sub
+        If ParentControl.EditMode <> FormEditMode.DataEntry Then Exit Sub
 
         'save ID for action message so that response willl match the action
         Dim ID As Guid = Guid.NewGuid
@@ -1513,11 +1516,11 @@ Public Class MainProjectForm
 
         ' Design mode only marks the project dirty. Data-entry mode saves the item at once and
         ' starts the action timer when asked.
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
 
             SetEditButtonsEnabled(True)
 
-        ElseIf ParentControl.EditMode = EditMode.ViewEnterData Then
+        ElseIf ParentControl.EditMode = FormEditMode.DataEntry Then
 
             item.Save()
 
@@ -1590,7 +1593,7 @@ Public Class MainProjectForm
                 If ask.ShowDialog = Windows.Forms.DialogResult.OK Then
                     ' The message id is the one stored for this item, so the container's reply
                     ' reaches InteropMessageReceived and finds the item again.
-                    ParentControl.InteropUserControl_SendMsg(MsgType.AddNewJob, ItemActionMessages(item), String.Empty)
+                    ParentControl.InteropUserControl_SendMsg(MsgType.CreateNewJob, ItemActionMessages(item), String.Empty)
                 End If
 
             ElseIf TypeOf item Is EmailItem Then
@@ -1629,7 +1632,7 @@ Public Class MainProjectForm
                     Dim msgtext As String = String.Format("{0}|{1}", item.Id.ToString, custId)
 
                     'now sent the email action (after user confirms it)
-                    ParentControl.InteropUserControl_SendMsg(MsgType.SendEmail, ItemActionMessages(item), msgtext)
+                    ParentControl.InteropUserControl_SendMsg(MsgType.SendProjectEmailAsync, ItemActionMessages(item), msgtext)
 
                 End If
             End If
@@ -1659,7 +1662,7 @@ Public Class MainProjectForm
             Dim curItem As ItemBase = Nothing
             If grid IsNot Nothing AndAlso grid.CurrentRow IsNot Nothing Then curItem = TryCast(grid.CurrentRow.Tag, ItemBase)
 
-            If ParentControl.EditMode = EditMode.DesignEntry Then
+            If ParentControl.EditMode = FormEditMode.Design Then
 
                 Dim okItem As Boolean = True
                 ' The item menus need a selected phase, because the add and insert handlers read
@@ -1702,7 +1705,7 @@ Public Class MainProjectForm
                     End If
                 End If
 
-            ElseIf ParentControl.EditMode = EditMode.ViewEnterData Then
+            ElseIf ParentControl.EditMode = FormEditMode.DataEntry Then
 
                 If nowhere Then
 
@@ -1804,7 +1807,7 @@ Public Class MainProjectForm
 
             ParentControl.LinkedCustomerId = Nothing
             ' The container is told only when it actually had a link to clear.
-            ParentControl.InteropUserControl_SendMsg(MsgType.removeCustomerLink, Guid.Empty, String.Empty)
+            ParentControl.InteropUserControl_SendMsg(MsgType.RefreshTemplateList, Guid.Empty, String.Empty)
 
         End If
 
@@ -1919,7 +1922,7 @@ Public Class MainProjectForm
         CustomerLinkToolTip.Active = (Not String.IsNullOrEmpty(Proj.CustomerName))
 
         If updateContainerCaption Then
-            ParentControl.InteropUserControl_SendMsg(MsgType.RenameProject, projectId, Proj.ProjItem.ILabel)
+            ParentControl.InteropUserControl_SendMsg(MsgType.SetCaption, projectId, Proj.ProjItem.ILabel)
         End If
 
         ' The flag is cleared before EvaluateAllPreReqs. TriggerActions ignores TriggerReady while
@@ -1944,7 +1947,7 @@ Public Class MainProjectForm
     Private Sub UpdatePhaseItemButtons()
 
         ' Only design mode changes these buttons; in data-entry mode they are hidden.
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
 
             'dont do this until after the carve pave
             '
@@ -1968,7 +1971,7 @@ Public Class MainProjectForm
     ''' <remarks>only applicable so long as we are using mult-phase row select type grids</remarks>
     Private Sub UpdatePhaseButtons()
 
-        If ParentControl.EditMode = EditMode.DesignEntry Then
+        If ParentControl.EditMode = FormEditMode.Design Then
 
             If PhasesGrid.CurrentCell Is Nothing Then
                 btnPhaseUp.Enabled = False

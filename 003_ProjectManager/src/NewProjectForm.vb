@@ -62,7 +62,7 @@ Public Class NewProjectForm
         'update the list box quantity and contents
         If curL.Count > 0 Or newL.Count > 0 Then
             While curL.Count > 0
-                PListBox.Items.Remove(curL.Item(0))
+                PListBox.Items.Remove(curL.ElementAt(0))
             End While
 
             For Each it In newL

@@ -30,7 +30,8 @@ Public Class ProjectListForm
         ' This call is required by the designer.
         InitializeComponent()
 
-        PList = New ProjectList(ParentControl.DL)
+        ' The caller sets ParentControl only after New, so the data layer is handed over at Load.
+        PList = New ProjectList(Nothing)
         AddHandler PList.ListItemAddEvent, AddressOf ListItemAdded
         AddHandler PList.ListItemDeleteEvent, AddressOf ListItemDeleted
         AddHandler PList.ListItemRenameEvent, AddressOf ListItemRenamed
@@ -50,8 +51,8 @@ Public Class ProjectListForm
             btnOpen.Enabled = True
             ' Not binds tighter than Or, so templates can be deleted or renamed only in Editable
             ' mode. Or does not short-circuit, so EditMode is always read.
-            btnDelete.Enabled = Not PListBox.SelectedItem.key.IsTemplate Or ParentControl.EditMode = ProjectManagerControl.EditModes.Editable
-            btnRename.Enabled = Not PListBox.SelectedItem.key.IsTemplate Or ParentControl.EditMode = ProjectManagerControl.EditModes.Editable
+            btnDelete.Enabled = Not PListBox.SelectedItem.key.IsTemplate Or ParentControl.EditMode = FormEditMode.Design
+            btnRename.Enabled = Not PListBox.SelectedItem.key.IsTemplate Or ParentControl.EditMode = FormEditMode.Design
             btnCopy.Enabled = True
         Else
             btnOpen.Enabled = False
@@ -79,7 +80,8 @@ Public Class ProjectListForm
         txtFilterStr.Text = String.Empty
         chkIncludeInactive.Checked = False
         ' New is shown only in Editable mode.
-        btnNew.Visible = ParentControl.EditMode = ProjectManagerControl.EditModes.Editable
+        btnNew.Visible = ParentControl.EditMode = FormEditMode.Design
+        PList.DL = ParentControl.DL
         UpdateList()
 
     End Sub
@@ -120,7 +122,7 @@ Public Class ProjectListForm
                 PListBox.Items.Add(item)
             Next
 
-            If ParentControl.EditMode <> ProjectManagerControl.EditModes.Editable Then
+            If ParentControl.EditMode <> FormEditMode.Design Then
                 For Each i In PListBox.Items
                 Next
             End If

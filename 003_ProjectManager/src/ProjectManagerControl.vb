@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 ''' These three ids are the control's COM identity. Hosts that are already registered look it up by
 ''' these values, so they must not change.
 ''' </summary>
-<ComClass(ClassId, InterfaceId, EventsId)>
+<ComClass(ProjectManagerControl.ClassId, ProjectManagerControl.InterfaceId, ProjectManagerControl.EventsId)>
 Public Class ProjectManagerControl
 
     Public Const ClassId As String = "7D4F65EA-E8AE-4086-BA62-4B0CC5F3CCE0"

@@ -76,6 +76,9 @@ Public Class ClientRequest
         temp_files.AddFile(zipFile, False)
         Dim fsDataZip As IO.FileStream = IO.File.Create(zipFile)
         Dim zos As New ZipOutputStream(fsDataZip)
+        ' Keeps attachment entry names as written ("CListID\file"): SharpZipLib 1.3 and later
+        ' would turn the backslash into "/".
+        zos.NameTransform = Nothing
         zip_Data_Tables(lstDataFiles, zos)
         zip_Attachments(lstAttachments, zos)
         zos.Finish()

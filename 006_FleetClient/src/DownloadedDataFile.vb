@@ -114,7 +114,7 @@ Public Class DownloadedDataFile
 
          ' Runs after every row is written and clears IsNew on the whole table, not only on the
          ' rows in this file.
-         If pDb.Field_Exists(TableName, "IsNew") Then pDb.Execute_NonQuery("update " & quote_Identifier(TableName) & " set [IsNew] = 0 where [IsNew] <> 0;")
+         If My.MyExtensions.Field_Exists(pDb, TableName, "IsNew") Then pDb.Execute_NonQuery("update " & quote_Identifier(TableName) & " set [IsNew] = 0 where [IsNew] <> 0;")
       End If
    End Sub
 

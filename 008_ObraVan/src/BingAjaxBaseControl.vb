@@ -63,7 +63,7 @@ Public Class BingAjaxBaseControl
     End Sub
 
     Public Enum MultiTechMapLoadOption
-        None
+        NoLoad
         Selected
         HighlightSelected
         All

@@ -1039,7 +1039,7 @@ Partial Public Class BingAjaxControl
 
             ' The wait cursor ends before any message box.
             EndCursorLayout()
-            If newLoc.Coordinates(SRControl.SessionKey) Is Nothing Then
+            If newLoc(SRControl.SessionKey) Is Nothing Then
                 String.Format("Unable to validate address{0}", IIf(String.IsNullOrWhiteSpace(origAddress.Reason), ".", String.Format(", reason: {0}", origAddress.Reason))).MsgBox(MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
@@ -1050,7 +1050,7 @@ Partial Public Class BingAjaxControl
             txtState.Text = origAddress.State
             txtZip.Text = origAddress.Zip
             Dim cName As String = GetUniqueCName(origAddress.AddressLine)
-            Dim gc As New BingControlDataCode(newLoc.Coordinates(SRControl.SessionKey), cName, False, False, False, New Guid("00000000-0000-0000-0000-000000000000"))
+            Dim gc As New BingControlDataCode(newLoc(SRControl.SessionKey), cName, False, False, False, New Guid("00000000-0000-0000-0000-000000000000"))
             Dim lvi As New ListViewItem(New String() {String.Empty, cName})
             StopsList.BeginUpdate()
             ' The new stop goes above the selected stop, or at the end when nothing is selected.

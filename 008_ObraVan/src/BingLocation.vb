@@ -23,6 +23,15 @@ Public Class BingLocation
         End Get
     End Property
 
+    ''' <summary>
+    ''' The coordinates, as callers index the location: location(sessionKey).
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal sessionKey As String) As GeoCoordinates
+        Get
+            Return Coordinates(sessionKey)
+        End Get
+    End Property
+
     Private mByZipOnly As Boolean = False
 
     Public Sub New(pAddress As BingCustomerAddress, byZipOnly As Boolean)
@@ -142,7 +151,7 @@ Public Class BingLocation
         Dim key As String = String.Format("&key={0}", IIf(String.IsNullOrWhiteSpace(sessionKey), MyBing.BingKey, sessionKey))
 
         ' maxRes=1 asks for a single best match.
-        Return String.Format("{0}{1}{2}{3}", "http://dev.virtualearth.net/REST/v1/Locations?", sb.ToString, "&maxRes=1&sm=1", key)
+        Return String.Format("{0}{1}{2}{3}", MyBing.BingRestUrl & "/Locations?", sb.ToString, "&maxRes=1&sm=1", key)
 
     End Function
 

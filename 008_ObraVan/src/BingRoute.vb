@@ -101,6 +101,15 @@ Public Class BingRoute
         End Get
     End Property
 
+    ''' <summary>
+    ''' The leg results, as callers index the route: route(sessionKey).
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal sessionKey As String) As List(Of DrivingResults)
+        Get
+            Return GetDrivingResults(sessionKey)
+        End Get
+    End Property
+
     Public Sub AddWayPoint(ByVal gcord As GeoCoordinates)
         Me.WayPoints.Add(gcord)
     End Sub
@@ -313,7 +322,7 @@ Public Class BingRoute
         Dim duPart As String = String.Format("&du={0}", Me.DistanceUnits)
         ' A blank session key falls back to the default key.
         Dim key As String = String.Format("&key={0}", IIf(String.IsNullOrWhiteSpace(sessionKey), MyBing.BingKey, sessionKey))
-        Return System.Uri.EscapeUriString(String.Format("{0}{1}{2}{3}{4}", "http://dev.virtualearth.net/REST/v1/Routes?", sb.ToString, raPart, duPart, key))
+        Return System.Uri.EscapeUriString(String.Format("{0}{1}{2}{3}{4}", MyBing.BingRestUrl & "/Routes?", sb.ToString, raPart, duPart, key))
 
     End Function
 

@@ -164,7 +164,7 @@ Public Class StartEndLocations
             address = MySmart.RowStr(dt.Rows(0), "startAddress1").AddressLineExA(MySmart.RowStr(dt.Rows(0), "startAddress2"), MySmart.RowStr(dt.Rows(0), "startAddress3"))
             sel.bcaStart = New BingCustomerAddress(address, MySmart.RowStr(dt.Rows(0), "startCity"), MySmart.RowStr(dt.Rows(0), "startState"), MySmart.RowStr(dt.Rows(0), "startZip"))
             blStart = New BingLocation(sel.bcaStart, False)
-            sel.geoStart = blStart.Coordinates(sessionKey)
+            sel.geoStart = blStart(sessionKey)
         Else
             sel.geoStart = New ObraVan.Utilities.GeoCoordinates With {.Latitude = MySmart.RowDec(dt.Rows(0), "startLatitude"), .Longitude = MySmart.RowDec(dt.Rows(0), "startLongitude")}
         End If
@@ -172,7 +172,7 @@ Public Class StartEndLocations
             address = MySmart.RowStr(dt.Rows(0), "endAddress1").AddressLineExA(MySmart.RowStr(dt.Rows(0), "endAddress2"), MySmart.RowStr(dt.Rows(0), "endAddress3"))
             sel.bcaEnd = New BingCustomerAddress(address, MySmart.RowStr(dt.Rows(0), "endCity"), MySmart.RowStr(dt.Rows(0), "endState"), MySmart.RowStr(dt.Rows(0), "endZip"))
             blEnd = New BingLocation(sel.bcaEnd, False)
-            sel.geoEnd = blEnd.Coordinates(sessionKey)
+            sel.geoEnd = blEnd(sessionKey)
         Else
             sel.geoEnd = New ObraVan.Utilities.GeoCoordinates With {.Latitude = MySmart.RowDec(dt.Rows(0), "endLatitude"), .Longitude = MySmart.RowDec(dt.Rows(0), "endLongitude")}
         End If

@@ -83,6 +83,24 @@ Public Module MyBing
     End Property
 
 
+    Private mBingRestUrl As String = Nothing
+
+    ''' <summary>
+    ''' Base address of the Bing Maps REST services: the user setting BingRestUrl, else Bing's own.
+    ''' </summary>
+    Public ReadOnly Property BingRestUrl As String
+        Get
+            If mBingRestUrl Is Nothing Then
+                Using sets As New SSSettings.UserSettings()
+                    mBingRestUrl = sets.AppSetting("BingRestUrl")
+                End Using
+                If String.IsNullOrWhiteSpace(mBingRestUrl) Then mBingRestUrl = "http://dev.virtualearth.net/REST/v1"
+                mBingRestUrl = mBingRestUrl.TrimEnd("/"c)
+            End If
+            Return mBingRestUrl
+        End Get
+    End Property
+
     Private NAGeoCoord = New ObraVan.Utilities.GeoCoordinates() _
     With {.Latitude = 54.722439D, .Longitude = -91.32962D}
 
@@ -155,7 +173,7 @@ Public Module MyBing
     ''' <remarks></remarks>
     Public Function CenterPointRoadMapUrl(gcord As ObraVan.Utilities.GeoCoordinates, zoom As Integer, wPixels As Integer, hPixels As Integer) As String
         Return System.Uri.EscapeUriString(String.Format("{0}/{1},{2}/{3}?mapSize={4},{5}&key={6}", _
-                "http://dev.virtualearth.net/REST/V1/Imagery/Map/Road", _
+                MyBing.BingRestUrl & "/Imagery/Map/Road", _
                 gcord.Latitude.ToString(), gcord.Longitude.ToString(), _
                 zoom.ToString(), wPixels.ToString(), hPixels.ToString(), BingKey))
     End Function
@@ -181,7 +199,7 @@ Public Module MyBing
             ppcoords.AppendFormat("pp={0},{1}", gc.Latitude.ToString(), gc.Longitude.ToString())
         Next
         Return System.Uri.EscapeUriString(String.Format("{0}?{1}&mapSize={2},{3}&key={4}", _
-                                     "http://dev.virtualearth.net/REST/V1/Imagery/Map/Road", _
+                                     MyBing.BingRestUrl & "/Imagery/Map/Road", _
                                      ppcoords.ToString(), wPixels.ToString(), hPixels.ToString(), BingKey))
     End Function
 
@@ -212,7 +230,7 @@ Public Module MyBing
         Next
 
         Return System.Uri.EscapeUriString(String.Format("{0}?{1}&mapSize={2},{3}&key={4}", _
-                "http://dev.virtualearth.net/REST/V1/Imagery/Map/Road/Routes/Driving", _
+                MyBing.BingRestUrl & "/Imagery/Map/Road/Routes/Driving", _
                 rwayp.ToString(), wPixels, hPixels, BingKey))
     End Function
 End Module

@@ -1,9 +1,10 @@
 Imports System.Runtime.CompilerServices
 
 ''' <summary>
-''' Extension methods the part's files call on strings, values, readers, rows and builders.
+''' Extension methods the part's files call on strings, values, readers, rows and builders. Friend, so that
+''' a part importing ObraVan keeps VB's own MsgBox.
 ''' </summary>
-Public Module SpecialExtensions
+Friend Module SpecialExtensions
 
     <Extension()>
     Public Function MsgBox(pText As String, pButtons As MessageBoxButtons, pIcon As MessageBoxIcon) As DialogResult

@@ -26,9 +26,6 @@ Namespace Global.Intuit.Ipp.Data
         Public Property FreeFormNumber As String
     End Class
 
-    Partial Public Class WebSiteAddress
-    End Class
-
     Partial Public Class PhysicalAddress
         Public Property Line1 As String
         Public Property Line2 As String
@@ -118,10 +115,6 @@ Namespace Global.Intuit.Ipp.Data
         Inherits SalesTransaction
     End Class
 
-    Partial Public Class RefundReceipt
-        Inherits SalesTransaction
-    End Class
-
     Partial Public Class Payment
         Inherits Transaction
         Public Property CustomerRef As ReferenceType
@@ -141,6 +134,8 @@ Namespace Global.Intuit.Ipp.Data
         Public Property ExpectedDate As Date
         Public Property ExpectedDateSpecified As Boolean
         Public Property Memo As String
+        Public Property POStatus As PurchaseOrderStatusEnum
+        Public Property POStatusSpecified As Boolean
     End Class
 
     Partial Public Class Bill
@@ -227,12 +222,6 @@ Namespace Global.Intuit.Ipp.Data
         Public Property TaxCodeRef As ReferenceType
     End Class
 
-    Partial Public Class DescriptionLineDetail
-    End Class
-
-    Partial Public Class SubTotalLineDetail
-    End Class
-
     Partial Public Class AccountBasedExpenseLineDetail
         Public Property CustomerRef As ReferenceType
         Public Property AccountRef As ReferenceType
@@ -254,9 +243,6 @@ Namespace Global.Intuit.Ipp.Data
         Public Property TxnTaxCodeRef As ReferenceType
         Public Property TotalTax As Decimal
         Public Property TotalTaxSpecified As Boolean
-    End Class
-
-    Partial Public Class TaxLineDetail
     End Class
 
     Partial Public Class Customer
@@ -439,9 +425,6 @@ Namespace Global.Intuit.Ipp.Data
         Public Property ClassTrackingPerTxnLineSpecified As Boolean
     End Class
 
-    Partial Public Class SalesFormsPrefs
-    End Class
-
     Partial Public Class TaxPrefs
         Public Property UsingSalesTax As Boolean
         Public Property UsingSalesTaxSpecified As Boolean
@@ -472,8 +455,8 @@ Namespace Global.Intuit.Ipp.Data
     End Enum
 
     Public Enum GlobalTaxCalculationEnum
-        TaxExcluded
         TaxInclusive
+        TaxExcluded
         NotApplicable
     End Enum
 
@@ -522,7 +505,8 @@ Namespace Global.Intuit.Ipp.Data
     End Enum
 
     Public Enum PurchaseOrderStatusEnum
-        NotSet
+        Open
+        Closed
     End Enum
 
     Public Enum PaymentTypeEnum
@@ -531,14 +515,6 @@ Namespace Global.Intuit.Ipp.Data
     End Enum
 
     Public Enum AccountTypeEnum
-        NotSet
-    End Enum
-
-    Public Enum EntityStatusEnum
-        NotSet
-    End Enum
-
-    Public Enum TaxTypeApplicablityEnum
         NotSet
     End Enum
 

@@ -243,7 +243,7 @@ Namespace Global.Intuit.Ipp.DataService
                     Validate(e)
                     e.Id = session.NextId()
                     e.SyncToken = "0"
-                    e.MetaData = New Intuit.Ipp.Data.ModificationMetaData With {.CreateTime = Date.Now, .LastUpdatedTime = Date.Now}
+                    e.MetaData = New Intuit.Ipp.Data.ModificationMetaData With {.CreateTime = Date.Now, .LastUpdatedTime = Date.Now, .LastUpdatedTimeSpecified = True}
                     ' A new list entity is active unless it says otherwise.
                     Dim activeSpecified = e.GetType().GetProperty("ActiveSpecified")
                     If activeSpecified IsNot Nothing AndAlso Not CBool(activeSpecified.GetValue(e)) Then
@@ -270,7 +270,7 @@ Namespace Global.Intuit.Ipp.DataService
                     If e.sparse Then e = Merge(DirectCast(stored, T), e)
                     Validate(e)
                     e.SyncToken = (CInt(stored.SyncToken) + 1).ToString()
-                    e.MetaData = New Intuit.Ipp.Data.ModificationMetaData With {.CreateTime = stored.MetaData.CreateTime, .LastUpdatedTime = Date.Now}
+                    e.MetaData = New Intuit.Ipp.Data.ModificationMetaData With {.CreateTime = stored.MetaData.CreateTime, .LastUpdatedTime = Date.Now, .LastUpdatedTimeSpecified = True}
                     e.sparse = False
                     list(i) = e
                     Compute(session, e)

@@ -48,7 +48,11 @@ Namespace Global.Interop.QBFC16
                 c = e.OwnerDocument.CreateElement(name)
                 e.AppendChild(c)
             End If
-            c.InnerText = value
+            If String.IsNullOrEmpty(value) Then
+                c.IsEmpty = True
+            Else
+                c.InnerText = value
+            End If
         End Sub
 
     End Class

@@ -54,14 +54,6 @@ Public Class QBStringValue
     Public Function GetMaxLengthByEdition(ByVal qbEdition As ENQuickBooksEdition) As String Implements IQBStringType.GetMaxLengthByEdition
         Return "4095"
     End Function
-
-    Public Shared Widening Operator CType(ByVal v As QBStringValue) As String
-        Return If(v Is Nothing, Nothing, v._value)
-    End Operator
-
-    Public Overrides Function ToString() As String
-        Return _value
-    End Function
 End Class
 
 ''' <summary>A value the front end sets and the code reads; IsSet until Unset, IsEmpty after SetEmpty.</summary>
@@ -117,14 +109,6 @@ Public Class QBIDValue
 
     Public Function IsSetUseMacro() As Boolean Implements IQBIDType.IsSetUseMacro
         Return _isSet
-    End Function
-
-    Public Shared Widening Operator CType(ByVal v As QBIDValue) As String
-        Return If(v Is Nothing, Nothing, v._value)
-    End Operator
-
-    Public Overrides Function ToString() As String
-        Return _value
     End Function
 End Class
 
@@ -517,14 +501,6 @@ Public Class QBGUIDValue
     End Sub
 
     Public Function GetValue() As String Implements IQBGUIDType.GetValue
-        Return _value
-    End Function
-
-    Public Shared Widening Operator CType(ByVal v As QBGUIDValue) As String
-        Return If(v Is Nothing, Nothing, v._value)
-    End Operator
-
-    Public Overrides Function ToString() As String
         Return _value
     End Function
 End Class

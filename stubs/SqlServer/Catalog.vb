@@ -41,7 +41,7 @@ Public Module SchemaInfo
 
     ''' <summary>max_length as sys.columns gives it for a declared type.</summary>
     Public Function Max_Length(decl As String) As Integer
-        Dim d As String = decl.ToLowerInvariant().Trim()
+        Dim d As String = decl.ToLowerInvariant().Replace(" ", "")
         Dim n As Integer = -1
         Dim p As Integer = d.IndexOf("("c)
         Dim base As String = If(p >= 0, d.Substring(0, p).Trim(), d)
@@ -66,7 +66,7 @@ Public Module SchemaInfo
     End Function
 
     Public Function Base_Type(decl As String) As String
-        Dim d As String = decl.ToLowerInvariant().Trim()
+        Dim d As String = decl.ToLowerInvariant().Replace(" ", "")
         Dim p As Integer = d.IndexOf("("c)
         If p >= 0 Then d = d.Substring(0, p).Trim()
         If d = "integer" Then d = "int"
@@ -94,21 +94,27 @@ Public Module Catalog
         {"sys_check_constraints", "object_id, name, parent_object_id, definition, type, type_desc, schema_id, is_disabled"},
         {"sys_columns", "object_id, name, column_id, system_type_id, user_type_id, max_length, precision, scale, is_nullable, is_identity, is_computed, collation_name, default_object_id"},
         {"sys_identity_columns", "object_id, name, column_id, system_type_id, user_type_id, max_length, precision, scale, is_nullable, is_identity, is_computed, collation_name, default_object_id"},
-        {"sys_types", "name, system_type_id, user_type_id, schema_id, max_length, precision, scale, is_nullable, is_user_defined"},
+        {"sys_types", "name, system_type_id, user_type_id, schema_id, max_length, precision, scale, is_nullable, is_user_defined, is_table_type"},
+        {"sys_table_types", "name, system_type_id, user_type_id, schema_id, max_length, precision, scale, is_nullable, is_user_defined, is_table_type, type_table_object_id"},
         {"sys_indexes", "object_id, name, index_id, type, type_desc, is_unique, is_primary_key, is_unique_constraint, is_disabled, data_space_id"},
         {"sys_index_columns", "object_id, index_id, index_column_id, column_id, key_ordinal, is_descending_key, is_included_column"},
         {"sys_schemas", "schema_id, name, principal_id"},
         {"sys_sql_modules", "object_id, definition"},
         {"sys_sysobjects", "id, name, xtype, type, parent_obj, uid, crdate"},
         {"sys_syscolumns", "id, name, colid, xtype, length, isnullable"},
-        {"sys_databases", "name, database_id, create_date, state, state_desc, compatibility_level, user_access, user_access_desc, recovery_model_desc"},
+        {"sys_databases", "name, database_id, create_date, state, state_desc, compatibility_level, user_access, user_access_desc, recovery_model_desc, service_broker_guid, is_broker_enabled, collation_name"},
         {"sys_sysdatabases", "name, dbid, filename, crdate"},
-        {"sys_master_files", "database_id, file_id, name, physical_name, type, type_desc"},
+        {"sys_master_files", "database_id, file_id, name, physical_name, type, type_desc, size, max_size, growth, state_desc"},
         {"information_schema_tables", "table_catalog, table_schema, table_name, table_type"},
         {"information_schema_columns", "table_catalog, table_schema, table_name, column_name, ordinal_position, column_default, is_nullable, data_type, character_maximum_length, numeric_precision, numeric_scale"},
         {"information_schema_routines", "specific_name, routine_catalog, routine_schema, routine_name, routine_type, routine_definition"},
         {"information_schema_views", "table_catalog, table_schema, table_name, view_definition"},
         {"information_schema_table_constraints", "constraint_catalog, constraint_schema, constraint_name, table_schema, table_name, constraint_type"}}
+
+    ''' <summary>An IDENTITY column is kept as SQLite's INTEGER PRIMARY KEY AUTOINCREMENT.</summary>
+    Public Function Is_Identity(decl As String, pk As Object) As Boolean
+        Return decl.Equals("INTEGER", StringComparison.OrdinalIgnoreCase) AndAlso Convert.ToInt64(pk) > 0
+    End Function
 
     Private Function Type_Desc(t As String) As String
         Select Case t
@@ -143,7 +149,7 @@ Public Module Catalog
         Dim todo As New List(Of String)
         For Each n As String In names
             Dim key As String = n.ToLowerInvariant()
-            If Not Shapes.ContainsKey(key) Then Throw New SqlFailure("Invalid object name '" & n.Replace("_", ".") & "' (not provided by the stand-in).", 208)
+            If Not Shapes.ContainsKey(key) Then Throw New SqlFailure("Invalid object name '" & If(n.StartsWith("sys_"), "sys." & n.Substring(4), n) & "' (not provided by the stand-in).", 208)
             Dim old As String = Nothing
             Dim always As Boolean = key.Contains("database") OrElse key = "sys_master_files"
             If always OrElse Not cache.TryGetValue(key, old) OrElse old <> sig Then todo.Add(key)
@@ -165,6 +171,14 @@ Public Module Catalog
         Dim cols = s.Query_Rows("SELECT m.name, p.cid, p.name, p.type, p.""notnull"", p.dflt_value, p.pk FROM sqlite_master m JOIN pragma_table_info(m.name) p " &
                                 "WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite%' AND substr(m.name,1,2) <> '__' ORDER BY m.name, p.cid")
         Const created As String = "2000-01-01 00:00:00.000"
+        Dim defaults As New Dictionary(Of String, String)
+        For Each o In objs
+            If o.Type = "D" AndAlso o.Parent IsNot Nothing AndAlso o.Extra IsNot Nothing Then defaults(L(o.Parent) & "." & L(o.Extra)) = o.Name
+        Next
+        Dim colIds As New Dictionary(Of String, Integer)
+        For Each cr In cols
+            colIds(L(CStr(cr(0))) & "." & L(CStr(cr(2)))) = CInt(cr(1)) + 1
+        Next
 
         For Each key As String In todo
             Dim rows As New List(Of Object())
@@ -192,9 +206,7 @@ Public Module Catalog
                 Case "sys_default_constraints"
                     For Each o In objs.Where(Function(x) x.Type = "D")
                         Dim colId As Integer = 0
-                        For Each cr In cols
-                            If String.Equals(CStr(cr(0)), o.Parent, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(CStr(cr(2)), o.Extra, StringComparison.OrdinalIgnoreCase) Then colId = CInt(cr(1)) + 1
-                        Next
+                        If o.Parent IsNot Nothing Then colIds.TryGetValue(L(o.Parent) & "." & L(o.Extra), colId)
                         rows.Add(New Object() {L(o.Name), o.Name, L(o.Parent), colId, o.Definition, "D", "DEFAULT_CONSTRAINT", 1})
                     Next
                 Case "sys_key_constraints"
@@ -210,7 +222,7 @@ Public Module Catalog
                         Dim tbl As String = CStr(cr(0))
                         Dim decl As String = If(TypeOf cr(3) Is DBNull, "", CStr(cr(3)))
                         Dim ci As ColumnInfo = Values.Column_From_Declared("", decl)
-                        Dim isId As Integer = If(decl = "Integer", 1, 0)
+                        Dim isId As Integer = If(Is_Identity(decl, cr(6)), 1, 0)
                         Dim nullable As Integer = If(Convert.ToInt64(cr(4)) = 0 AndAlso isId = 0 AndAlso Convert.ToInt64(cr(6)) = 0, 1, 0)
                         Dim baseT As String = SchemaInfo.Base_Type(decl)
                         Dim ml As Integer = SchemaInfo.Max_Length(decl)
@@ -228,9 +240,8 @@ Public Module Catalog
                             Case Else
                                 If key = "sys_identity_columns" AndAlso isId = 0 Then Continue For
                                 Dim dflt As Object = 0
-                                For Each o In objs
-                                    If o.Type = "D" AndAlso String.Equals(o.Parent, tbl, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(o.Extra, CStr(cr(2)), StringComparison.OrdinalIgnoreCase) Then dflt = L(o.Name)
-                                Next
+                                Dim dn As String = Nothing
+                                If defaults.TryGetValue(L(tbl) & "." & L(CStr(cr(2))), dn) Then dflt = L(dn)
                                 rows.Add(New Object() {L(tbl), cr(2), colId, baseT, baseT, ml, prec, scale, nullable, isId, If(decl = "", 1, 0), collation, dflt})
                         End Select
                     Next
@@ -238,7 +249,14 @@ Public Module Catalog
                     For Each tn In {"bigint", "binary", "bit", "char", "date", "datetime", "datetime2", "datetimeoffset", "decimal", "float", "image", "int", "money",
                                     "nchar", "ntext", "numeric", "nvarchar", "real", "smalldatetime", "smallint", "smallmoney", "sql_variant", "sysname", "text", "time",
                                     "timestamp", "tinyint", "uniqueidentifier", "varbinary", "varchar", "xml"}
-                        rows.Add(New Object() {tn, tn, tn, 4, SchemaInfo.Max_Length(tn), 0, 0, 1, 0})
+                        rows.Add(New Object() {tn, tn, tn, 4, SchemaInfo.Max_Length(tn), 0, 0, 1, 0, 0})
+                    Next
+                    For Each o In objs.Where(Function(x) x.Type = "TT")
+                        rows.Add(New Object() {o.Name, "table", L(o.Name), 1, -1, 0, 0, 0, 1, 1})
+                    Next
+                Case "sys_table_types"
+                    For Each o In objs.Where(Function(x) x.Type = "TT")
+                        rows.Add(New Object() {o.Name, "table", L(o.Name), 1, -1, 0, 0, 0, 1, 1, L(o.Name)})
                     Next
                 Case "sys_indexes", "sys_index_columns"
                     Build_Indexes(s, key, objs, cols, rows)
@@ -262,18 +280,18 @@ Public Module Catalog
                     Dim dbs As New List(Of String) From {"master"}
                     For Each f In Directory.GetFiles(Program.DataFolder, "*.sqlite").OrderBy(Function(x) x)
                         Dim n As String = Path.GetFileNameWithoutExtension(f)
-                        If n <> "master" Then dbs.Add(n)
+                        If n <> "master" Then dbs.Add(s.Canonical_Name(n))
                     Next
                     For k As Integer = 0 To dbs.Count - 1
                         Dim id As Integer = If(k = 0, 1, k + 4)
                         Dim file As String = SqlSession.Database_File(dbs(k))
                         If key = "sys_databases" Then
-                            rows.Add(New Object() {dbs(k), id, created, 0, "ONLINE", 150, 0, "MULTI_USER", "SIMPLE"})
+                            rows.Add(New Object() {dbs(k), id, created, 0, "ONLINE", 150, 0, "MULTI_USER", "SIMPLE", Name_Guid(dbs(k)), 0, "SQL_Latin1_General_CP1_CI_AS"})
                         ElseIf key = "sys_sysdatabases" Then
                             rows.Add(New Object() {dbs(k), id, file, created})
                         Else
-                            rows.Add(New Object() {id, 1, dbs(k), file, 0, "ROWS"})
-                            rows.Add(New Object() {id, 2, dbs(k) & "_log", file & "-wal", 1, "LOG"})
+                            rows.Add(New Object() {id, 1, dbs(k), file, 0, "ROWS", Pages(file), -1, 128, "ONLINE"})
+                            rows.Add(New Object() {id, 2, dbs(k) & "_log", file & "-wal", 1, "LOG", Pages(file & "-wal"), -1, 128, "ONLINE"})
                         End If
                     Next
                 Case "information_schema_tables"
@@ -305,13 +323,25 @@ Public Module Catalog
         Next
     End Sub
 
+    ''' <summary>Size of a file in 8 KB pages, as sys.master_files gives it.</summary>
+    Private Function Pages(fileName As String) As Long
+        Return If(IO.File.Exists(fileName), Math.Max(1L, New FileInfo(fileName).Length \ 8192), 0L)
+    End Function
+
+    ''' <summary>A stable GUID for a database name.</summary>
+    Private Function Name_Guid(name As String) As Guid
+        Using md5 As Security.Cryptography.MD5 = Security.Cryptography.MD5.Create()
+            Return New Guid(md5.ComputeHash(Encoding.UTF8.GetBytes(name.ToLowerInvariant())))
+        End Using
+    End Function
+
     Private Sub Build_Indexes(s As SqlSession, key As String, objs As List(Of ObjRow), cols As List(Of Object()), rows As List(Of Object()))
         Dim idx = s.Query_Rows("SELECT m.name, il.name, il.""unique"", il.origin FROM sqlite_master m JOIN pragma_index_list(m.name) il " &
                                "WHERE m.type = 'table' AND m.name NOT LIKE 'sqlite%' AND substr(m.name,1,2) <> '__' ORDER BY m.name, il.seq DESC")
         Dim nextId As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         ' a rowid-alias (identity) primary key has no SQLite index: show it as the clustered index 1
         For Each cr In cols
-            If CStr(If(TypeOf cr(3) Is DBNull, "", cr(3))) = "Integer" Then
+            If Is_Identity(CStr(If(TypeOf cr(3) Is DBNull, "", cr(3))), cr(6)) Then
                 Dim tbl As String = CStr(cr(0))
                 Dim pk As ObjRow = objs.FirstOrDefault(Function(o) o.Type = "PK" AndAlso String.Equals(o.Parent, tbl, StringComparison.OrdinalIgnoreCase))
                 Dim nm As String = If(pk IsNot Nothing, pk.Name, "PK_" & tbl)
@@ -368,14 +398,34 @@ Public Module Catalog
             cmd.ExecuteNonQuery()
         End Using
         If rows.Count = 0 Then Return
-        Using cmd As New SqliteCommand("INSERT INTO temp." & name & " VALUES (" & String.Join(", ", colNames.Select(Function(x, k) "@p" & k)) & ")", c)
-            For Each r In rows
-                cmd.Parameters.Clear()
-                For k As Integer = 0 To colNames.Length - 1
-                    cmd.Parameters.Add(New SqliteParameter("@p" & k, Values.To_Storage(r(k))))
+        Using sp As New SqliteCommand("SAVEPOINT catalog_fill", c)
+            sp.ExecuteNonQuery()
+        End Using
+        ' rows go in as literals, 200 to a statement
+        For start As Integer = 0 To rows.Count - 1 Step 200
+            Dim sb As New StringBuilder("INSERT INTO temp." & name & " VALUES ")
+            For k As Integer = start To Math.Min(rows.Count, start + 200) - 1
+                If k > start Then sb.Append(","c)
+                sb.Append("("c)
+                For x As Integer = 0 To colNames.Length - 1
+                    If x > 0 Then sb.Append(","c)
+                    Dim v As Object = Values.To_Storage(rows(k)(x))
+                    If TypeOf v Is DBNull Then
+                        sb.Append("NULL")
+                    ElseIf TypeOf v Is String Then
+                        sb.Append("'"c).Append(CStr(v).Replace("'", "''")).Append("'"c)
+                    Else
+                        sb.Append(Values.To_Text(v))
+                    End If
                 Next
-                cmd.ExecuteNonQuery()
+                sb.Append(")"c)
             Next
+            Using cmd As New SqliteCommand(sb.ToString(), c)
+                cmd.ExecuteNonQuery()
+            End Using
+        Next
+        Using sp As New SqliteCommand("RELEASE catalog_fill", c)
+            sp.ExecuteNonQuery()
         End Using
     End Sub
 

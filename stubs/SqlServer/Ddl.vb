@@ -32,6 +32,16 @@ Public Module Ddl
                     Case "DATABASE"
                         Dim j As Integer = k + 1
                         s.Create_Database(Lexer.Object_Name(st, j))
+                    Case "TYPE"
+                        ' a user-defined table type is kept by name (sys.table_types, TYPE_ID)
+                        Dim j As Integer = k + 1
+                        Dim name As String = Lexer.Object_Name(st, j)
+                        If j + 1 < st.Count AndAlso st(j).Kw("AS") AndAlso st(j + 1).Kw("TABLE") Then
+                            If s.Object_Type(name) <> "" Then Throw New SqlFailure("There is already an object named '" & name & "' in the database.", 2714)
+                            Keep(s, name, "TT", Nothing, Lexer.Emit(st), "")
+                        Else
+                            Not_Run(s, st)
+                        End If
                     Case Else : Not_Run(s, st)
                 End Select
             Case "ALTER"
@@ -105,6 +115,11 @@ Public Module Ddl
         Next
     End Sub
 
+    ''' <summary>An expression that calls dbo.someFunction(...), which the stand-in keeps without running.</summary>
+    Private Function Calls_User_Function(expr As List(Of Tok)) As Boolean
+        Return Enumerable.Range(0, Math.Max(0, expr.Count - 3)).Any(Function(x) expr(x).Text.Equals("dbo", StringComparison.OrdinalIgnoreCase) AndAlso expr(x + 1).IsOp(".") AndAlso expr(x + 3).IsOp("("))
+    End Function
+
     Private Function Type_Text(item As List(Of Tok), ByRef j As Integer) As String
         Dim t As String = item(j).Text.ToLowerInvariant()
         j += 1
@@ -128,7 +143,14 @@ Public Module Ddl
             For x As Integer = j + 1 To item.Count - 1
                 If item(x).Kw("PERSISTED") Then e = x : Exit For
             Next
-            cd.Sql = Q(cd.Name) & " AS (" & rw.Rewrite(item.GetRange(j + 1, e - j - 1)) & ")"
+            Dim expr As List(Of Tok) = item.GetRange(j + 1, e - j - 1)
+            If Calls_User_Function(expr) Then
+                ' the function is kept by name and not run: the column is there, without values
+                cd.Sql = Q(cd.Name)
+                Program.Log(s.Spid, "  note", "computed column " & table & "." & cd.Name & " calls a kept function; made a plain column")
+            Else
+                cd.Sql = Q(cd.Name) & " AS (" & rw.Rewrite(expr) & ")"
+            End If
             Return cd
         End If
         Dim typeText As String = If(j < item.Count, Type_Text(item, j), "sql_variant")
@@ -153,12 +175,15 @@ Public Module Ddl
                 Dim e As Integer = j + 1
                 If e < item.Count AndAlso item(e).IsOp("(") Then
                     e = Rewriter.Close_Paren(item, e) + 1
+                ElseIf e + 1 < item.Count AndAlso item(e).Kind = TK.Word AndAlso item(e + 1).IsOp("(") Then
+                    e = Rewriter.Close_Paren(item, e + 1) + 1
                 Else
                     If e < item.Count AndAlso item(e).IsOp("-") Then e += 1
                     e += 1
                 End If
                 Dim expr As List(Of Tok) = item.GetRange(j + 1, Math.Min(e, item.Count) - j - 1)
-                parts.Add("DEFAULT (" & rw.Rewrite(expr) & ")")
+                ' a default that calls a user function (kept, not run) is kept by name only
+                If Not Calls_User_Function(expr) Then parts.Add("DEFAULT (" & rw.Rewrite(expr) & ")")
                 Dim dn As String = If(conName, "DF__" & table & "__" & cd.Name)
                 Dim exprText As String = Lexer.Emit(expr)
                 Dim colName As String = cd.Name
@@ -503,7 +528,7 @@ Public Module Ddl
             s.Query_Rows("SELECT * FROM " & Q(name) & " LIMIT 0")
         Catch ex As Exception
             If s.Query_Rows("SELECT 1 FROM sqlite_master WHERE type = 'view' AND name = @p0 COLLATE NOCASE", name).Count > 0 Then s.Run_Raw("DROP VIEW " & Q(name))
-            Program.Log(s.Spid, "  not run", "view " & name & " cannot run on SQLite: " & ex.Message)
+            Program.Log(s.Spid, "  not run", "view " & name & " cannot run on SQLite: " & ex.Message.Replace(vbCr, " ").Replace(vbLf, " "))
             Keep(s, name, "V", Nothing, text, "")
         End Try
     End Sub
@@ -568,6 +593,13 @@ Public Module Ddl
                     End If
                     If s.Query_Rows("SELECT 1 FROM sqlite_master WHERE type = 'view' AND name = @p0 COLLATE NOCASE", name).Count > 0 Then s.Run_Logged("DROP VIEW " & Q(name))
                     Forget(s, name)
+                Case "TYPE"
+                    If s.Object_Type(name) <> "TT" Then
+                        If ifExists Then Continue For
+                        Throw New SqlFailure("Cannot drop the type '" & name & "', because it does not exist or you do not have permission.", 218)
+                    End If
+                    Forget(s, name)
+                    Program.Log(s.Spid, "  ran", "DROP TYPE " & name)
                 Case "PROC", "PROCEDURE", "FUNCTION", "TRIGGER"
                     Dim t As String = s.Object_Type(name)
                     Dim ok As Boolean = If(what = "FUNCTION", t = "FN" OrElse t = "IF" OrElse t = "TF", If(what = "TRIGGER", t = "TR", t = "P"))

@@ -73,8 +73,8 @@ Public Module SqlFunctions
             Case "bit" : Return If(Values.To_Bool(v), 1L, 0L)
             Case "decimal" : Return CDbl(Math.Round(Values.To_Decimal(v), c.Scale))
             Case "float", "real" : Return Values.To_Double(v)
-            Case "datetime" : Return Values.To_Date(v).ToString(Values.DateFormat, Values.Inv)
-            Case "date" : Return Values.To_Date(v).Date.ToString(Values.DateFormat, Values.Inv)
+            Case "datetime" : Return Values.Date_Text(Values.To_Date(v))
+            Case "date" : Return Values.Date_Text(Values.To_Date(v).Date)
             Case "uniqueidentifier" : Return Values.To_Guid(v).ToString("D").ToUpperInvariant()
             Case "varbinary" : Return Values.To_Bytes(v)
             Case Else
@@ -105,7 +105,7 @@ Public Module SqlFunctions
             Case 108, 8 : Return d.ToString("HH:mm:ss", Values.Inv)
             Case 111 : Return d.ToString("yyyy/MM/dd", Values.Inv)
             Case 120, 20 : Return d.ToString("yyyy-MM-dd HH:mm:ss", Values.Inv)
-            Case 121, 21, 23 : Return If(style = 23, d.ToString("yyyy-MM-dd", Values.Inv), d.ToString(Values.DateFormat, Values.Inv))
+            Case 121, 21, 23 : Return If(style = 23, d.ToString("yyyy-MM-dd", Values.Inv), Values.Date_Text(d))
             Case 126 : Return d.ToString("yyyy-MM-ddTHH:mm:ss.fff", Values.Inv)
             Case Else : Return d.ToString("MMM d yyyy h:mmtt", Values.Inv)
         End Select
@@ -133,7 +133,7 @@ End Class
 Public Class F_GetDate
     Inherits SqliteFunction
     Public Overrides Function Invoke(args As Object()) As Object
-        Return DateTime.Now.ToString(Values.DateFormat, Values.Inv)
+        Return Values.Date_Text(DateTime.Now)
     End Function
 End Class
 
@@ -141,7 +141,7 @@ End Class
 Public Class F_SysDateTime
     Inherits SqliteFunction
     Public Overrides Function Invoke(args As Object()) As Object
-        Return DateTime.Now.ToString(Values.DateFormat, Values.Inv)
+        Return Values.Date_Text(DateTime.Now)
     End Function
 End Class
 
@@ -149,7 +149,7 @@ End Class
 Public Class F_GetUtcDate
     Inherits SqliteFunction
     Public Overrides Function Invoke(args As Object()) As Object
-        Return DateTime.UtcNow.ToString(Values.DateFormat, Values.Inv)
+        Return Values.Date_Text(DateTime.UtcNow)
     End Function
 End Class
 
@@ -238,7 +238,7 @@ Public Class F_DateAdd
     Inherits SqliteFunction
     Public Overrides Function Invoke(args As Object()) As Object
         If SqlFunctions.IsNull(args(1)) OrElse SqlFunctions.IsNull(args(2)) Then Return DBNull.Value
-        Return SqlFunctions.Add_Part(CStr(args(0)), Values.To_Double(args(1)), Values.To_Date(args(2))).ToString(Values.DateFormat, Values.Inv)
+        Return Values.Date_Text(SqlFunctions.Add_Part(CStr(args(0)), Values.To_Double(args(1)), Values.To_Date(args(2))))
     End Function
 End Class
 

@@ -28,13 +28,32 @@ Public Class Rewriter
     Public Function Transform(toks As List(Of Tok)) As List(Of Tok)
         Dim t As List(Of Tok) = Normalize(toks, 0, toks.Count)
         Do_Top(t)
+        Do_Offset(t)
         Do_Concat(t)
         Return t
     End Function
 
+    ''' <summary>OFFSET n ROWS [FETCH NEXT m ROWS ONLY] becomes LIMIT m OFFSET n.</summary>
+    Private Shared Sub Do_Offset(t As List(Of Tok))
+        For k As Integer = 0 To t.Count - 3
+            If Not (t(k).Kw("OFFSET") AndAlso t(k + 2).Kw("ROWS", "ROW")) Then Continue For
+            Dim n As Tok = t(k + 1)
+            Dim e As Integer = k + 3
+            Dim lim As Tok = New Tok(TK.Num, "-1")
+            If e + 4 < t.Count AndAlso t(e).Kw("FETCH") AndAlso t(e + 3).Kw("ROWS", "ROW") AndAlso t(e + 4).Kw("ONLY") Then
+                lim = t(e + 2)
+                e += 5
+            End If
+            t.RemoveRange(k, e - k)
+            t.InsertRange(k, {W("LIMIT"), lim, W("OFFSET"), n})
+            Exit For
+        Next
+    End Sub
+
     ''' <summary>Statement-level forms of INSERT/UPDATE/DELETE, then Transform.</summary>
     Public Function Rewrite_Dml(st As List(Of Tok)) As String
         Dim toks As New List(Of Tok)(st)
+        Do_Apply(toks)
         Select Case toks(0).Up
             Case "INSERT"
                 If toks.Count > 1 AndAlso toks(1).Kw("TOP") Then Remove_Top_Arg(toks, 1)
@@ -67,7 +86,20 @@ Public Class Rewriter
                 ' DELETE FROM target FROM source ... -> DELETE FROM table WHERE rowid IN (SELECT target.rowid FROM source ...)
                 Dim k As Integer = 2
                 Dim target As String = Lexer.Object_Name(toks, k)
-                If k < toks.Count AndAlso toks(k).Kw("FROM") Then
+                If k < toks.Count AndAlso toks(k).Kw("FROM") AndAlso k + 2 < toks.Count AndAlso toks(k + 1).IsOp("(") AndAlso toks(k + 2).Kw("SELECT") Then
+                    ' DELETE t FROM (SELECT TOP n * FROM table WHERE ...) t
+                    Dim c As Integer = Close_Paren(toks, k + 1)
+                    Dim inner As List(Of Tok) = toks.GetRange(k + 2, c - k - 2)
+                    Dim fi As Integer = SqlSession.Top_Level_Index(inner, "FROM")
+                    Dim x As Integer = fi + 1
+                    Dim table As String = Lexer.Object_Name(inner, x)
+                    Dim nt As New List(Of Tok) From {W("DELETE"), W("FROM"), New Tok(TK.Quoted, table), W("WHERE"), W("rowid"), W("IN"), O("("), W("SELECT")}
+                    If inner(1).Kw("TOP") Then nt.AddRange(inner.GetRange(1, If(inner(2).IsOp("("), Close_Paren(inner, 2), 2)))
+                    nt.Add(W("rowid"))
+                    nt.AddRange(inner.GetRange(fi, inner.Count - fi))
+                    nt.Add(O(")"))
+                    toks = nt
+                ElseIf k < toks.Count AndAlso toks(k).Kw("FROM") Then
                     Dim src As List(Of Tok) = toks.GetRange(k + 1, toks.Count - k - 1)
                     Dim table As String = Alias_Table(src, target)
                     Dim nt As New List(Of Tok) From {New Tok(TK.Word, "DELETE"), New Tok(TK.Word, "FROM"), New Tok(TK.Quoted, table),
@@ -96,9 +128,156 @@ Public Class Rewriter
                         k += 1
                     End While
                 End If
+                Update_From(toks)
         End Select
         Return Rewrite(toks)
     End Function
+
+    ''' <summary>OUTER/CROSS APPLY (SELECT TOP 1 a, b FROM ... ) x: each x.a becomes a scalar subquery.</summary>
+    Private Shared Sub Do_Apply(toks As List(Of Tok))
+        Do
+            Dim a As Integer = -1
+            For k As Integer = 0 To toks.Count - 3
+                If toks(k).Kw("OUTER", "CROSS") AndAlso toks(k + 1).Kw("APPLY") AndAlso toks(k + 2).IsOp("(") Then
+                    a = k
+                    Exit For
+                End If
+            Next
+            If a < 0 Then Exit Do
+            Dim open As Integer = a + 2
+            Dim close As Integer = Close_Paren(toks, open)
+            Dim e As Integer = close + 1
+            If e < toks.Count AndAlso toks(e).Kw("AS") Then e += 1
+            Dim aliasName As String = toks(e).Text
+            e += 1
+            Dim inner As List(Of Tok) = toks.GetRange(open + 1, close - open - 1)
+            Dim p As Integer = 1
+            Dim top As New List(Of Tok) From {W("TOP"), New Tok(TK.Num, "1")}
+            If inner(p).Kw("TOP") Then
+                Dim te As Integer = If(inner(p + 1).IsOp("("), Close_Paren(inner, p + 1) + 1, p + 2)
+                top = inner.GetRange(p, te - p)
+                p = te
+            End If
+            Dim fromIdx As Integer = SqlSession.Top_Level_Index(inner, "FROM", p)
+            Dim rest As List(Of Tok) = inner.GetRange(fromIdx, inner.Count - fromIdx)
+            Dim map As New Dictionary(Of String, List(Of Tok))(StringComparer.OrdinalIgnoreCase)
+            For Each it In Split_Args(inner, p, fromIdx)
+                If it.Count = 0 Then Continue For
+                Dim name As String = it(it.Count - 1).Text
+                Dim expr As List(Of Tok) = it
+                If it.Count >= 3 AndAlso it(it.Count - 2).Kw("AS") Then expr = it.GetRange(0, it.Count - 2)
+                Dim sq As New List(Of Tok) From {O("("), W("SELECT")}
+                sq.AddRange(top)
+                sq.AddRange(expr)
+                sq.AddRange(rest)
+                sq.Add(O(")"))
+                map(name) = sq
+            Next
+            toks.RemoveRange(a, e - a)
+            For k As Integer = toks.Count - 3 To 0 Step -1
+                If toks(k).IsName AndAlso String.Equals(toks(k).Text, aliasName, StringComparison.OrdinalIgnoreCase) AndAlso toks(k + 1).IsOp(".") AndAlso map.ContainsKey(toks(k + 2).Text) Then
+                    Dim sq As New List(Of Tok)(map(toks(k + 2).Text))
+                    ' in the select list the column keeps its name
+                    If k > 0 AndAlso (toks(k - 1).Kw("SELECT") OrElse toks(k - 1).IsOp(",")) AndAlso (k + 3 >= toks.Count OrElse toks(k + 3).IsOp(",") OrElse toks(k + 3).Kw("FROM")) Then
+                        sq.Add(W("AS"))
+                        sq.Add(New Tok(TK.Quoted, toks(k + 2).Text))
+                    End If
+                    toks.RemoveRange(k, 3)
+                    toks.InsertRange(k, sq)
+                End If
+            Next
+        Loop
+    End Sub
+
+    ''' <summary>UPDATE alias SET ... FROM table AS alias JOIN ...: SQLite names the target only once, after UPDATE.</summary>
+    Private Shared Sub Update_From(toks As List(Of Tok))
+        Dim s As Integer = SqlSession.Top_Level_Index(toks, "SET")
+        Dim f As Integer = SqlSession.Top_Level_Index(toks, "FROM", Math.Max(s, 0))
+        If s < 0 OrElse f < 0 Then Return
+        Dim wIdx As Integer = SqlSession.Top_Level_Index(toks, "WHERE", f)
+        Dim fromEnd As Integer = If(wIdx > 0, wIdx, toks.Count)
+        If toks(fromEnd - 1).IsOp(";") Then fromEnd -= 1
+        Dim k0 As Integer = 1
+        Dim target As String = Lexer.Object_Name(toks, k0)
+        ' split the FROM list into segments: [joiner] table [alias] [ON cond]
+        Dim segs As New List(Of List(Of Tok))
+        Dim cur As New List(Of Tok)
+        Dim depth As Integer = 0
+        For j As Integer = f + 1 To fromEnd - 1
+            Dim t As Tok = toks(j)
+            If t.IsOp("(") Then depth += 1
+            If t.IsOp(")") Then depth -= 1
+            Dim starts As Boolean = depth = 0 AndAlso (t.IsOp(",") OrElse (t.Kw("INNER", "LEFT", "RIGHT", "FULL", "CROSS", "JOIN") AndAlso Not (cur.Count > 0 AndAlso cur(cur.Count - 1).Kw("INNER", "LEFT", "RIGHT", "FULL", "OUTER", "CROSS"))))
+            If starts AndAlso cur.Count > 0 Then
+                segs.Add(cur)
+                cur = New List(Of Tok)
+            End If
+            cur.Add(t)
+        Next
+        If cur.Count > 0 Then segs.Add(cur)
+        Dim hit As Integer = -1
+        Dim realTable As String = Nothing
+        Dim conds As New List(Of List(Of Tok))
+        For i As Integer = 0 To segs.Count - 1
+            Dim sg As List(Of Tok) = segs(i)
+            Dim p As Integer = 0
+            While p < sg.Count AndAlso (sg(p).IsOp(",") OrElse sg(p).Kw("INNER", "LEFT", "RIGHT", "FULL", "OUTER", "CROSS", "JOIN"))
+                p += 1
+            End While
+            If p >= sg.Count OrElse Not sg(p).IsName Then Continue For
+            Dim q As Integer = p
+            Dim tbl As String = Lexer.Object_Name(sg, q)
+            If q < sg.Count AndAlso sg(q).Kw("AS") Then q += 1
+            Dim al As String = If(q < sg.Count AndAlso sg(q).IsName AndAlso Not sg(q).Kw("ON"), sg(q).Text, tbl)
+            If String.Equals(al, target, StringComparison.OrdinalIgnoreCase) Then
+                hit = i
+                realTable = tbl
+                Dim onIdx As Integer = sg.FindIndex(Function(x) x.Kw("ON"))
+                If onIdx > 0 Then conds.Add(sg.GetRange(onIdx + 1, sg.Count - onIdx - 1))
+                Exit For
+            End If
+        Next
+        If hit < 0 Then Return
+        segs.RemoveAt(hit)
+        If hit = 0 AndAlso segs.Count > 0 Then
+            ' the next table becomes the first of the FROM list
+            Dim sg As List(Of Tok) = segs(0)
+            Dim onIdx As Integer = sg.FindIndex(Function(x) x.Kw("ON"))
+            If onIdx > 0 Then
+                conds.Add(sg.GetRange(onIdx + 1, sg.Count - onIdx - 1))
+                sg = sg.GetRange(0, onIdx)
+            End If
+            While sg.Count > 0 AndAlso (sg(0).IsOp(",") OrElse sg(0).Kw("INNER", "LEFT", "RIGHT", "FULL", "OUTER", "CROSS", "JOIN"))
+                sg.RemoveAt(0)
+            End While
+            segs(0) = sg
+        End If
+        Dim nt As New List(Of Tok) From {W("UPDATE"), New Tok(TK.Quoted, realTable)}
+        If Not String.Equals(realTable, target, StringComparison.OrdinalIgnoreCase) Then
+            nt.Add(W("AS"))
+            nt.Add(New Tok(TK.Quoted, target))
+        End If
+        nt.AddRange(toks.GetRange(s, f - s))
+        If segs.Count > 0 Then
+            nt.Add(W("FROM"))
+            For Each sg In segs
+                nt.AddRange(sg)
+            Next
+        End If
+        Dim whereParts As New List(Of List(Of Tok))(conds)
+        If wIdx > 0 Then whereParts.Add(toks.GetRange(wIdx + 1, toks.Count - wIdx - 1).Where(Function(x) Not x.IsOp(";")).ToList())
+        If whereParts.Count > 0 Then
+            nt.Add(W("WHERE"))
+            For i As Integer = 0 To whereParts.Count - 1
+                If i > 0 Then nt.Add(W("AND"))
+                nt.Add(O("("))
+                nt.AddRange(whereParts(i))
+                nt.Add(O(")"))
+            Next
+        End If
+        toks.Clear()
+        toks.AddRange(nt)
+    End Sub
 
     Private Shared Sub Remove_Top_Arg(toks As List(Of Tok), p As Integer)
         Dim e As Integer = p + 2
@@ -193,8 +372,21 @@ Public Class Rewriter
                         Exit While
                     End If
                 End While
+                ' [db.]dbo.table[.column], db..table: the database and schema parts go
+                Dim schemaAt As Integer = -1
+                For x As Integer = 0 To parts.Count - 2
+                    If parts(x) Is Nothing OrElse parts(x).Text.Equals("dbo", StringComparison.OrdinalIgnoreCase) Then
+                        schemaAt = x
+                        Exit For
+                    End If
+                Next
+                If schemaAt >= 0 Then
+                    parts = parts.GetRange(schemaAt + 1, parts.Count - schemaAt - 1)
+                ElseIf parts.Count >= 3 AndAlso Not (parts(0).Text.Equals("sys", StringComparison.OrdinalIgnoreCase) OrElse parts(parts.Count - 2).Text.Equals("sys", StringComparison.OrdinalIgnoreCase)) Then
+                    parts = parts.GetRange(parts.Count - 2, 2)
+                End If
                 Dim last As Tok = parts(parts.Count - 1)
-                Dim up0 As String = parts(0).Text.ToUpperInvariant()
+                Dim up0 As String = If(parts(0) Is Nothing, "", parts(0).Text.ToUpperInvariant())
                 Dim prevPart As Tok = If(parts.Count >= 2, parts(parts.Count - 2), Nothing)
                 Dim prevUp As String = If(prevPart Is Nothing, "", prevPart.Text.ToUpperInvariant())
                 If parts.Count >= 2 AndAlso (up0 = "SYS" OrElse prevUp = "SYS") AndAlso last.IsName Then
@@ -207,7 +399,7 @@ Public Class Rewriter
                     Dim c As String = "information_schema_" & last.Text.ToLowerInvariant()
                     Catalog.Add(c)
                     out.Add(W(c))
-                ElseIf parts.Count >= 3 OrElse prevPart Is Nothing OrElse prevUp = "DBO" Then
+                ElseIf parts.Count = 1 Then
                     Dim c As String = If(last.IsName, Catalog_Word(last.Text), Nothing)
                     If c IsNot Nothing Then
                         Catalog.Add(c)
@@ -216,7 +408,7 @@ Public Class Rewriter
                         out.Add(last)
                     End If
                 Else
-                    out.Add(parts(0))
+                    out.Add(parts(parts.Count - 2))
                     out.Add(O("."))
                     out.Add(last)
                 End If
@@ -301,6 +493,11 @@ Public Class Rewriter
                             out.Add(O(")"))
                         End If
                         out.Add(O(")"))
+                    Case "TYPE_ID"
+                        Catalog.Add("sys_types")
+                        out.AddRange({O("("), W("SELECT"), W("user_type_id"), W("FROM"), W("sys_types"), W("WHERE"), W("user_type_id"), O("="), W("TSQL_OBJNAME"), O("(")})
+                        out.AddRange(Transform(args(0)))
+                        out.AddRange({O(")"), O(")")})
                     Case "OBJECT_NAME"
                         Catalog.Add("sys_objects")
                         out.AddRange({O("("), W("SELECT"), W("name"), W("FROM"), W("sys_objects"), W("WHERE"), W("object_id"), O("="), O("(")})
@@ -452,9 +649,15 @@ Public Class Rewriter
                     arg = New List(Of Tok) From {t(p + 1)}
                     e = p + 2
                 End If
-                If e < t.Count AndAlso t(e).Kw("PERCENT") Then e += 1
+                Dim percent As Boolean = e < t.Count AndAlso t(e).Kw("PERCENT")
+                If percent Then e += 1
                 If e + 1 < t.Count AndAlso t(e).Kw("WITH") AndAlso t(e + 1).Kw("TIES") Then e += 2
                 t.RemoveRange(p, e - p)
+                ' TOP n PERCENT (views write TOP 100 PERCENT) sets no limit here
+                If percent Then
+                    found = True
+                    Exit For
+                End If
                 Dim depth As Integer = 0
                 Dim ins As Integer = t.Count
                 For j As Integer = p To t.Count - 1
@@ -560,8 +763,18 @@ Public Class Rewriter
         Return False
     End Function
 
-    Private Shared Function Stringy_Call(t As List(Of Tok), f As Integer) As Boolean
+    Private Function Stringy_Call(t As List(Of Tok), f As Integer) As Boolean
         If StringFuncs.Contains(t(f).Up) Then Return True
+        If t(f).Kw("IFNULL", "COALESCE", "NULLIF", "IIF") AndAlso f + 1 < t.Count Then
+            ' stringy when one of its arguments is
+            Dim close As Integer = Close_Paren(t, f + 1)
+            Dim depth As Integer = 0
+            For k As Integer = f + 2 To close - 1
+                If t(k).IsOp("(") Then depth += 1
+                If t(k).IsOp(")") Then depth -= 1
+                If depth = 0 AndAlso (t(k).Kind = TK.Str OrElse (t(k).IsName AndAlso Not t(k).Kw("NULL") AndAlso Text_Column(t(k).Text))) Then Return True
+            Next
+        End If
         If t(f).Up = "TSQL_CONVERT" AndAlso f + 2 < t.Count AndAlso t(f + 2).Kind = TK.Str Then
             Return Values.Column_From_Declared("", t(f + 2).Text).SqlType = "nvarchar"
         End If

@@ -15,6 +15,7 @@ Public Class SqlSession
     Private m_TranConn As SqliteConnection
     Private m_NoCount As Boolean
     Private m_FmtOnly As Boolean
+    Private m_BrowseInfo As Boolean
     Private m_Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
     Private m_LastRowCount As Long
     Private m_BulkTable As String
@@ -44,19 +45,59 @@ Public Class SqlSession
         Return name.Equals("master", StringComparison.OrdinalIgnoreCase) OrElse File.Exists(Database_File(name))
     End Function
 
+    Private m_LoginDatabase As String
+
+    ''' <summary>What sp_reset_connection does for a pooled connection: options off, the login's database again.</summary>
+    Public Sub Reset_Connection()
+        m_NoCount = False
+        m_FmtOnly = False
+        m_BrowseInfo = False
+        If m_TranDepth > 0 Then
+            Try
+                Rollback_Transaction("connection reset")
+            Catch
+            End Try
+        End If
+        If m_LoginDatabase IsNot Nothing AndAlso Database_Exists(m_LoginDatabase) Then Use_Database(m_LoginDatabase)
+        Program.Log(m_Spid, "reset", "pooled connection reset to " & Database)
+    End Sub
+
+    Public Sub Login_Database(name As String)
+        Use_Database(name)
+        m_LoginDatabase = Database
+    End Sub
+
     Public Sub Use_Database(name As String)
         If Not Database_Exists(name) Then Throw New SqlFailure("Database '" & name & "' does not exist. Make sure that the name is entered correctly.", 911)
-        Database = name
+        Database = Canonical_Name(name)
         Conn()
     End Sub
+
+    ''' <summary>A database's name as it was created (files are named in lower case); master keeps them in __databases.</summary>
+    Public Function Canonical_Name(name As String) As String
+        Dim m As SqliteConnection = Conn_For("master")
+        Raw(m, "CREATE TABLE IF NOT EXISTS __databases (name TEXT PRIMARY KEY COLLATE NOCASE)")
+        Dim rows = Query(m, "SELECT name FROM __databases WHERE name = @p0", name)
+        Return If(rows.Count > 0, CStr(rows(0)(0)), name)
+    End Function
 
     Public Function Conn() As SqliteConnection
         Return Conn_For(Database)
     End Function
 
-    Private Function Conn_For(db As String) As SqliteConnection
+    ' A database dropped (and perhaps made again) by one session: the others reopen its file.
+    Private Shared ReadOnly m_Generation As New System.Collections.Concurrent.ConcurrentDictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly m_OpenedGeneration As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
+
+    Private Function Conn_For(db As String, Optional create As Boolean = False) As SqliteConnection
         Dim c As SqliteConnection = Nothing
-        If m_Conns.TryGetValue(db, c) Then Return c
+        Dim gen As Integer = m_Generation.GetOrAdd(db, 0)
+        If m_Conns.TryGetValue(db, c) Then
+            If m_OpenedGeneration(db) = gen Then Return c
+            Forget(db)
+        End If
+        If Not create AndAlso Not Database_Exists(db) Then Throw New SqlFailure("Database '" & db & "' does not exist. Make sure that the name is entered correctly.", 911)
+        m_OpenedGeneration(db) = gen
         c = New SqliteConnection("Data Source=" & Database_File(db) & ";Version=3;BinaryGUID=False;Journal Mode=WAL;Default Timeout=30;")
         c.Open()
         Raw(c, "PRAGMA busy_timeout=20000")
@@ -133,7 +174,7 @@ Public Class SqlSession
 
     Public Sub Begin_Transaction(why As String)
         If m_TranDepth = 0 Then
-            Raw(Conn(), "BEGIN")
+            Raw(Conn(), "BEGIN IMMEDIATE")
             m_TranConn = Conn()
             TransactionNumber += 1
         End If
@@ -242,7 +283,7 @@ Public Class SqlSession
         Dim sql As String = "INSERT INTO " & Q(m_BulkTable) & " (" & String.Join(", ", cols.Select(Function(c) Q(c.Name))) & ") VALUES (" &
             String.Join(", ", Enumerable.Range(0, cols.Count).Select(Function(k) "@p" & k)) & ")"
         Dim own As Boolean = m_TranDepth = 0
-        If own Then Raw(Conn(), "BEGIN")
+        If own Then Raw(Conn(), "BEGIN IMMEDIATE")
         Try
             For Each r As Object() In rows
                 Raw(Conn(), sql, r)
@@ -261,7 +302,7 @@ Public Class SqlSession
 
     Private Shared ReadOnly StartWords As New HashSet(Of String)(New String() {"SELECT", "INSERT", "UPDATE", "DELETE", "SET", "CREATE", "DROP", "ALTER",
         "DECLARE", "IF", "WHILE", "EXEC", "EXECUTE", "PRINT", "BEGIN", "COMMIT", "ROLLBACK", "USE", "TRUNCATE", "RETURN", "RAISERROR", "GRANT",
-        "WITH", "MERGE", "GO", "DBCC", "CHECKPOINT", "DENY", "REVOKE", "SAVE", "THROW", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "BREAK", "CONTINUE"})
+        "WITH", "MERGE", "GO", "DBCC", "CHECKPOINT", "DENY", "REVOKE", "SAVE", "THROW", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "BREAK", "CONTINUE", "WAITFOR", "RECONFIGURE"})
 
     Private Sub Exec_Range(toks As List(Of Tok), ByRef i As Integer, endIdx As Integer, outs As List(Of Outcome))
         While i < endIdx
@@ -413,7 +454,7 @@ Public Class SqlSession
             If k < endIdx AndAlso toks(k).Kw("PROC", "PROCEDURE", "FUNCTION", "TRIGGER", "VIEW") Then Return endIdx
         End If
         Dim depth As Integer = 0, caseDepth As Integer = 0
-        Dim seenValues As Boolean = False, seenSet As Boolean = False, seenMain As Boolean = False
+        Dim seenValues As Boolean = False, seenSet As Boolean = False, seenMain As Boolean = False, seenVerb As Boolean = False
         For j As Integer = i + 1 To endIdx - 1
             Dim t As Tok = toks(j)
             If t.IsOp("(") Then depth += 1 : Continue For
@@ -449,7 +490,9 @@ Public Class SqlSession
                         (first = "WITH" AndAlso seenMain AndAlso Not seenSet)
                     seenSet = True
                 Case "DROP", "ALTER"
-                    cont = first = "ALTER"
+                    ' ALTER TABLE t DROP COLUMN / ALTER COLUMN: one verb per ALTER TABLE
+                    cont = first = "ALTER" AndAlso toks(i + 1).Kw("TABLE") AndAlso Not seenVerb
+                    seenVerb = True
                 Case "EXEC", "EXECUTE"
                     cont = first = "INSERT" OrElse prev = "GRANT" OrElse prev = "DENY" OrElse prev = "REVOKE" OrElse prev = ","
                 Case "WITH"
@@ -459,7 +502,7 @@ Public Class SqlSession
                 Case "CLOSE", "OPEN"
                     cont = first = "ALTER" OrElse prev = "SET"
                 Case "BEGIN", "COMMIT", "ROLLBACK", "SAVE"
-                    cont = False
+                    cont = prev = "WITH"
             End Select
             If Not cont Then Return j
         Next
@@ -522,8 +565,15 @@ Public Class SqlSession
             Program.Log(m_Spid, "  error", ex.Message & " <- " & text)
             Throw
         Catch ex As SqliteException
-            Program.Log(m_Spid, "  error", ex.Message & " <- " & text)
-            Throw New SqlFailure(Sqlite_Message(ex), 50000)
+            Dim m As String = ex.Message.Replace(vbCr, " ").Replace(vbLf, " ")
+            If Beyond_Sqlite(m) Then
+                ' a statement the stand-in cannot run after rewriting is answered as done, with no rows
+                Program.Log(m_Spid, "  not run", "SQLite cannot run it (" & m & "); answered as done <- " & text)
+                outs.Add(New Outcome)
+                Return
+            End If
+            Program.Log(m_Spid, "  error", m & " <- " & text)
+            Throw New SqlFailure(Sqlite_Message(ex), Sqlite_Number(m))
         Catch ex As ReturnSignal
             Throw
         Catch ex As Exception
@@ -532,12 +582,39 @@ Public Class SqlSession
         End Try
     End Sub
 
+    ''' <summary>True for T-SQL that SQLite cannot follow (syntax, functions, objects kept without running).</summary>
+    Private Function Beyond_Sqlite(m As String) As Boolean
+        If m.Contains("syntax error") OrElse m.Contains("no such function") OrElse m.Contains("unrecognized token") OrElse
+           m.Contains("wrong number of arguments") OrElse m.Contains("not supported") OrElse m.Contains("misuse") Then Return True
+        Dim p As Integer = m.IndexOf("no such table: ", StringComparison.Ordinal)
+        If p >= 0 Then
+            Dim name As String = m.Substring(p + 15).Trim()
+            If name.Contains(".") Then name = name.Substring(name.LastIndexOf("."c) + 1)
+            Dim t As String = Object_Type(name)
+            Return t <> "" AndAlso t <> "U"
+        End If
+        Return False
+    End Function
+
+    Private Shared Function Sqlite_Number(m As String) As Integer
+        If m.Contains("UNIQUE constraint failed") Then Return 2627
+        If m.Contains("NOT NULL constraint failed") Then Return 515
+        If m.Contains("no such table") Then Return 208
+        If m.Contains("no such column") Then Return 207
+        If m.Contains("already exists") Then Return 2714
+        Return 50000
+    End Function
+
     Private Shared Function Sqlite_Message(ex As SqliteException) As String
-        Dim m As String = ex.Message.Replace(vbCr, " ").Replace(vbLf, " ")
-        If m.Contains("UNIQUE constraint failed") Then Return "Violation of PRIMARY KEY or UNIQUE constraint. Cannot insert duplicate key. (" & m & ")"
-        If m.Contains("NOT NULL constraint failed") Then Return "Cannot insert the value NULL into column; column does not allow nulls. (" & m & ")"
-        If m.Contains("no such table") Then Return "Invalid object name. (" & m & ")"
-        If m.Contains("no such column") Then Return "Invalid column name. (" & m & ")"
+        Dim m As String = ex.Message.Replace(vbCr, " ").Replace(vbLf, " ").Replace("SQLite error", "").Trim()
+        Dim After = Function(key As String) m.Substring(m.IndexOf(key, StringComparison.Ordinal) + key.Length).Trim()
+        If m.Contains("no such table: ") Then Return "Invalid object name '" & After("no such table: ").Replace("main.", "") & "'."
+        If m.Contains("no such column: ") Then Return "Invalid column name '" & After("no such column: ") & "'."
+        If m.Contains("UNIQUE constraint failed: ") Then Return "Violation of PRIMARY KEY or UNIQUE KEY constraint. Cannot insert duplicate key (" & After("UNIQUE constraint failed: ") & ")."
+        If m.Contains("NOT NULL constraint failed: ") Then
+            Dim tc As String() = After("NOT NULL constraint failed: ").Split("."c)
+            Return "Cannot insert the value NULL into column '" & tc(tc.Length - 1) & "', table '" & tc(0) & "'; column does not allow nulls. INSERT fails."
+        End If
         If m.Contains("already exists") Then Return "There is already an object with that name in the database. (" & m & ")"
         Return m
     End Function
@@ -576,7 +653,7 @@ Public Class SqlSession
                 Exec_Exec(st, outs)
             Case "CREATE", "ALTER", "DROP", "TRUNCATE"
                 Ddl.Execute(Me, st, outs)
-            Case "GRANT", "DENY", "REVOKE", "DBCC", "CHECKPOINT", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "MERGE"
+            Case "GRANT", "DENY", "REVOKE", "DBCC", "CHECKPOINT", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "MERGE", "WAITFOR", "RECONFIGURE"
                 Program.Log(m_Spid, "  not run", Lexer.Emit(st) & " (answered as done)")
                 outs.Add(New Outcome)
             Case "INSERT"
@@ -622,8 +699,9 @@ Public Class SqlSession
         Select Case opt
             Case "NOCOUNT" : m_NoCount = onOff
             Case "FMTONLY" : m_FmtOnly = onOff
+            Case "NO_BROWSETABLE" : m_BrowseInfo = onOff
         End Select
-        Program.Log(m_Spid, "  ran", Lexer.Emit(st) & If(opt = "NOCOUNT" OrElse opt = "FMTONLY", "", " (no effect here)"))
+        Program.Log(m_Spid, "  ran", Lexer.Emit(st) & If(opt = "NOCOUNT" OrElse opt = "FMTONLY" OrElse opt = "NO_BROWSETABLE", "", " (no effect here)"))
     End Sub
 
     Private Sub Exec_Declare(st As List(Of Tok))
@@ -833,6 +911,14 @@ Public Class SqlSession
                         End Try
                         decls.Add(decl)
                     Next
+                    Dim browse As DataTable = Nothing
+                    If m_BrowseInfo Then
+                        Try
+                            browse = rd.GetSchemaTable()
+                        Catch ex As Exception
+                            Program.Log(m_Spid, "  note", "no browse information: " & ex.Message)
+                        End Try
+                    End If
                     While rd.Read()
                         Dim r(rd.FieldCount - 1) As Object
                         For i As Integer = 0 To rd.FieldCount - 1
@@ -842,10 +928,17 @@ Public Class SqlSession
                     End While
                     For i As Integer = 0 To rd.FieldCount - 1
                         Dim c As ColumnInfo = Values.Column_From_Declared(rd.GetName(i), decls(i))
-                        c.IsIdentity = decls(i) = "Integer"
+                        c.IsIdentity = String.Equals(decls(i), "INTEGER", StringComparison.OrdinalIgnoreCase)
                         Values.Fit_Column(c, rs.Rows, i)
+                        If browse IsNot Nothing AndAlso i < browse.Rows.Count Then
+                            Dim br As DataRow = browse.Rows(i)
+                            If Not IsDBNull(br("BaseTableName")) AndAlso CStr(br("BaseTableName")).Length > 0 Then c.BaseTable = CStr(br("BaseTableName"))
+                            If Not IsDBNull(br("BaseColumnName")) Then c.BaseColumn = CStr(br("BaseColumnName"))
+                            c.IsKey = Not IsDBNull(br("IsKey")) AndAlso CBool(br("IsKey"))
+                        End If
                         rs.Columns.Add(c)
                     Next
+                    rs.BrowseInfo = browse IsNot Nothing
                     o.Result = rs
                     o.RowCount = rs.Rows.Count
                 End If
@@ -881,7 +974,9 @@ Public Class SqlSession
 
     Public Sub Create_Database(name As String)
         If Database_Exists(name) Then Throw New SqlFailure("Database '" & name & "' already exists. Choose a different database name.", 1801)
-        Conn_For(name)
+        Conn_For(name, True)
+        Canonical_Name(name)
+        Raw(Conn_For("master"), "INSERT OR REPLACE INTO __databases (name) VALUES (@p0)", name)
         Program.Log(m_Spid, "  ran", "CREATE DATABASE " & name & " -> " & Database_File(name))
     End Sub
 
@@ -889,6 +984,9 @@ Public Class SqlSession
         If Not Database_Exists(name) OrElse name.Equals("master", StringComparison.OrdinalIgnoreCase) Then Throw New SqlFailure("Cannot drop the database '" & name & "', because it does not exist or you do not have permission.", 3701)
         If Database.Equals(name, StringComparison.OrdinalIgnoreCase) Then Throw New SqlFailure("Cannot drop database """ & name & """ because it is currently in use.", 3702)
         Forget(name)
+        m_Generation.AddOrUpdate(name, 1, Function(k, v) v + 1)
+        Canonical_Name(name)
+        Raw(Conn_For("master"), "DELETE FROM __databases WHERE name = @p0", name)
         SqliteConnection.ClearAllPools()
         For Each suffix In {"", "-wal", "-shm", "-journal"}
             If File.Exists(Database_File(name) & suffix) Then File.Delete(Database_File(name) & suffix)

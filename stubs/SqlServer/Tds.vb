@@ -11,6 +11,10 @@ Public Class ColumnInfo
     Public Precision As Byte = 18
     Public Scale As Byte = 0
     Public IsIdentity As Boolean
+    ''' <summary>Browse information (SET NO_BROWSETABLE ON, for SqlCommandBuilder): base table and column, key.</summary>
+    Public BaseTable As String
+    Public BaseColumn As String
+    Public IsKey As Boolean
     Public Sub New()
     End Sub
     Public Sub New(name As String, sqlType As String)
@@ -21,6 +25,7 @@ End Class
 
 Public Class ResultSet
     Public Columns As New List(Of ColumnInfo)
+    Public BrowseInfo As Boolean
     Public Rows As New List(Of Object())
 End Class
 
@@ -120,6 +125,8 @@ Public Class TdsSession
             Dim h As Byte() = Read_Exact(8)
             If h Is Nothing Then Return Nothing
             type = h(0)
+            ' RESETCONNECTION / RESETCONNECTIONSKIPTRAN: a pooled connection taken again
+            If ms.Length = 0 AndAlso (h(1) And &H18) <> 0 Then m_Sql.Reset_Connection()
             Dim len As Integer = (CInt(h(2)) << 8) Or h(3)
             Dim body As Byte() = Read_Exact(len - 8)
             If body Is Nothing Then Return Nothing
@@ -198,7 +205,7 @@ Public Class TdsSession
 
         Dim w As New BinaryWriter(New MemoryStream)
         Try
-            m_Sql.Use_Database(db)
+            m_Sql.Login_Database(db)
         Catch ex As SqlFailure
             Write_Error(w, 4060, "Cannot open database """ & db & """ requested by the login. The login failed.")
             Write_Done(w, &HFD, 2, 0, 0)
@@ -271,6 +278,7 @@ Public Class TdsSession
             Dim cmd As Integer = 0
             If o.Result IsNot Nothing Then
                 Write_ColMetadata(w, o.Result.Columns)
+                If o.Result.BrowseInfo Then Write_Browse_Info(w, o.Result.Columns)
                 For Each row As Object() In o.Result.Rows
                     w.Write(CByte(&HD1))
                     For c As Integer = 0 To o.Result.Columns.Count - 1
@@ -470,10 +478,37 @@ Public Class TdsSession
         w.Write(CUShort(cols.Count))
         For Each c As ColumnInfo In cols
             w.Write(CUInt(0))
-            w.Write(CUShort(If(c.IsIdentity, &H10 Or &H8, &H9)))
+            w.Write(CUShort(If(c.IsIdentity, &H10 Or &H9, &H9)))
             Write_TypeInfo(w, c)
             Write_BVarChar(w, c.Name)
         Next
+    End Sub
+
+    ''' <summary>TABNAME and COLINFO tokens: which table and column each result column comes from, and the keys.</summary>
+    Private Shared Sub Write_Browse_Info(w As BinaryWriter, cols As List(Of ColumnInfo))
+        Dim tables As New List(Of String)
+        For Each c In cols
+            If c.BaseTable IsNot Nothing AndAlso Not tables.Contains(c.BaseTable, StringComparer.OrdinalIgnoreCase) Then tables.Add(c.BaseTable)
+        Next
+        Dim tn As New BinaryWriter(New MemoryStream)
+        For Each t In tables
+            tn.Write(CByte(2))
+            tn.Write(CUShort(3)) : tn.Write(Encoding.Unicode.GetBytes("dbo"))
+            tn.Write(CUShort(t.Length)) : tn.Write(Encoding.Unicode.GetBytes(t))
+        Next
+        Dim tnb As Byte() = CType(tn.BaseStream, MemoryStream).ToArray()
+        w.Write(CByte(&HA4)) : w.Write(CUShort(tnb.Length)) : w.Write(tnb)
+        Dim ci As New BinaryWriter(New MemoryStream)
+        For k As Integer = 0 To cols.Count - 1
+            Dim c As ColumnInfo = cols(k)
+            Dim tableNum As Integer = If(c.BaseTable Is Nothing, 0, tables.FindIndex(Function(x) String.Equals(x, c.BaseTable, StringComparison.OrdinalIgnoreCase)) + 1)
+            Dim different As Boolean = c.BaseColumn IsNot Nothing AndAlso Not String.Equals(c.BaseColumn, c.Name, StringComparison.Ordinal)
+            Dim status As Integer = If(tableNum = 0, &H4, 0) Or If(c.IsKey, &H8, 0) Or If(different, &H20, 0)
+            ci.Write(CByte(k + 1)) : ci.Write(CByte(tableNum)) : ci.Write(CByte(status))
+            If different Then Write_BVarChar(ci, c.BaseColumn)
+        Next
+        Dim cib As Byte() = CType(ci.BaseStream, MemoryStream).ToArray()
+        w.Write(CByte(&HA5)) : w.Write(CUShort(cib.Length)) : w.Write(cib)
     End Sub
 
     Private Sub Write_ReturnValue(w As BinaryWriter, ordinal As Integer, prm As RpcParam)

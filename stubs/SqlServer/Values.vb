@@ -8,6 +8,11 @@ Public Module Values
 
     Public ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
     Public Const DateFormat As String = "yyyy-MM-dd HH:mm:ss.fff"
+
+    ''' <summary>A date as kept in SQLite: 'yyyy-MM-dd HH:mm:ss', with '.fff' only when there are milliseconds.</summary>
+    Public Function Date_Text(d As DateTime) As String
+        Return d.ToString(If(d.Millisecond = 0, "yyyy-MM-dd HH:mm:ss", DateFormat), Inv)
+    End Function
     Private ReadOnly DateLike As New Regex("^\d{4}-\d\d-\d\d( \d\d:\d\d(:\d\d(\.\d{1,7})?)?)?$")
     Private ReadOnly GuidLike As New Regex("^[0-9A-Fa-f]{8}-[0-9A-Fa-f]{4}-[0-9A-Fa-f]{4}-[0-9A-Fa-f]{4}-[0-9A-Fa-f]{12}$")
 
@@ -15,8 +20,8 @@ Public Module Values
     Public Function To_Storage(v As Object) As Object
         If v Is Nothing OrElse TypeOf v Is DBNull Then Return DBNull.Value
         If TypeOf v Is Guid Then Return CType(v, Guid).ToString("D").ToUpperInvariant()
-        If TypeOf v Is DateTime Then Return CType(v, DateTime).ToString(DateFormat, Inv)
-        If TypeOf v Is DateTimeOffset Then Return CType(v, DateTimeOffset).DateTime.ToString(DateFormat, Inv)
+        If TypeOf v Is DateTime Then Return Date_Text(CType(v, DateTime))
+        If TypeOf v Is DateTimeOffset Then Return Date_Text(CType(v, DateTimeOffset).DateTime)
         If TypeOf v Is Boolean Then Return If(CBool(v), 1L, 0L)
         If TypeOf v Is Decimal Then
             Dim d As Decimal = CDec(v)
@@ -108,7 +113,7 @@ Public Module Values
 
     Public Function To_Text(v As Object) As String
         If TypeOf v Is String Then Return CStr(v)
-        If TypeOf v Is DateTime Then Return CType(v, DateTime).ToString(DateFormat, Inv)
+        If TypeOf v Is DateTime Then Return Date_Text(CType(v, DateTime))
         If TypeOf v Is Guid Then Return CType(v, Guid).ToString("D").ToUpperInvariant()
         If TypeOf v Is Boolean Then Return If(CBool(v), "1", "0")
         If TypeOf v Is Double Then Return CDbl(v).ToString("R", Inv)
@@ -128,7 +133,7 @@ Public Module Values
     Public Function Column_From_Declared(name As String, decl As String) As ColumnInfo
         Dim c As New ColumnInfo(name, "")
         If String.IsNullOrEmpty(decl) Then Return c
-        Dim d As String = decl.Trim().ToLowerInvariant()
+        Dim d As String = decl.Replace(" ", "").ToLowerInvariant()
         Dim args As String = ""
         Dim p As Integer = d.IndexOf("("c)
         If p >= 0 Then

@@ -429,6 +429,15 @@ Namespace MyQbo
 
         Public ReadOnly Property SSAPP_BASE_URL As String
             Get
+                ' The user setting QboWebBaseUrl, when given, points at another QBO web service, such as a
+                ' local one.
+                Try
+                    Using uset As New SSSettings.UserSettings
+                        Dim local As String = uset.AppSetting("QboWebBaseUrl")
+                        If Not String.IsNullOrWhiteSpace(local) Then Return local.TrimEnd("/"c)
+                    End Using
+                Catch ex As Exception
+                End Try
                 If IsQboProduction Then
                     Return "https://qboweb.example"
                 Else
@@ -503,8 +512,9 @@ Namespace MyQbo
 
         Private ReadOnly Property QboServiceContext(minorVer As String) As Intuit.Ipp.Core.ServiceContext
             Get
-                ' Minor version has a floor of 75, so "70" becomes "75" and "80" is kept.
-                If String.IsNullOrWhiteSpace(minorVer) OrElse CInt(minorVer) < 75 Then
+                ' Minor version has a floor of 75, so "70" becomes "75" and "80" is kept. A caller's name
+                ' in place of a number (the sales receipt operations pass one) also gets 75.
+                If String.IsNullOrWhiteSpace(minorVer) OrElse Not IsNumeric(minorVer) OrElse CInt(minorVer) < 75 Then
                     minorVer = "75"
                 End If
 

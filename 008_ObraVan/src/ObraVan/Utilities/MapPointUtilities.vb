@@ -59,6 +59,15 @@ Namespace ObraVan.Utilities
             Return Get_Location(Map, pAddress)
         End Function
 
+        ''' <summary>
+        ''' The map's first match for the address, or Nothing when it finds none.
+        ''' </summary>
+        Private Shared Function Get_Location(ByVal pMap As MapPoint.Map, ByVal pAddress As DataClasses.CustomerAddress) As MapPoint.Location
+            Dim vResults As MapPoint.FindResults = pMap.FindAddressResults(pAddress.AddressLine, pAddress.City, , pAddress.State, pAddress.PostalCode, pAddress.MappointCountry)
+            If vResults.Count = 0 Then Return Nothing
+            Return vResults.Item(1)
+        End Function
+
         Public Shared Function Get_Location(ByVal pLatitude As Decimal, _
                                             ByVal pLongitude As Decimal) As MapPoint.Location
 
