@@ -97,7 +97,13 @@ Public Module Host
         If t Is Nothing Then
             obj = CreateObject(name)
         Else
-            obj = Activator.CreateInstance(t, args)
+            ' The constructor whose parameters take the arguments, as VB's New converts them (a number to an enum).
+            Dim ctor = t.GetConstructors().FirstOrDefault(Function(c) c.GetParameters().Length = args.Length AndAlso
+                c.GetParameters().Zip(args, Function(p, a) a Is Nothing OrElse p.ParameterType.IsInstanceOfType(a) OrElse
+                    p.ParameterType.IsEnum OrElse TypeOf a Is IConvertible).All(Function(ok) ok))
+            If ctor Is Nothing Then Throw New MissingMethodException(t.FullName, "New")
+            obj = ctor.Invoke(ctor.GetParameters().Zip(args, Function(p, a) If(a Is Nothing OrElse p.ParameterType.IsInstanceOfType(a), a,
+                CompilerServices.Conversions.ChangeType(a, p.ParameterType))).ToArray())
         End If
         WatchEvents(obj)
         Return obj
@@ -267,15 +273,23 @@ Public Module Host
         End Function
 
         Private Function Invoke(target As Object, member As String, ByRef lastTarget As Object, ByRef lastMember As String, ByRef lastArgs As Object()) As Object
-            Dim a = If(Peek() = "("c, Args(), New Object() {})
+            Dim names As New List(Of String)
+            Dim a = If(Peek() = "("c, Args(names), New Object() {})
             lastTarget = target : lastMember = member : lastArgs = a
             Skip()
             ' A member that is about to be set is not read.
             If Pos < Text.Length AndAlso Text(Pos) = "="c Then Return Nothing
-            Return CompilerServices.NewLateBinding.LateGet(target, Nothing, member, a, Nothing, Nothing, Nothing)
+            ' A $variable handed to a ByRef parameter gets the value the member leaves in it.
+            Dim copyBack = names.Select(Function(n) n IsNot Nothing).ToArray()
+            Dim result = CompilerServices.NewLateBinding.LateGet(target, Nothing, member, a, Nothing, Nothing, If(a.Length > 0, copyBack, Nothing))
+            For i = 0 To a.Length - 1
+                If names(i) IsNot Nothing Then Vars(names(i)) = a(i)
+            Next
+            Return result
         End Function
 
-        Private Function Args() As Object()
+        Private Function Args(Optional names As List(Of String) = Nothing) As Object()
+            If names Is Nothing Then names = New List(Of String)
             Dim list As New List(Of Object)
             Pos += 1
             Skip()
@@ -284,6 +298,9 @@ Public Module Host
                 Return list.ToArray()
             End If
             Do
+                Skip()
+                Dim m = System.Text.RegularExpressions.Regex.Match(Text.Substring(Pos), "^\$(\w+)\s*[,)]")
+                names.Add(If(m.Success, m.Groups(1).Value, Nothing))
                 list.Add(Expr())
                 Skip()
                 Dim c = Peek()
