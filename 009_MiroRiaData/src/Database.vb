@@ -703,10 +703,18 @@ Public Class Database
 
     Private Function Create_Cmd(pSQL As String, ByRef pParms As List(Of KeyValuePair(Of String, Object))) As IDbCommand
 
+        ' Parameters keep their names as given. OleDb and ODBC bind by position, so for those the
+        ' list order must match the placeholders in the SQL. ODBC drivers other than Access's know
+        ' only ? as a placeholder, so for ODBC each named one becomes ?.
+        If m_DatabaseType = DataObject.DATABASE_TYPE.ODBC Then
+            For Each kp As KeyValuePair(Of String, Object) In pParms
+                Dim marker As String = If(kp.Key.StartsWith("@"), kp.Key, "@" & kp.Key)
+                pSQL = Text.RegularExpressions.Regex.Replace(pSQL, Text.RegularExpressions.Regex.Escape(marker) & "\b", "?")
+            Next
+        End If
+
         Dim cmd As IDbCommand = Create_Cmd(pSQL)
 
-        ' Parameters keep their names as given. OleDb and ODBC bind by position, so for those the
-        ' list order must match the placeholders in the SQL.
         For Each kp As KeyValuePair(Of String, Object) In pParms
             Dim p As IDbDataParameter = Nothing
 

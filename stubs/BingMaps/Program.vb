@@ -5,6 +5,10 @@
 '   /REST/v1/Routes?wp.1=lat,lon&wp.2=…&du=mi|km&ra=routePath,excludeItinerary   legs with straight-line distances
 '                                                                                and times (30 mph) between waypoints
 '   /REST/v1/Imagery/Map/…?mapSize=w,h                                          a blank PNG of the asked size
+' and, for 008's SSAddressCertify (user settings GoogleGeocodeUrl/GoogleGeocodeKey and USPSVerifyUrl/USPSUserId), the
+' address lookups it certifies with, from the same table and key:
+'   /maps/api/geocode/json?address=street, city, state zip&key=                Google's geocoding answer
+'   /ShippingAPI.dll?API=Verify&XML=<AddressValidateRequest USERID=…>…         USPS's address verification answer
 ' Usage: mono BingMaps.exe <port> <key> <address table .tsv>
 Imports System.Globalization
 Imports System.IO
@@ -44,7 +48,11 @@ Module Program
         Dim q = ctx.Request.QueryString
         Dim path As String = ctx.Request.Url.AbsolutePath.ToLowerInvariant()
         Try
-            If q("key") <> mKey Then
+            If path.EndsWith("/shippingapi.dll") Then
+                Reply(ctx, 200, "text/xml", Encoding.UTF8.GetBytes(UspsVerify(q("XML"))))
+            ElseIf path.EndsWith("/maps/api/geocode/json") Then
+                Reply(ctx, 200, "application/json", Encoding.UTF8.GetBytes(GoogleGeocode(q)))
+            ElseIf q("key") <> mKey Then
                 Reply(ctx, 401, "application/json", Encoding.UTF8.GetBytes(Envelope(401, Nothing)))
             ElseIf path.Contains("/imagery/map/") Then
                 Reply(ctx, 200, "image/png", BlankPng(q("mapSize")))
@@ -105,6 +113,35 @@ Module Program
                 p.Latitude, p.Longitude, confidence, matchCode))
         End If
         Return found
+    End Function
+
+    ''' <summary>The table's row for a street line and a ZIP code (first five digits), or Nothing.</summary>
+    Private Function Find(street As String, zip As String) As Place
+        Return mPlaces.FirstOrDefault(Function(x) Norm(x.AddressLine) = Norm(street) AndAlso x.PostalCode = Zip5(zip))
+    End Function
+
+    Private Function GoogleGeocode(q As Specialized.NameValueCollection) As String
+        If q("key") <> mKey Then Return "{""status"":""REQUEST_DENIED"",""error_message"":""The provided API key is invalid."",""results"":[]}"
+        Dim parts = If(q("address"), "").Split(","c).Select(Function(s) s.Trim()).ToArray()
+        Dim zip = parts.Last().Split(" "c).Last()
+        Dim p = Find(parts(0), zip)
+        If p Is Nothing Then Return "{""status"":""ZERO_RESULTS"",""results"":[]}"
+        Dim number = p.AddressLine.Split(" "c)(0), route = p.AddressLine.Substring(number.Length).Trim()
+        Return String.Format(Inv, "{{""status"":""OK"",""results"":[{{""formatted_address"":""{0}, {1}, {2} {3}, USA"",""address_components"":[" &
+            "{{""short_name"":""{4}"",""types"":[""street_number""]}},{{""short_name"":""{5}"",""types"":[""route""]}},{{""short_name"":""{1}"",""types"":[""locality"",""political""]}}," &
+            "{{""short_name"":""{2}"",""types"":[""administrative_area_level_1"",""political""]}},{{""short_name"":""{3}"",""types"":[""postal_code""]}},{{""short_name"":""US"",""types"":[""country"",""political""]}}]," &
+            """geometry"":{{""location"":{{""lat"":{6},""lng"":{7}}}}}}}]}}", p.AddressLine, p.Locality, p.AdminDistrict, p.PostalCode, number, route, p.Latitude, p.Longitude)
+    End Function
+
+    Private Function UspsVerify(xml As String) As String
+        Dim req = XElement.Parse(xml)
+        If CStr(req.Attribute("USERID")) <> mKey Then Return "<Error><Number>80040B1A</Number><Description>Authorization failure.</Description></Error>"
+        Dim a = req.Element("Address")
+        Dim p = Find(CStr(a.Element("Address2")), CStr(a.Element("Zip5")))
+        If p Is Nothing Then Return "<AddressValidateResponse><Address ID=""0""><Error><Description>Address Not Found.</Description></Error></Address></AddressValidateResponse>"
+        Return New XElement("AddressValidateResponse", New XElement("Address", New XAttribute("ID", "0"),
+            New XElement("Address2", p.AddressLine.ToUpperInvariant()), New XElement("City", p.Locality.ToUpperInvariant()),
+            New XElement("State", p.AdminDistrict), New XElement("Zip5", p.PostalCode), New XElement("Zip4", "0001"))).ToString(SaveOptions.DisableFormatting)
     End Function
 
     ''' <summary>Great-circle distance in miles.</summary>

@@ -1,7 +1,8 @@
 #!/bin/bash
 # Starts / stops the Bing Maps REST stand-in (geocoding, routes, static map images for 008's maps):
 # 127.0.0.1, port $BINGMAPS_PORT (default 18483); it answers the key $BINGMAPS_KEY (default bing-stand-in-key) only,
-# and geocodes from addresses.tsv. The code reaches it through the user settings BingRestUrl and BingKey.
+# and geocodes from addresses.tsv. The code reaches it through the user settings BingRestUrl and BingKey (and, for
+# the address certification lookups, GoogleGeocodeUrl/GoogleGeocodeKey and USPSVerifyUrl/USPSUserId).
 # Usage: bash stubs/BingMaps/serve.sh start|stop
 cd "$(dirname "$0")"
 PORT=${BINGMAPS_PORT:-18483}

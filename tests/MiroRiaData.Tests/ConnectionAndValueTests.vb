@@ -77,6 +77,8 @@ Public Class OdbcExecuteTests
         db.Execute_NonQuery("insert into tblItem (Name, Price) values ('Belt', 3)")
         Assert.Equal(2, db.Execute_Scalar_Integer("select count(*) from tblItem"))
         Assert.Equal("Filter", db.Execute_Scalar_String("select Name from tblItem where Price > 10"))
+        Dim named As New List(Of KeyValuePair(Of String, Object)) From {New KeyValuePair(Of String, Object)("@Name", "Belt")}
+        Assert.Equal(3, db.Execute_Scalar_Integer("select Price from tblItem where Name = @Name", named))
         Dim t = db.Execute_DataTable("select Name from tblItem order by Name")
         Assert.Equal({"Belt", "Filter"}, t.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray())
         IO.File.Delete(file)
