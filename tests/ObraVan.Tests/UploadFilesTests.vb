@@ -30,6 +30,13 @@ Public Class UploadFilesTests
             Do While CInt(db.Execute("select count(*) from tblError")) > 0 AndAlso Date.Now < until
                 Threading.Thread.Sleep(200)
             Loop
+            ' The thread goes on to another pass: the proxy stays until no more zips arrive.
+            Dim last = -1, current = CInt(Text.Encoding.UTF8.GetString(Received("count")))
+            Do While current <> last AndAlso Date.Now < until
+                last = current
+                Threading.Thread.Sleep(1500)
+                current = CInt(Text.Encoding.UTF8.GetString(Received("count")))
+            Loop
         End Using
 
         Assert.Equal(0, CInt(db.Execute("select count(*) from tblNavLog")))
