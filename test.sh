@@ -16,7 +16,7 @@ done
 XUNIT="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0; failed=0
 for dll in tests/*.Tests/bin/*.Tests.dll; do
-  out=$(xvfb-run -a mono "$XUNIT" "$dll" -noshadow 2>&1); rc=$?
+  out=$(timeout 1500 xvfb-run -a mono "$XUNIT" "$dll" -noshadow 2>&1); rc=$?
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" | tail -1)
   if [ -z "$line" ]; then echo "no summary from $dll"; failed=$((failed + 1)); continue; fi

@@ -94,9 +94,10 @@ Public Class PrintDialogTests
         Dim shown As String = Nothing
         Dim timer As New Windows.Forms.Timer With {.Interval = 500}
         AddHandler timer.Tick, Sub()
-                                   timer.Stop()
-                                   Dim f = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().LastOrDefault()
+                                   ' The dialog is the modal form; other tests' windows may still be open.
+                                   Dim f = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().LastOrDefault(Function(x) x.Modal)
                                    If f IsNot Nothing Then
+                                       timer.Stop()
                                        shown = f.Text
                                        f.DialogResult = Windows.Forms.DialogResult.Cancel
                                    End If
