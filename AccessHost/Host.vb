@@ -30,7 +30,10 @@ Public Module Host
             Dim obj As Object = Create(args(0), New Object() {})
             Vars("me") = obj
             Console.WriteLine("created " & obj.GetType().FullName)
-            If TypeOf obj Is Control Then
+            If TypeOf obj Is Form Then
+                DirectCast(obj, Form).Show()
+                Pump(200)
+            ElseIf TypeOf obj Is Control Then
                 Dim c = DirectCast(obj, Control)
                 c.Dock = DockStyle.Fill
                 Window.Controls.Add(c)

@@ -8,7 +8,7 @@ Public Class vwReportProspectLocations
     ''' The name passed to the base class is kept equal to the view name in the CREATE VIEW text
     ''' that Create_Table_Sql returns.
     ''' </summary>
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwReportProspectLocations", pSource, pTarget)
         IsView = True
     End Sub
@@ -87,7 +87,7 @@ End Class 'vwReportProspectLocations
 ''' </summary>
 Public Class vwReportProspectJobs
     Inherits TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwReportProspectJobs", pSource, pTarget)
         IsView = True
     End Sub
@@ -185,7 +185,7 @@ End Class 'vwReportProspectJobs
 ''' </summary>
 Public Class vwReportProspectJobItems
     Inherits TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwReportProspectJobItems", pSource, pTarget)
         IsView = True
     End Sub

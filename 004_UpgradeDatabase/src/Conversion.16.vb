@@ -405,4 +405,60 @@ Partial Public Class Conversion
 		End If
 	End Sub
 
+	''' <summary>
+	''' Steps 128 to 133 bring in the timestamp tables and the objects gated at 1.0.129 to 1.0.133.
+	''' Step 134 converts the old time fields once Converted132 says they have not been converted.
+	''' </summary>
+	Public Sub do_Update_1_0_128()
+		If Not m_Target.Table_Exists("tblTimeStampEvents") Then
+			Dim oTable As ITable = New tblTimeStampEvents(Nothing, m_Target)
+			If Not do_Table(Nothing, oTable, Nothing, Nothing) Then
+				Throw New Exception("Upgrade failed on tblTimeStampEvents.")
+			End If
+			oTable.Insert_Initial_Data()
+		End If
+
+		If Not m_Target.Table_Exists("tblTimeStamps") Then
+			If Not do_Table(Nothing, New tblTimeStamps(Nothing, m_Target), Nothing, Nothing) Then
+				Throw New Exception("Upgrade failed on tblTimeStamps.")
+			End If
+		End If
+	End Sub
+
+	Public Sub do_Update_1_0_129()
+		If Not do_Table(Nothing, New vwCorrespondence(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on vwCorrespondence.")
+		End If
+	End Sub
+
+	Public Sub do_Update_1_0_130()
+
+	End Sub
+
+	Public Sub do_Update_1_0_131()
+
+	End Sub
+
+	Public Sub do_Update_1_0_132()
+		' An existing database starts unconverted (0), so step 134 converts its time fields. A new
+		' database is created with 1.
+		If Not m_Target.Field_Exists("USysInfo", "Converted132") Then
+			m_Target.Execute_Sql("alter table dbo.USysInfo add Converted132 bit not null constraint DF_USysInfo_Converted132 default ((0));")
+		End If
+
+		Dim pTables() As ITable = {New fnDateOnlyForConversion(Nothing, m_Target), New fnTimeDuration(Nothing, m_Target),
+			New fnTimeDurationInMinutes(Nothing, m_Target), New fnTimeMinsToHrs(Nothing, m_Target), New vwTimestampTotal(Nothing, m_Target),
+			New fnVersionCompare(Nothing, m_Target), New uspBackupNow(Nothing, m_Target), New trgCustomerObsoleteTimeFields(Nothing, m_Target),
+			New trgJobAdditionalTimeObsoleteTimeFields(Nothing, m_Target), New trgJobCustomDatesObsoleteTimeFields(Nothing, m_Target)}
+		For Each pTable As ITable In pTables
+			If Not do_Table(Nothing, pTable, Nothing, Nothing) Then
+				Throw New Exception("Upgrade failed on " & pTable.TableName & ".")
+			End If
+		Next
+	End Sub
+
+	Public Sub do_Update_1_0_133()
+
+	End Sub
+
 End Class

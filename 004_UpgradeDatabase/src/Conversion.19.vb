@@ -17,6 +17,12 @@ Partial Public Class Conversion
 			Throw New Exception("Upgrade failed on fnRoundToNearest.")
 		End If
 
+		' Gated at 1.0.143; uspCustomerLocations and vwReportTimesheets call it.
+		tbl = New fnFormatCurrency(orig, m_Target)
+		If Not do_Table(Nothing, tbl, Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on fnFormatCurrency.")
+		End If
+
 		orig = Nothing
 		tbl = New usptmpWORpt(orig, m_Target)
 		If Not do_Table(Nothing, tbl, Nothing, Nothing) Then

@@ -54,7 +54,7 @@ Partial Public Class Conversion
 
         ' This has no existence check, so it is passed to do_Table on every run of this step.
         Dim uspUpdateJobItemOrder As ITable
-        uspUpdateJobItemOrder = New MiroRia.SS_Table.uspUpdateJobItemOrder(Nothing, m_Target)
+        uspUpdateJobItemOrder = New SS_Table.uspUpdateJobItemOrder(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspUpdateJobItemOrder, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspUpdateJobItemOrder.")
@@ -64,8 +64,8 @@ Partial Public Class Conversion
         ' Views are created only when missing. A changed definition here never reaches a database
         ' that already has the view.
         If m_Target.View_Exists("vwContractTotals") = False Then
-            Dim vwContractTotals As MiroRia.SS_Table.vwContractTotals
-            vwContractTotals = New MiroRia.SS_Table.vwContractTotals(Nothing, m_Target)
+            Dim vwContractTotals As SS_Table.vwContractTotals
+            vwContractTotals = New SS_Table.vwContractTotals(Nothing, m_Target)
 
             If Not do_Table(Nothing, vwContractTotals, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwContractTotals.")
@@ -73,8 +73,8 @@ Partial Public Class Conversion
         End If
 
         If m_Target.View_Exists("vwContractTotalsOnly") = False Then
-            Dim xview2 As MiroRia.SS_Table.vwContractTotalsOnly
-            xview2 = New MiroRia.SS_Table.vwContractTotalsOnly(Nothing, m_Target)
+            Dim xview2 As SS_Table.vwContractTotalsOnly
+            xview2 = New SS_Table.vwContractTotalsOnly(Nothing, m_Target)
 
             If Not do_Table(Nothing, xview2, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwContractTotalsOnly.")
@@ -121,38 +121,38 @@ Partial Public Class Conversion
         End If
 
         Dim uspContractExpirationCheck As ITable
-        uspContractExpirationCheck = New MiroRia.SS_Table.uspContractExpirationCheck(Nothing, m_Target)
+        uspContractExpirationCheck = New SS_Table.uspContractExpirationCheck(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspContractExpirationCheck, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspContractExpirationCheck.")
         End If
 
         Dim uspiFleetJobsToRemove As ITable
-        uspiFleetJobsToRemove = New MiroRia.SS_Table.uspiFleetJobsToRemove(Nothing, m_Target)
+        uspiFleetJobsToRemove = New SS_Table.uspiFleetJobsToRemove(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetJobsToRemove, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetJobsToRemove.")
         End If
 
         If m_Target.View_Exists("vwSearchAll") = False Then
-            Dim vwSearchAll As MiroRia.SS_Table.vwSearchAll
-            vwSearchAll = New MiroRia.SS_Table.vwSearchAll(Nothing, m_Target)
+            Dim vwSearchAll As SS_Table.vwSearchAll
+            vwSearchAll = New SS_Table.vwSearchAll(Nothing, m_Target)
 
             If Not do_Table(Nothing, vwSearchAll, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwSearchAll.")
             End If
         End If
 
-        Dim fnJobStatusToString As MiroRia.SS_Table.fnJobStatusToString
-        fnJobStatusToString = New MiroRia.SS_Table.fnJobStatusToString(Nothing, m_Target)
+        Dim fnJobStatusToString As SS_Table.fnJobStatusToString
+        fnJobStatusToString = New SS_Table.fnJobStatusToString(Nothing, m_Target)
 
         If Not do_Table(Nothing, fnJobStatusToString, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on fnJobStatusToString.")
         End If
 
         If m_Target.View_Exists("vwMarketingData") = False Then
-            Dim vwMarketingData As MiroRia.SS_Table.vwMarketingData
-            vwMarketingData = New MiroRia.SS_Table.vwMarketingData(Nothing, m_Target)
+            Dim vwMarketingData As SS_Table.vwMarketingData
+            vwMarketingData = New SS_Table.vwMarketingData(Nothing, m_Target)
 
             If Not do_Table(Nothing, vwMarketingData, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwMarketingData.")
@@ -160,8 +160,8 @@ Partial Public Class Conversion
         End If
 
         If m_Target.View_Exists("vwReportScheduleAdditionalDates") = False Then
-            Dim vwReportScheduleAdditionalDates As MiroRia.SS_Table.vwReportScheduleAdditionalDates
-            vwReportScheduleAdditionalDates = New MiroRia.SS_Table.vwReportScheduleAdditionalDates(Nothing, m_Target)
+            Dim vwReportScheduleAdditionalDates As SS_Table.vwReportScheduleAdditionalDates
+            vwReportScheduleAdditionalDates = New SS_Table.vwReportScheduleAdditionalDates(Nothing, m_Target)
 
             If Not do_Table(Nothing, vwReportScheduleAdditionalDates, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwReportScheduleAdditionalDates.")
@@ -169,8 +169,8 @@ Partial Public Class Conversion
         End If
 
         If m_Target.View_Exists("vwReportScheduleAdditionalEmployees") = False Then
-            Dim vwReportScheduleAdditionalEmployees As MiroRia.SS_Table.vwReportScheduleAdditionalEmployees
-            vwReportScheduleAdditionalEmployees = New MiroRia.SS_Table.vwReportScheduleAdditionalEmployees(Nothing, m_Target)
+            Dim vwReportScheduleAdditionalEmployees As SS_Table.vwReportScheduleAdditionalEmployees
+            vwReportScheduleAdditionalEmployees = New SS_Table.vwReportScheduleAdditionalEmployees(Nothing, m_Target)
 
             If Not do_Table(Nothing, vwReportScheduleAdditionalEmployees, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwReportScheduleAdditionalEmployees.")
@@ -178,8 +178,8 @@ Partial Public Class Conversion
         End If
 
         If m_Target.View_Exists("vwReportHistoryAssigns") = False Then
-            Dim vwReportHistoryAssigns As MiroRia.SS_Table.vwReportHistoryAssigns
-            vwReportHistoryAssigns = New MiroRia.SS_Table.vwReportHistoryAssigns(Nothing, m_Target)
+            Dim vwReportHistoryAssigns As SS_Table.vwReportHistoryAssigns
+            vwReportHistoryAssigns = New SS_Table.vwReportHistoryAssigns(Nothing, m_Target)
 
             If Not do_Table(Nothing, vwReportHistoryAssigns, Nothing, Nothing) Then
                 Throw New Exception("Upgrade failed on vwReportHistoryAssigns.")
@@ -219,7 +219,7 @@ Partial Public Class Conversion
         End If
 
         Dim uspiFleetStatusLogInsertUpdate As ITable
-        uspiFleetStatusLogInsertUpdate = New MiroRia.SS_Table.uspiFleetStatusLogInsertUpdate(Nothing, m_Target)
+        uspiFleetStatusLogInsertUpdate = New SS_Table.uspiFleetStatusLogInsertUpdate(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetStatusLogInsertUpdate, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetStatusLogInsertUpdate.")
@@ -248,28 +248,28 @@ Partial Public Class Conversion
         End If
 
         Dim uspiFleetJobsNew As ITable
-        uspiFleetJobsNew = New MiroRia.SS_Table.uspiFleetJobsNew(Nothing, m_Target)
+        uspiFleetJobsNew = New SS_Table.uspiFleetJobsNew(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetJobsNew, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetJobsNew.")
         End If
 
         Dim uspGetFleetQueue As ITable
-        uspGetFleetQueue = New MiroRia.SS_Table.uspGetFleetQueue(Nothing, m_Target)
+        uspGetFleetQueue = New SS_Table.uspGetFleetQueue(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspGetFleetQueue, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspGetFleetQueue.")
         End If
 
         Dim uspUpdateWorkForce As ITable
-        uspUpdateWorkForce = New MiroRia.SS_Table.uspUpdateWorkForce(Nothing, m_Target)
+        uspUpdateWorkForce = New SS_Table.uspUpdateWorkForce(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspUpdateWorkForce, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspUpdateWorkForce.")
         End If
 
         Dim usptblBulkUpdateItemList As ITable
-        usptblBulkUpdateItemList = New MiroRia.SS_Table.usptblBulkUpdateItemList(Nothing, m_Target)
+        usptblBulkUpdateItemList = New SS_Table.usptblBulkUpdateItemList(Nothing, m_Target)
 
         If Not do_Table(Nothing, usptblBulkUpdateItemList, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on usptblBulkUpdateItemList.")
@@ -280,7 +280,7 @@ Partial Public Class Conversion
     Sub do_Update_1_0_81()
 
         Dim vwiFleet_WorkForceDetail As ITable
-        vwiFleet_WorkForceDetail = New MiroRia.SS_Table.vwiFleet_WorkForceDetail(Nothing, m_Target)
+        vwiFleet_WorkForceDetail = New SS_Table.vwiFleet_WorkForceDetail(Nothing, m_Target)
 
         If Not do_Table(Nothing, vwiFleet_WorkForceDetail, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on vwiFleet_WorkForceDetail.")
@@ -298,7 +298,7 @@ Partial Public Class Conversion
     Sub do_Update_1_0_82()
 
         Dim uspiFleetTouchJobItems As ITable
-        uspiFleetTouchJobItems = New MiroRia.SS_Table.uspiFleetTouchJobItems(Nothing, m_Target)
+        uspiFleetTouchJobItems = New SS_Table.uspiFleetTouchJobItems(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetTouchJobItems, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetTouchJobItems.")
@@ -336,7 +336,7 @@ Partial Public Class Conversion
         ' The same procedure is passed again in 1_0_78 and 1_0_85. An upgrade that runs through
         ' all of these steps processes it three times.
         Dim uspiFleetJobsToRemove As ITable
-        uspiFleetJobsToRemove = New MiroRia.SS_Table.uspiFleetJobsToRemove(Nothing, m_Target)
+        uspiFleetJobsToRemove = New SS_Table.uspiFleetJobsToRemove(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetJobsToRemove, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetJobsToRemove.")
@@ -363,7 +363,7 @@ Partial Public Class Conversion
         End If
 
         Dim uspCheckRequiredFields As ITable
-        uspCheckRequiredFields = New MiroRia.SS_Table.uspCheckRequiredFields(Nothing, m_Target)
+        uspCheckRequiredFields = New SS_Table.uspCheckRequiredFields(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspCheckRequiredFields, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspCheckRequiredFields.")
@@ -384,21 +384,21 @@ Partial Public Class Conversion
         End If
 
         Dim uspiFleetJobsNew As ITable
-        uspiFleetJobsNew = New MiroRia.SS_Table.uspiFleetJobsNew(Nothing, m_Target)
+        uspiFleetJobsNew = New SS_Table.uspiFleetJobsNew(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetJobsNew, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetJobsNew.")
         End If
 
         Dim uspGetFleetQueue As ITable
-        uspGetFleetQueue = New MiroRia.SS_Table.uspGetFleetQueue(Nothing, m_Target)
+        uspGetFleetQueue = New SS_Table.uspGetFleetQueue(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspGetFleetQueue, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspGetFleetQueue.")
         End If
 
         Dim uspiFleetJobsToRemove As ITable
-        uspiFleetJobsToRemove = New MiroRia.SS_Table.uspiFleetJobsToRemove(Nothing, m_Target)
+        uspiFleetJobsToRemove = New SS_Table.uspiFleetJobsToRemove(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspiFleetJobsToRemove, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspiFleetJobsToRemove.")
@@ -416,21 +416,21 @@ Partial Public Class Conversion
 
         ' Triggers have no existence check and are passed to do_Table on every run of this step.
         Dim trgCustomerSchedule_Update As ITable
-        trgCustomerSchedule_Update = New MiroRia.SS_Table.trgCustomerSchedule_Update(Nothing, m_Target)
+        trgCustomerSchedule_Update = New SS_Table.trgCustomerSchedule_Update(Nothing, m_Target)
 
         If Not do_Table(Nothing, trgCustomerSchedule_Update, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on trgCustomerSchedule_Update.")
         End If
 
         Dim trgJobCustomDates_Update As ITable
-        trgJobCustomDates_Update = New MiroRia.SS_Table.trgJobCustomDates_Update(Nothing, m_Target)
+        trgJobCustomDates_Update = New SS_Table.trgJobCustomDates_Update(Nothing, m_Target)
 
         If Not do_Table(Nothing, trgJobCustomDates_Update, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on trgJobCustomDates_Update.")
         End If
 
         Dim trgJobCustomDates_Delete As ITable
-        trgJobCustomDates_Delete = New MiroRia.SS_Table.trgJobCustomDates_Delete(Nothing, m_Target)
+        trgJobCustomDates_Delete = New SS_Table.trgJobCustomDates_Delete(Nothing, m_Target)
 
         If Not do_Table(Nothing, trgJobCustomDates_Delete, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on trgJobCustomDates_Delete.")
@@ -449,14 +449,14 @@ Partial Public Class Conversion
         ' These views are passed without the View_Exists check used in 1_0_78, so they go to
         ' do_Table on every run. vwiFleet_WorkForceDetail was already passed in 1_0_81.
         Dim vwJobTotals As ITable
-        vwJobTotals = New MiroRia.SS_Table.vwJobTotals(Nothing, m_Target)
+        vwJobTotals = New SS_Table.vwJobTotals(Nothing, m_Target)
 
         If Not do_Table(Nothing, vwJobTotals, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on vwJobTotals.")
         End If
 
         Dim vwiFleet_WorkForceDetail As ITable
-        vwiFleet_WorkForceDetail = New MiroRia.SS_Table.vwiFleet_WorkForceDetail(Nothing, m_Target)
+        vwiFleet_WorkForceDetail = New SS_Table.vwiFleet_WorkForceDetail(Nothing, m_Target)
 
         If Not do_Table(Nothing, vwiFleet_WorkForceDetail, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on vwiFleet_WorkForceDetail.")
@@ -468,7 +468,7 @@ Partial Public Class Conversion
 
 
         Dim uspGetFleetQueue As ITable
-        uspGetFleetQueue = New MiroRia.SS_Table.uspGetFleetQueue(Nothing, m_Target)
+        uspGetFleetQueue = New SS_Table.uspGetFleetQueue(Nothing, m_Target)
 
         If Not do_Table(Nothing, uspGetFleetQueue, Nothing, Nothing) Then
             Throw New Exception("Upgrade failed on uspGetFleetQueue.")

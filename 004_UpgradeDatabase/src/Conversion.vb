@@ -189,7 +189,7 @@ Partial Public Class Conversion
             ototype = tblgroup.GetType
             Dim Props() As System.Reflection.FieldInfo = ototype.GetFields
             For x As Integer = 0 To Props.GetUpperBound(0)
-                If Props(x).GetType.Name = "MdFieldInfo" Then
+                If Props(x).IsLiteral Then
                     'Its really the name of the class we are interested in
                     ototype = System.Type.GetType("UpgradeDatabase." & Props(x).Name, True, True)
                     Dim invokeArgs() As Object = {m_Source, m_Target}
@@ -203,7 +203,7 @@ Partial Public Class Conversion
             ototype = tblgroup.GetType
             Props = ototype.GetFields
             For x As Integer = 0 To Props.GetUpperBound(0)
-                If Props(x).GetType.Name = "MdFieldInfo" Then
+                If Props(x).IsLiteral Then
                     'Its really the name of the class we are interested in
                     ototype = System.Type.GetType("UpgradeDatabase." & Props(x).Name, True, True)
                     Dim invokeArgs() As Object = {m_Source, m_Target}
@@ -372,9 +372,9 @@ Partial Public Class Conversion
         Dim Props() As System.Reflection.FieldInfo = pEnum.GetType().GetFields()
 
         For x As Integer = 0 To Props.GetUpperBound(0)
-            ' Only fields the runtime reports as MdFieldInfo are used. Each one's name is taken as
+            ' Only the enum's literal members are used (not value__). Each one's name is taken as
             ' a class name in UpgradeDatabase.
-            If Props(x).GetType.Name = "MdFieldInfo" Then
+            If Props(x).IsLiteral Then
                 If Not do_By_Name(Props(x).Name, pStatusFn, pProgSetup, pProgIncrement) Then
                     Return False
                 End If

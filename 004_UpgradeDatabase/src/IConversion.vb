@@ -12,9 +12,9 @@ Public Interface IConversion
     Function Create_Blank_Database(pInsertDefaultData As Boolean) As Boolean
 
     <DispId(2)>
-    Property SourceDb As MiroRia.Database
+    Property SourceDb As Database
     <DispId(3)>
-    Property TargetDb As MiroRia.Database
+    Property TargetDb As Database
     <DispId(4)>
     Function Insert_Default_Reports() As Boolean
 End Interface

@@ -5,7 +5,7 @@
 ''' </summary>
 Public Class usptmpStatements
     Inherits TableBase
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("usptmpStatements", pSource, pTarget)
         Me.IsProc = True
     End Sub
@@ -133,7 +133,7 @@ End Class
 ''' </summary>
 Public Class usptmpStatementsCustomersGetRecord
     Inherits TableBase
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("usptmpStatementsCustomersGetRecord", pSource, pTarget)
         Me.IsProc = True
     End Sub
@@ -341,7 +341,7 @@ End Class
 ''' </summary>
 Public Class usptmpStatementsCustomers
     Inherits TableBase
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("usptmpStatementsCustomers", pSource, pTarget)
         Me.IsProc = True
     End Sub

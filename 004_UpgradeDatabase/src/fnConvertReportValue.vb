@@ -1,7 +1,7 @@
 Public Class fnConvertReportValue
     Inherits TableBase
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("fnConvertReportValue", pSource, pTarget)
         IsFunc = True
     End Sub
@@ -36,15 +36,16 @@ Public Class fnConvertReportValue
         sb.AppendLine("		END")
         sb.AppendLine("	else")
         sb.AppendLine("		BEGIN")
-        sb.AppendLine("		if @val like '%[Travel Start]%' return NULL")
-        sb.AppendLine("		if @val like '%[Travel End]%' return NULL")
-        sb.AppendLine("		if @val like '%[Travel Desc]%' return NULL")
-        sb.AppendLine("		if @val like '%[Job Start]%' return NULL")
-        sb.AppendLine("		if @val like '%[Job End]%' return NULL")
-        sb.AppendLine("		if @val like '%[Job Desc]%' return NULL")
-        sb.AppendLine("		if @val like '%[Other Start]%' return NULL")
-        sb.AppendLine("		if @val like '%[Other End]%' return NULL")
-        sb.AppendLine("		if @val like '%[Other Desc]%' return NULL")
+        ' In LIKE, [[] stands for a literal [, so only a filter naming the bracketed field matches.
+        sb.AppendLine("		if @val like '%[[]Travel Start]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Travel End]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Travel Desc]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Job Start]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Job End]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Job Desc]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Other Start]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Other End]%' return NULL")
+        sb.AppendLine("		if @val like '%[[]Other Desc]%' return NULL")
         sb.AppendLine("		return @val")
         sb.AppendLine("		END")
 

@@ -1,6 +1,6 @@
 Public Class fnCountryFromZip
     Inherits TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("fnCountryFromZip", pSource, pTarget)
         DependentViews.Add("vwUserMapAddress")
         IsFunc = True

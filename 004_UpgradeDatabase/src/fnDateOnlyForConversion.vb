@@ -1,7 +1,7 @@
 Public Class fnDateOnlyForConversion
     Inherits TableBase
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         ' The object name passed here is fnDateOnly, not the class name. That name is what
         ' Drop_Object and TableName refer to.
         MyBase.New("fnDateOnly", pSource, pTarget)

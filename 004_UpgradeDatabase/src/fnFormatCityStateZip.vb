@@ -1,7 +1,7 @@
 Public Class fnFormatCityStateZip
     Inherits TableBase
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("fnFormatCityStateZip", pSource, pTarget)
         IsFunc = True
     End Sub

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class fnParseText2Table
     Inherits TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("fnParseText2Table", pSource, pTarget)
         IsFunc = True
     End Sub

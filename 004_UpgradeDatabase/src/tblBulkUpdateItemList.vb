@@ -1,7 +1,7 @@
 Public Class tblBulkUpdateItemList
     Inherits TableBase
 
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("tblBulkUpdateItemList", pSource, pTarget)
         IsNewTable = True
     End Sub

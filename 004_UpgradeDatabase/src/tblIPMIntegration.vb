@@ -70,7 +70,6 @@ Public Class tblIPMIntegration
         ' The WHERE 1 = 2 condition means no rows come back, only the column schema, so the query
         ' costs the same however large the table is.
         Dim strSql As String = "select top 1 * from [" & TableName & "] where 1 = 2"
-        Dim loopTable As DataTable
         Dim loopField As DataColumn
         Dim FieldList As New Collections.Hashtable
         ' The Using block disposes the schema-only DataTable once the column names have been read.

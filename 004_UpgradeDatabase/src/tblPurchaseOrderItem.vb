@@ -8,7 +8,7 @@ Public Class tblPurchaseOrderItem
     Inherits TableBase
 
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("tblPurchaseOrderItem", pSource, pTarget)
         Me.IsNewTable = True
     End Sub

@@ -394,7 +394,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -426,7 +426,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -459,7 +459,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -492,7 +492,7 @@ Public Class tblReportLayout
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -555,7 +555,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -585,7 +585,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -650,7 +650,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, 'Sum', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, 'Currency', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -743,7 +743,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, 'Sum', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, 'Currency', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -1118,7 +1118,7 @@ Public Class tblReportLayout
                   "'Count', NULL, NULL, NULL, 'Sum', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Fixed', NULL, NULL, NULL, 'Currency', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -1174,7 +1174,8 @@ Public Class tblReportLayout
                   "fltr1, fltr2, fltr3, fltr4)")
 
     ' Sets rptOrientation to 2 where most rows use 1. It groups on Item Sales Tax Code with no
-    ' sort, totals or formats. It is the only seeded row that sets txtAliasField values.
+    ' sort, totals or formats. It is the only seeded row that sets txtAliasField values, in
+    ' slots 4 to 7 beside the fields they rename.
     SB.AppendLine("values ('History', 'Taxes collected on completed jobs', " &
                   "'A detailed listing of taxes collect grouped by tax type.', " &
                   "NULL, 1, 2, 'Arial', 8, " &
@@ -1185,7 +1186,7 @@ Public Class tblReportLayout
                   "0, 0, 0, 0, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "'Completed Date', 'Sales Tax Code', 'Taxable Amount', 'Non Taxable Amount', NULL, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, 'Completed Date', 'Sales Tax Code', 'Taxable Amount', 'Non Taxable Amount', NULL, NULL, NULL, NULL, NULL, " &
                   "'Job Status', '=', 'Completed', NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "'([Job Status] = ''Completed'')', NULL, NULL, NULL);")
 
@@ -1254,7 +1255,7 @@ Public Class tblReportLayout
                   "'First', NULL, NULL, NULL, NULL, 'Avg', NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 
@@ -1287,7 +1288,7 @@ Public Class tblReportLayout
                   "NULL, 'First', NULL, NULL, NULL, 'Avg', NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
-                  "NULL, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
+                  "NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, 0, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL);")
 
 

@@ -1,6 +1,6 @@
 Public Class tblRtzUpEstimate
     Inherits UpgradeDatabase.TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("tblRtzUpEstimate", pSource, pTarget)
 
         With Me.DependentTriggers

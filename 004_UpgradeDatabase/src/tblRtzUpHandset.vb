@@ -1,6 +1,6 @@
 Public Class tblRtzUpHandset
     Inherits UpgradeDatabase.TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("tblRtzUpHandset", pSource, pTarget)
 
         With Me.DependentProcs

@@ -13,7 +13,7 @@ Public Class tblUser
 
 #Region "Constructor"
 
-    Sub New(ByRef pSource As MiroRia.SSTable.Database, ByRef pTarget As MiroRia.SSTable.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         ' set table name in base 
         MyBase.New("tblUser", pSource, pTarget)
 
@@ -265,40 +265,41 @@ Public Class tblUser
         ' Each Allow column is read by name, so a source table without one of them throws on the
         ' indexer.
         Dim iper As New UserPermissions
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.SystemLogin) = ToBool(pDr("GAllowLogin"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.SystemBackup) = ToBool(pDr("GAllowBackup"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.SystemAdministration) = ToBool(pDr("SAllowSetup"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.Login) = ToBool(pDr("GAllowLogin"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.Backup) = ToBool(pDr("GAllowBackup"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.Setup) = ToBool(pDr("SAllowSetup"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.CustomerAdd) = ToBool(pDr("CAllowAdd"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.CustomerEdit) = ToBool(pDr("CAllowEdit"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.CustomerDelete) = ToBool(pDr("CAllowDelete"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobAdd) = ToBool(pDr("JAllowAdd"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobEdit) = ToBool(pDr("JAllowEdit"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobDelete) = ToBool(pDr("JAllowDelete"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.OrderPrintWorkOrder) = ToBool(pDr("OAllowPrintWO"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.OrderRecieveWorkOrder) = ToBool(pDr("OAllowRecordWO"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.OrderOrderManagmentDashboard) = ToBool(pDr("OAllowOMD"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.MarketingAdd) = ToBool(pDr("MAllowAdd"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.MarketingEdit) = ToBool(pDr("MAllowEdit"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.MarketingDelete) = ToBool(pDr("MAllowDelete"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.PrintWO) = ToBool(pDr("OAllowPrintWO"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.RecordWO) = ToBool(pDr("OAllowRecordWO"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.OwnersMgtDashboard) = ToBool(pDr("OAllowOMD"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.MktgAdd) = ToBool(pDr("MAllowAdd"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.MktgEdit) = ToBool(pDr("MAllowEdit"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.MktgDelete) = ToBool(pDr("MAllowDelete"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.UserAdd) = ToBool(pDr("UAllowAdd"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.UserEdit) = ToBool(pDr("UAllowEdit"))
         iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.UserDelete) = ToBool(pDr("UAllowDelete"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.AttachmentAdd) = ToBool(pDr("AAllowAdd"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.AttachmentEdit) = ToBool(pDr("AAllowEdit"))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.AttachmentDelete) = ToBool(pDr("AAllowDelete"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.AssetAdd) = ToBool(pDr("AAllowAdd"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.AssetEdit) = ToBool(pDr("AAllowEdit"))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.AssetDelete) = ToBool(pDr("AAllowDelete"))
 
         iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.CorrespondenceAdd) = ToBool(pDr("CorrAllowAdd"))
         iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.CorrespondenceEdit) = ToBool(pDr("CorrAllowEdit"))
         iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.CorrespondenceDelete) = ToBool(pDr("CorrAllowDelete"))
-        iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.OrderAllowBalance) = ToBool(pDr("OAllowBalance"))
-        iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.GlobalCustomerInfoSync) = ToBool(pDr("GAllowCustomerInfoSync"))
-        iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.GlobalCommission) = ToBool(pDr("GAllowCommission"))
+        iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.AllowBalance) = ToBool(pDr("OAllowBalance"))
+        iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.CustomerInfoSync) = ToBool(pDr("GAllowCustomerInfoSync"))
+        iper.HasPermission02(IUserPermissions.PERMISSION02_NAME.AllowCommission) = ToBool(pDr("GAllowCommission"))
 
         ' These two are derived rather than read. They must follow the JobAdd and JobEdit
         ' assignments above, or they would see the unset values. For example, JobAdd on and
-        ' JobEdit off gives CanUserViewCustomer on and CanUserViewJob off.
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.CanUserViewCustomer) = (iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobAdd) Or iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobEdit))
-        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.CanUserViewJob) = iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobEdit)
+        ' JobEdit off gives SchedulerView (viewing the customer) on and SchedulerEdit (viewing the
+        ' job) off.
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.SchedulerView) = (iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobAdd) Or iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobEdit))
+        iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.SchedulerEdit) = iper.HasPermission01(IUserPermissions.PERMISSION01_NAME.JobEdit)
 
         Dim sql As String
 

@@ -1,7 +1,7 @@
 Public Class trgCorrespondenceBeldara_InsertUpdateDelete
     Inherits UpgradeDatabase.TableBase
 
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("trgCorrespondenceBeldara_InsertUpdateDelete", pSource, pTarget)
         Me.IsTrigger = True
 

@@ -7,7 +7,7 @@ Imports System.Text
 Public Class uspProspectFromCustomer
 	Inherits TableBase
 
-	Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+	Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
 		MyBase.New("uspProspectFromCustomer", pSource, pTarget)
 		Me.IsProc = True
 	End Sub

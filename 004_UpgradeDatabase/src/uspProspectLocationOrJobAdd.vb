@@ -2,7 +2,7 @@ Imports System.Text
 Public Class uspProspectLocationOrJobAdd
 	Inherits TableBase
 
-	Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+	Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
 		MyBase.New("uspProspectLocationOrJobAdd", pSource, pTarget)
 		Me.IsProc = True
 	End Sub

@@ -2,7 +2,7 @@ Imports System.Text
 Public Class uspRescheduleRecurringService
 	Inherits TableBase
 
-	Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+	Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
 		MyBase.New("uspRescheduleRecurringService", pSource, pTarget)
 		Me.IsProc = True
 	End Sub

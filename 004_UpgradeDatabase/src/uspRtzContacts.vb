@@ -348,7 +348,7 @@ Public Class uspRtzContacts
     ''' <summary>
     ''' The name passed to TableBase matches the procedure name in the CREATE PROCEDURE script.
     ''' </summary>
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("uspRtzContacts", pSource, pTarget)
         IsProc = True
     End Sub

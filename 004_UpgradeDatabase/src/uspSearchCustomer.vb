@@ -6,7 +6,7 @@ Imports System.Text
 Public Class uspSearchCustomer
     Inherits TableBase
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("uspSearchCustomer", pSource, pTarget)
         Me.IsProc = True
     End Sub

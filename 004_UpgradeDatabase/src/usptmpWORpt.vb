@@ -5,7 +5,7 @@
 Public Class usptmpWORpt
     Inherits TableBase
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("usptmpWORpt", pSource, pTarget)
         IsProc = True
     End Sub

@@ -5,7 +5,7 @@ Imports SSSettings
 ''' </summary>
 Public Class vwReportScheduleAdditionalDates
     Inherits TableBase
-    Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwReportScheduleAdditionalDates", pSource, pTarget)
         IsView = True
     End Sub

@@ -4,7 +4,7 @@ Imports BriveNia.MiroRia
 
 Public Class vwScheduledDates
     Inherits TableBase
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwScheduledDates", pSource, pTarget)
         IsView = True
     End Sub

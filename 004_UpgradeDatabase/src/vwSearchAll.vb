@@ -8,7 +8,7 @@ Imports BriveNia.MiroRia
 ''' </summary>
 Public Class vwSearchAll
     Inherits TableBase
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwSearchAll", pSource, pTarget)
         IsView = True
     End Sub

@@ -5,7 +5,7 @@ Imports System.Text
 Public Class vwTimestampSummary
     Inherits TableBase
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwTimestampSummary", pSource, pTarget)
         ' Marks this object as a view for the base class.
         IsView = True

@@ -7,7 +7,7 @@ Public Class vwWorkOrderSummary
     Inherits TableBase
 
 
-    Public Sub New(ByRef pSource As MiroRia.Database, ByRef pTarget As MiroRia.Database)
+    Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
         MyBase.New("vwWorkOrderSummary", pSource, pTarget)
         Me.IsView = True
 

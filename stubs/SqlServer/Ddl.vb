@@ -63,13 +63,13 @@ Public Module Ddl
     End Sub
 
     Private Sub Not_Run(s As SqlSession, st As List(Of Tok))
-        Program.Log(s.Spid, "  not run", Lexer.Emit(st) & " (answered as done)")
+        s.Not_Run(Lexer.Emit(st) & " (answered as done)")
     End Sub
 
     Private Sub Keep(s As SqlSession, name As String, type As String, parent As String, definition As String, extra As String)
         s.Run_Raw("INSERT OR REPLACE INTO __objects (name, type, parent, definition, extra) VALUES (@p0, @p1, @p2, @p3, @p4)", name, type, parent, definition, extra)
         s.Bump_Objects()
-        Program.Log(s.Spid, "  kept", type & " " & name & If(parent IsNot Nothing, " on " & parent, "") & " (kept by name, not run)")
+        Program.Log(s.Spid, "  kept", type & " " & name & If(parent IsNot Nothing, " on " & parent, "") & If(type = "P", " (kept by name, run when called)", " (kept by name, not run)"))
     End Sub
 
     Private Sub Forget(s As SqlSession, name As String)
@@ -240,6 +240,13 @@ Public Module Ddl
             End If
         End While
         Dim ci As ColumnInfo = Values.Column_From_Declared("", typeText)
+        If (typeText = "timestamp" OrElse typeText = "rowversion") AndAlso Not table.StartsWith("#") Then
+            ' a row version: a new value on every insert and update
+            parts.Add("DEFAULT (randomblob(8))")
+            Dim col As String = cd.Name
+            later.Add(Sub() s.Run_Logged("CREATE TRIGGER " & Q("__rowversion__" & table) & " AFTER UPDATE ON " & Q(table) & " FOR EACH ROW WHEN NEW." & Q(col) & " IS OLD." & Q(col) &
+                                         " BEGIN UPDATE " & Q(table) & " SET " & Q(col) & " = randomblob(8) WHERE rowid = NEW.rowid; END"))
+        End If
         If cd.Identity Then
             cd.Sql = Q(cd.Name) & " Integer PRIMARY KEY AUTOINCREMENT"
         Else
@@ -490,6 +497,11 @@ Public Module Ddl
         Dim name As String = st(k).Text
         k += 2 ' name ON
         Dim table As String = Lexer.Object_Name(st, k)
+        If s.Object_Type(table) = "V" Then
+            ' an indexed view: SQLite indexes no views, and the view reads the same without it
+            s.Not_Run(Lexer.Emit(st) & " (an index on a view; answered as done)")
+            Return
+        End If
         Dim close As Integer = Rewriter.Close_Paren(st, k)
         Dim colToks = st.GetRange(k + 1, close - k - 1)
         Dim colsText As String = String.Join(", ", Rewriter.Split_Args(colToks, 0, colToks.Count).Select(Function(a) Q(a(0).Text) & If(a.Count > 1 AndAlso a(1).Kw("DESC"), " DESC", "")))

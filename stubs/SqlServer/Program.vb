@@ -5,7 +5,7 @@
 ' SQLite file (Mono.Data.Sqlite); T-SQL is rewritten to SQLite's dialect before it runs.
 '
 ' Usage: mono SqlServer.exe <port> <dataFolder> <logFile> [instanceName ...]
-' Binds 127.0.0.1; for the machine's own name see Main (answers this machine only). Every batch and call received is written to the log file.
+' Binds 127.0.0.1 only. Every batch and call received is written to the log file.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
@@ -36,42 +36,13 @@ Public Module Program
         SqlFunctions.Register()
         Log(0, "start", "port " & Port & ", data " & DataFolder & ", instances " & String.Join(",", Instances))
 
-        ' Mono resolves the machine's own name (My.Computer.Name, used in "<machine>\cylaren") to the
-        ' machine's interface addresses rather than to /etc/hosts' 127.0.0.1. So that such names
-        ' reach the stand-in, it also listens on those addresses, and there it answers only peers
-        ' that are this machine itself.
-        Dim addrs As New List(Of IPAddress) From {IPAddress.Loopback}
-        Try
-            For Each a As IPAddress In Dns.GetHostAddresses(Environment.MachineName)
-                If a.AddressFamily = AddressFamily.InterNetwork AndAlso Not IPAddress.IsLoopback(a) AndAlso Not addrs.Contains(a) Then addrs.Add(a)
-            Next
-        Catch ex As Exception
-        End Try
-        m_Local = addrs
-        Log(0, "start", "listening on " & String.Join(", ", addrs) & " (non-loopback addresses answer this machine only)")
-
-        For Each a As IPAddress In addrs
-            Dim addr As IPAddress = a
-            If Instances.Count > 0 Then
-                Dim bt As New Thread(Sub() Browser_Loop(addr))
-                bt.IsBackground = True
-                bt.Start()
-            End If
-            If Not addr.Equals(IPAddress.Loopback) Then
-                Dim lt As New Thread(Sub() Listen(addr))
-                lt.IsBackground = True
-                lt.Start()
-            End If
-        Next
+        If Instances.Count > 0 Then
+            Dim bt As New Thread(AddressOf Browser_Loop)
+            bt.IsBackground = True
+            bt.Start()
+        End If
         Listen(IPAddress.Loopback)
         Return 0
-    End Function
-
-    Private m_Local As New List(Of IPAddress)
-
-    Private Function Is_Local(ep As EndPoint) As Boolean
-        Dim ip As IPEndPoint = TryCast(ep, IPEndPoint)
-        Return ip IsNot Nothing AndAlso (IPAddress.IsLoopback(ip.Address) OrElse m_Local.Contains(ip.Address))
     End Function
 
     Private Sub Listen(addr As IPAddress)
@@ -80,15 +51,10 @@ Public Module Program
             listener.Start()
         Catch ex As Exception
             Log(0, "start", "cannot listen on " & addr.ToString() & ":" & Port & ": " & ex.Message)
-            If addr.Equals(IPAddress.Loopback) Then Environment.Exit(1)
-            Return
+            Environment.Exit(1)
         End Try
         Do
             Dim client As TcpClient = listener.AcceptTcpClient()
-            If Not Is_Local(client.Client.RemoteEndPoint) Then
-                client.Close()
-                Continue Do
-            End If
             Dim spid As Integer = Interlocked.Increment(m_NextSpid)
             Dim t As New Thread(Sub() Call New TdsSession(client, spid).Run())
             t.IsBackground = True
@@ -97,19 +63,19 @@ Public Module Program
     End Sub
 
     ''' <summary>SQL Server Browser: answers CLNT_UCAST_INST (0x04) and the list requests (0x02/0x03).</summary>
-    Private Sub Browser_Loop(addr As IPAddress)
+    Private Sub Browser_Loop()
         Dim udp As UdpClient
         Try
-            udp = New UdpClient(New IPEndPoint(addr, 1434))
+            udp = New UdpClient(New IPEndPoint(IPAddress.Loopback, 1434))
         Catch ex As Exception
-            Log(0, "browser", "cannot bind UDP " & addr.ToString() & ":1434: " & ex.Message)
+            Log(0, "browser", "cannot bind UDP 127.0.0.1:1434: " & ex.Message)
             Return
         End Try
         Do
             Try
                 Dim remote As New IPEndPoint(IPAddress.Any, 0)
                 Dim req As Byte() = udp.Receive(remote)
-                If req.Length = 0 OrElse Not Is_Local(remote) Then Continue Do
+                If req.Length = 0 Then Continue Do
                 Dim answer As New StringBuilder
                 Dim asked As String = ""
                 If req(0) = 4 AndAlso req.Length > 1 Then

@@ -104,7 +104,7 @@ Public Class Rewriter
                     Dim table As String = Alias_Table(src, target)
                     Dim nt As New List(Of Tok) From {New Tok(TK.Word, "DELETE"), New Tok(TK.Word, "FROM"), New Tok(TK.Quoted, table),
                         New Tok(TK.Word, "WHERE"), New Tok(TK.Word, "rowid"), New Tok(TK.Word, "IN"), New Tok(TK.Op, "("), New Tok(TK.Word, "SELECT"),
-                        New Tok(TK.Quoted, target), New Tok(TK.Op, "."), New Tok(TK.Word, "rowid"), New Tok(TK.Word, "FROM")}
+                        New Tok(TK.Quoted, If(table = target, Table_Alias(src, target), target)), New Tok(TK.Op, "."), New Tok(TK.Word, "rowid"), New Tok(TK.Word, "FROM")}
                     nt.AddRange(src)
                     nt.Add(New Tok(TK.Op, ")"))
                     toks = nt
@@ -127,6 +127,37 @@ Public Class Rewriter
                         itemStart = depth = 0 AndAlso toks(k).IsOp(",")
                         k += 1
                     End While
+                End If
+                ' UPDATE t SET a = v FROM (SELECT TOP n col a FROM table WHERE ...) t
+                '   -> UPDATE table SET col = v WHERE rowid IN (SELECT TOP n rowid FROM table WHERE ...)
+                Dim uf As Integer = SqlSession.Top_Level_Index(toks, "FROM", Math.Max(s, 0))
+                If s > 0 AndAlso uf > 0 AndAlso uf + 2 < toks.Count AndAlso toks(uf + 1).IsOp("(") AndAlso toks(uf + 2).Kw("SELECT") Then
+                    Dim c As Integer = Close_Paren(toks, uf + 1)
+                    Dim tail As List(Of Tok) = toks.GetRange(c + 1, toks.Count - c - 1).Where(Function(x) Not x.Kw("AS") AndAlso Not x.IsOp(";")).ToList()
+                    If tail.Count = 1 AndAlso String.Equals(tail(0).Text, toks(1).Text, StringComparison.OrdinalIgnoreCase) Then
+                        Dim inner As List(Of Tok) = toks.GetRange(uf + 2, c - uf - 2)
+                        Dim fi As Integer = SqlSession.Top_Level_Index(inner, "FROM")
+                        Dim x As Integer = fi + 1
+                        Dim table As String = Lexer.Object_Name(inner, x)
+                        Dim topEnd As Integer = If(inner(1).Kw("TOP"), If(inner(2).IsOp("("), Close_Paren(inner, 2) + 1, 3), 1)
+                        Dim cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                        For Each it In Split_Args(inner, topEnd, fi)
+                            If it.Count > 0 AndAlso it(0).IsName Then cols(it(it.Count - 1).Text) = it(0).Text
+                        Next
+                        Dim nt As New List(Of Tok) From {W("UPDATE"), New Tok(TK.Quoted, table)}
+                        For q As Integer = s To uf - 1
+                            Dim t As Tok = toks(q)
+                            If t.IsName AndAlso q + 1 < uf AndAlso toks(q + 1).IsOp("=") AndAlso (toks(q - 1).Kw("SET") OrElse toks(q - 1).IsOp(",")) AndAlso cols.ContainsKey(t.Text) Then t = New Tok(TK.Quoted, cols(t.Text))
+                            nt.Add(t)
+                        Next
+                        nt.AddRange({W("WHERE"), W("rowid"), W("IN"), O("(")})
+                        nt.AddRange(inner.GetRange(0, topEnd))
+                        nt.Add(W("rowid"))
+                        nt.AddRange(inner.GetRange(fi, inner.Count - fi))
+                        nt.Add(O(")"))
+                        toks = nt
+                        Return Rewrite(toks)
+                    End If
                 End If
                 Update_From(toks)
         End Select
@@ -229,9 +260,11 @@ Public Class Rewriter
             Dim tbl As String = Lexer.Object_Name(sg, q)
             If q < sg.Count AndAlso sg(q).Kw("AS") Then q += 1
             Dim al As String = If(q < sg.Count AndAlso sg(q).IsName AndAlso Not sg(q).Kw("ON"), sg(q).Text, tbl)
-            If String.Equals(al, target, StringComparison.OrdinalIgnoreCase) Then
+            If String.Equals(al, target, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(tbl, target, StringComparison.OrdinalIgnoreCase) Then
+                ' the target, by its alias or by its table's name
                 hit = i
                 realTable = tbl
+                target = al
                 Dim onIdx As Integer = sg.FindIndex(Function(x) x.Kw("ON"))
                 If onIdx > 0 Then conds.Add(sg.GetRange(onIdx + 1, sg.Count - onIdx - 1))
                 Exit For
@@ -285,6 +318,17 @@ Public Class Rewriter
         If e < toks.Count AndAlso toks(e).Kw("PERCENT") Then e += 1
         toks.RemoveRange(p, e - p)
     End Sub
+
+    ''' <summary>The alias a table has in a FROM list (the table's own name when it has none).</summary>
+    Private Shared Function Table_Alias(src As List(Of Tok), table As String) As String
+        For k As Integer = 0 To src.Count - 2
+            If src(k).IsName AndAlso String.Equals(src(k).Text, table, StringComparison.OrdinalIgnoreCase) Then
+                Dim p As Integer = If(src(k + 1).Kw("AS"), k + 2, k + 1)
+                If p < src.Count AndAlso src(p).IsName AndAlso Not Keywords.Contains(src(p).Up) AndAlso Not src(p).Kw("WITH") Then Return src(p).Text
+            End If
+        Next
+        Return table
+    End Function
 
     ''' <summary>The table an alias stands for in a FROM list (the alias itself when it is a table).</summary>
     Private Shared Function Alias_Table(src As List(Of Tok), aliasName As String) As String

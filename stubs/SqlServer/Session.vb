@@ -2,7 +2,9 @@
 ' T-SQL batches statement by statement against one SQLite file per database: control flow (IF,
 ' ELSE, BEGIN...END, WHILE), variables (DECLARE, SET, SELECT @v =), USE, transactions, and each
 ' statement rewritten by Rewriter. CREATE PROCEDURE/FUNCTION/TRIGGER are kept by name in the
-' table __objects of the database and not run; so are constraints SQLite cannot add afterwards.
+' table __objects of the database, and so are constraints SQLite cannot add afterwards. A kept
+' procedure is run when called if every statement of its body runs here; else the call is
+' answered as done with no rows.
 Imports Mono.Data.Sqlite
 
 Public Class SqlSession
@@ -23,7 +25,23 @@ Public Class SqlSession
 
     Private Class ReturnSignal
         Inherits Exception
+        Public Value As Object
     End Class
+
+    ''' <summary>What a procedure run hands back: its parameters in order, their last values, its RETURN value.</summary>
+    Private Class ProcResult
+        Public Names As New List(Of String)
+        Public Finals As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Public ReturnValue As Integer
+    End Class
+
+    ''' <summary>How many statements (and calls) were answered as done without running, this session.</summary>
+    Private m_NotRun As Integer
+
+    Public Sub Not_Run(text As String)
+        m_NotRun += 1
+        Program.Log(m_Spid, "  not run", text)
+    End Sub
 
     Public Sub New(spid As Integer)
         m_Spid = spid
@@ -208,6 +226,8 @@ Public Class SqlSession
         End If
         Program.Log(m_Spid, "[" & Database & "] received", logText)
         Dim toks As List(Of Tok) = Lexer.Tokenize(text)
+        ' a batch that begins with a name, not a statement word, calls that procedure
+        If toks.Count > 0 AndAlso toks(0).IsName AndAlso Not (toks(0).Kind = TK.Word AndAlso StartWords.Contains(toks(0).Up)) Then toks.Insert(0, New Tok(TK.Word, "EXEC"))
         Dim i As Integer = 0
         Try
             Exec_Range(toks, i, toks.Count, outs)
@@ -232,12 +252,18 @@ Public Class SqlSession
         End Select
         Dim text As String = "rpc " & procName & " " & String.Join(", ", pars.Select(Function(p) p.Name & "=" & Values.To_Log(p.Value) & If(p.IsOutput, " OUTPUT", "")))
         Program.Log(m_Spid, "[" & Database & "] received", text)
-        Call_Procedure(name, pars.Select(Function(p) p.Value).ToList(), outs)
-        Return 0
+        Dim r As ProcResult = Call_Procedure(name, pars.Select(Function(p) p.Value).ToList(), outs, pars.Select(Function(p) p.Name).ToList())
+        If r Is Nothing Then Return 0
+        For k As Integer = 0 To pars.Count - 1
+            Dim target As String = If(String.IsNullOrEmpty(pars(k).Name), If(k < r.Names.Count, r.Names(k), ""), pars(k).Name)
+            If pars(k).IsOutput AndAlso r.Finals.ContainsKey(target) Then pars(k).Value = r.Finals(target)
+        Next
+        Return r.ReturnValue
     End Function
 
-    ''' <summary>A stored procedure call: system procedures the code uses run; others are kept, not run.</summary>
-    Private Sub Call_Procedure(name As String, args As List(Of Object), outs As List(Of Outcome))
+    ''' <summary>A stored procedure call: system procedures the code uses run, and kept procedures whose
+    ''' body runs here. Gives the procedure's result, or Nothing when it was answered as done.</summary>
+    Private Function Call_Procedure(name As String, args As List(Of Object), outs As List(Of Outcome), names As List(Of String)) As ProcResult
         Select Case name.ToLowerInvariant()
             Case "sp_tablecollations_100", "sp_tablecollations_90", "sp_tablecollations"
                 Dim tbl As String = Last_Part(Values.To_Text(args(0)))
@@ -260,9 +286,95 @@ Public Class SqlSession
                 End If
             Case Else
                 Dim t As String = Object_Type(name)
-                Program.Log(m_Spid, "  not run", "procedure " & name & If(t = "", " (no such procedure here)", " (kept by name, not run)") & "; answered as done")
+                If t = "P" Then
+                    Dim r As ProcResult = Run_Procedure(name, args, names, outs)
+                    If r IsNot Nothing Then Return r
+                End If
+                Not_Run("procedure " & name & If(t = "", " (no such procedure here)", " (kept by name, its body does not run here)") & "; answered as done")
         End Select
-    End Sub
+        Return Nothing
+    End Function
+
+    ''' <summary>Runs a kept procedure: its @parameters (before AS) bound to the arguments by position
+    ''' or name, then its body. Its results go to outs only if every statement ran; else Nothing.</summary>
+    Private Function Run_Procedure(name As String, args As List(Of Object), names As List(Of String), outs As List(Of Outcome)) As ProcResult
+        Dim st As List(Of Tok) = Lexer.Tokenize(CStr(Query(Conn(), "SELECT definition FROM __objects WHERE name = @p0", name)(0)(0)))
+        Dim j As Integer = 0
+        While j < st.Count AndAlso Not st(j).Kw("PROC", "PROCEDURE")
+            j += 1
+        End While
+        j += 1
+        Lexer.Object_Name(st, j)
+        Dim asIdx As Integer = Top_Level_Index(st, "AS", j)
+        If asIdx < 0 Then Return Nothing
+        Dim ps As List(Of Tok) = st.GetRange(j, asIdx - j)
+        Dim w As Integer = Top_Level_Index(ps, "WITH")
+        If w >= 0 Then ps = ps.GetRange(0, w)
+        If ps.Count >= 2 AndAlso ps(0).IsOp("(") AndAlso ps(ps.Count - 1).IsOp(")") Then ps = ps.GetRange(1, ps.Count - 2)
+        Dim r As New ProcResult
+        Dim vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Dim types As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim saved = m_Vars, savedNoCount As Boolean = m_NoCount, notRunBefore As Integer = m_NotRun
+        Dim temps As List(Of Object()) = Query(Conn(), "SELECT name FROM sqlite_temp_master WHERE type = 'table'")
+        Dim mine As New List(Of Outcome)
+        Dim ran As Boolean = True
+        Try
+            ' @name [AS] type [= default] [OUTPUT | OUT | READONLY]
+            For Each item In Rewriter.Split_Args(ps, 0, ps.Count)
+                If item.Count = 0 OrElse item(0).Kind <> TK.Var Then Continue For
+                Dim e As Integer = 1
+                While e < item.Count AndAlso Not item(e).IsOp("=") AndAlso Not item(e).Kw("OUTPUT", "OUT", "READONLY")
+                    e += 1
+                End While
+                Dim pn As String = item(0).Text
+                r.Names.Add(pn)
+                types(pn) = Lexer.Emit(item.GetRange(1, e - 1).Where(Function(x) Not x.Kw("AS")))
+                vars(pn) = DBNull.Value
+                If e < item.Count AndAlso item(e).IsOp("=") Then
+                    Dim d As Integer = e + 1
+                    While d < item.Count AndAlso Not item(d).Kw("OUTPUT", "OUT", "READONLY")
+                        d += 1
+                    End While
+                    vars(pn) = Eval(item.GetRange(e + 1, d - e - 1))
+                End If
+            Next
+            For a As Integer = 0 To args.Count - 1
+                Dim target As String = If(names IsNot Nothing AndAlso a < names.Count AndAlso Not String.IsNullOrEmpty(names(a)), names(a), If(a < r.Names.Count, r.Names(a), ""))
+                If Not vars.ContainsKey(target) Then Throw New SqlFailure("Procedure or function " & name & " has too many arguments specified.", 8144)
+                Dim v As Object = args(a)
+                Try
+                    v = SqlFunctions.Convert_To(types(target), v, DBNull.Value)
+                Catch
+                End Try
+                vars(target) = v
+            Next
+            Program.Log(m_Spid, "  run", "procedure " & name & " " & String.Join(", ", r.Names.Select(Function(n) n & "=" & Values.To_Log(vars(n)))))
+            m_Vars = vars
+            Dim i As Integer = asIdx + 1
+            Try
+                Exec_Range(st, i, st.Count, mine)
+            Catch ex As ReturnSignal
+                If ex.Value IsNot Nothing AndAlso Not SqlFunctions.IsNull(ex.Value) Then r.ReturnValue = CInt(Values.To_Long(ex.Value))
+            End Try
+        Catch ex As SqlFailure When ex.Message.Contains("stand-in")
+            Program.Log(m_Spid, "  error", ex.Message)
+            ran = False
+        Finally
+            For Each k As String In vars.Keys
+                r.Finals(k) = vars(k)
+            Next
+            m_Vars = saved
+            m_NoCount = savedNoCount
+            ' temporary tables made by the procedure end with it
+            For Each t In Query(Conn(), "SELECT name FROM sqlite_temp_master WHERE type = 'table'")
+                If Not temps.Any(Function(x) CStr(x(0)) = CStr(t(0))) Then Raw(Conn(), "DROP TABLE temp." & Q(CStr(t(0))))
+            Next
+        End Try
+        If Not ran OrElse m_NotRun > notRunBefore Then Return Nothing
+        outs.AddRange(mine)
+        Program.Log(m_Spid, "  ran", "procedure " & name & ", return " & r.ReturnValue)
+        Return r
+    End Function
 
     Private Function Table_Collations(tbl As String) As Outcome
         Dim rs As New ResultSet
@@ -280,13 +392,14 @@ Public Class SqlSession
 
     Public Function Bulk_Insert(cols As List(Of ColumnInfo), rows As List(Of Object())) As Integer
         If m_BulkTable Is Nothing Then Throw New SqlFailure("Bulk load data came without an INSERT BULK statement.")
-        Dim sql As String = "INSERT INTO " & Q(m_BulkTable) & " (" & String.Join(", ", cols.Select(Function(c) Q(c.Name))) & ") VALUES (" &
-            String.Join(", ", Enumerable.Range(0, cols.Count).Select(Function(k) "@p" & k)) & ")"
         Dim own As Boolean = m_TranDepth = 0
         If own Then Raw(Conn(), "BEGIN IMMEDIATE")
         Try
             For Each r As Object() In rows
-                Raw(Conn(), sql, r)
+                ' a null takes the column's default, as bulk loads do unless told to keep nulls
+                Dim ks As List(Of Integer) = Enumerable.Range(0, cols.Count).Where(Function(k) Not SqlFunctions.IsNull(r(k))).ToList()
+                Raw(Conn(), "INSERT INTO " & Q(m_BulkTable) & If(ks.Count = 0, " DEFAULT VALUES", " (" & String.Join(", ", ks.Select(Function(k) Q(cols(k).Name))) & ") VALUES (" &
+                    String.Join(", ", ks.Select(Function(k) "@p" & ks.IndexOf(k))) & ")"), ks.Select(Function(k) r(k)).ToArray())
             Next
             If own Then Raw(Conn(), "COMMIT")
         Catch
@@ -372,7 +485,12 @@ Public Class SqlSession
                 Exec_Range(toks, k, e, outs)
                 i = e + 1
             ElseIf t.Kw("RETURN") Then
-                Throw New ReturnSignal()
+                Dim sig As New ReturnSignal()
+                If i + 1 < endIdx AndAlso Not toks(i + 1).IsOp(";") AndAlso Not toks(i + 1).Kw("END", "ELSE") AndAlso
+                   Not (toks(i + 1).Kind = TK.Word AndAlso StartWords.Contains(toks(i + 1).Up)) Then
+                    sig.Value = Eval(toks.GetRange(i + 1, Statement_End(toks, i, endIdx) - i - 1))
+                End If
+                Throw sig
             ElseIf t.Kw("BREAK", "CONTINUE") Then
                 i += 1
             Else
@@ -454,7 +572,7 @@ Public Class SqlSession
             If k < endIdx AndAlso toks(k).Kw("PROC", "PROCEDURE", "FUNCTION", "TRIGGER", "VIEW") Then Return endIdx
         End If
         Dim depth As Integer = 0, caseDepth As Integer = 0
-        Dim seenValues As Boolean = False, seenSet As Boolean = False, seenMain As Boolean = False, seenVerb As Boolean = False
+        Dim seenValues As Boolean = False, seenSet As Boolean = False, seenMain As Boolean = False, seenVerb As Boolean = False, withInsert As Boolean = False
         For j As Integer = i + 1 To endIdx - 1
             Dim t As Tok = toks(j)
             If t.IsOp("(") Then depth += 1 : Continue For
@@ -479,11 +597,14 @@ Public Class SqlSession
                 Case "SELECT"
                     cont = prev = "UNION" OrElse prev = "ALL" OrElse prev = "EXCEPT" OrElse prev = "INTERSECT" OrElse
                         (first = "INSERT" AndAlso Not seenValues) OrElse (first = "WITH" AndAlso Not seenMain) OrElse
-                        (first = "DECLARE" AndAlso prev = "FOR")
+                        (first = "DECLARE" AndAlso prev = "FOR") OrElse (withInsert AndAlso Not seenValues)
                     If first = "WITH" Then seenMain = True
+                    withInsert = False
                 Case "INSERT", "UPDATE", "DELETE"
                     cont = prev = "ON" OrElse prev = "FOR" OrElse prev = "AFTER" OrElse prev = "," OrElse prev = "THEN" OrElse prev = "OF" OrElse
                         (first = "WITH" AndAlso Not seenMain) OrElse prev = "GRANT"
+                    ' WITH ... INSERT INTO t SELECT ...: the SELECT belongs to it
+                    withInsert = first = "WITH" AndAlso Not seenMain AndAlso t.Up = "INSERT"
                     If first = "WITH" Then seenMain = True
                 Case "SET"
                     cont = (first = "UPDATE" AndAlso Not seenSet) OrElse prev = "DELETE" OrElse prev = "UPDATE" OrElse first = "MERGE" OrElse first = "ALTER" OrElse
@@ -568,7 +689,7 @@ Public Class SqlSession
             Dim m As String = ex.Message.Replace(vbCr, " ").Replace(vbLf, " ")
             If Beyond_Sqlite(m) Then
                 ' a statement the stand-in cannot run after rewriting is answered as done, with no rows
-                Program.Log(m_Spid, "  not run", "SQLite cannot run it (" & m & "); answered as done <- " & text)
+                Not_Run("SQLite cannot run it (" & m & "); answered as done <- " & text)
                 outs.Add(New Outcome)
                 Return
             End If
@@ -654,7 +775,7 @@ Public Class SqlSession
             Case "CREATE", "ALTER", "DROP", "TRUNCATE"
                 Ddl.Execute(Me, st, outs)
             Case "GRANT", "DENY", "REVOKE", "DBCC", "CHECKPOINT", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "MERGE", "WAITFOR", "RECONFIGURE"
-                Program.Log(m_Spid, "  not run", Lexer.Emit(st) & " (answered as done)")
+                Not_Run(Lexer.Emit(st) & " (answered as done)")
                 outs.Add(New Outcome)
             Case "INSERT"
                 If second = "BULK" Then
@@ -752,6 +873,7 @@ Public Class SqlSession
         ' arguments: [@name =] value [OUTPUT], ...
         Dim args As New List(Of Object)
         Dim names As New List(Of String)
+        Dim outVars As New Dictionary(Of Integer, String)
         While k < st.Count
             Dim e As Integer = k
             Dim depth As Integer = 0
@@ -761,12 +883,14 @@ Public Class SqlSession
                 e += 1
             End While
             Dim a As List(Of Tok) = st.GetRange(k, e - k)
-            If a.Count > 0 AndAlso a(a.Count - 1).Kw("OUTPUT", "OUT") Then a.RemoveAt(a.Count - 1)
+            Dim isOut As Boolean = a.Count > 0 AndAlso a(a.Count - 1).Kw("OUTPUT", "OUT")
+            If isOut Then a.RemoveAt(a.Count - 1)
             Dim pname As String = Nothing
             If a.Count >= 2 AndAlso a(0).Kind = TK.Var AndAlso a(1).IsOp("=") Then
                 pname = a(0).Text
                 a = a.GetRange(2, a.Count - 2)
             End If
+            If isOut AndAlso a.Count = 1 AndAlso a(0).Kind = TK.Var Then outVars(names.Count) = a(0).Text
             names.Add(pname)
             If a.Count = 1 AndAlso a(0).Kind = TK.Word AndAlso Not a(0).Kw("NULL", "DEFAULT") Then
                 args.Add(a(0).Text)
@@ -786,27 +910,130 @@ Public Class SqlSession
             Return
         End If
         Program.Log(m_Spid, "  exec", name & " " & String.Join(", ", args.Select(Function(a) Values.To_Log(a))))
-        Call_Procedure(name, args, outs)
-        If rcVar IsNot Nothing Then m_Vars(rcVar) = 0L
+        Dim r As ProcResult = Call_Procedure(name, args, outs, names)
+        If r IsNot Nothing Then
+            For Each kv In outVars
+                Dim target As String = If(names(kv.Key), If(kv.Key < r.Names.Count, r.Names(kv.Key), ""))
+                If r.Finals.ContainsKey(target) Then m_Vars(kv.Value) = r.Finals(target)
+            Next
+        End If
+        If rcVar IsNot Nothing Then m_Vars(rcVar) = If(r Is Nothing, 0L, CLng(r.ReturnValue))
         outs.Add(New Outcome)
     End Sub
 
-    ''' <summary>SELECT, INSERT, UPDATE, DELETE (and WITH): rewritten and run by SQLite.</summary>
+    ''' <summary>SELECT, INSERT, UPDATE, DELETE (and WITH), with the kept table-valued functions it names in
+    ''' FROM run first: each call becomes a temporary table of the function's rows for this statement.</summary>
     Private Sub Exec_Dml(st As List(Of Tok), outs As List(Of Outcome))
+        Dim made As New List(Of String)
+        Try
+            Exec_Dml_Core(Table_Functions(st, made), outs)
+        Finally
+            For Each t As String In made
+                Raw(Conn(), "DROP TABLE IF EXISTS temp." & Q(t))
+            Next
+        End Try
+    End Sub
+
+    Private m_TvfCount As Integer
+
+    ''' <summary>The statement with each [dbo.]fn(args) after FROM, JOIN or a comma, where fn is a kept
+    ''' table-valued function, replaced by a temporary table filled by the function's body.</summary>
+    Private Function Table_Functions(st As List(Of Tok), made As List(Of String)) As List(Of Tok)
+        Dim res As New List(Of Tok)(st)
+        For i As Integer = res.Count - 2 To 1 Step -1
+            If Not (res(i).IsName AndAlso res(i + 1).IsOp("(")) Then Continue For
+            Dim s As Integer = i
+            If s >= 2 AndAlso res(s - 1).IsOp(".") Then s -= 2
+            If s < 1 OrElse Not (res(s - 1).Kw("FROM", "JOIN", "APPLY") OrElse res(s - 1).IsOp(",")) Then Continue For
+            Dim t As String = Object_Type(res(i).Text)
+            If t <> "TF" AndAlso t <> "IF" Then Continue For
+            Dim close As Integer = Rewriter.Close_Paren(res, i + 1)
+            Dim args As New List(Of Object)
+            For Each a In Rewriter.Split_Args(res, i + 2, close)
+                If a.Count > 0 Then args.Add(Eval(a))
+            Next
+            Dim tmp As String = "#tvf" & Threading.Interlocked.Increment(m_TvfCount)
+            made.Add(tmp)
+            Dim notRunBefore As Integer = m_NotRun
+            Try
+                Run_Table_Function(res(i).Text, args, tmp)
+            Catch ex As SqlFailure When ex.Message.Contains("stand-in")
+                Not_Run("function " & res(i).Text & ": " & ex.Message)
+            End Try
+            ' a body that does not run here leaves the call as it was (SQLite then cannot run the statement)
+            If m_NotRun > notRunBefore Then Continue For
+            res.RemoveRange(s, close - s + 1)
+            res.Insert(s, New Tok(TK.Quoted, tmp))
+        Next
+        Return res
+    End Function
+
+    ''' <summary>Runs a kept table-valued function into the temporary table tmp: RETURNS @t TABLE (...)
+    ''' with a body that fills @t, or RETURNS TABLE AS RETURN (SELECT ...).</summary>
+    Private Sub Run_Table_Function(name As String, args As List(Of Object), tmp As String)
+        Dim def As List(Of Tok) = Lexer.Tokenize(CStr(Query(Conn(), "SELECT definition FROM __objects WHERE name = @p0", name)(0)(0)))
+        Dim j As Integer = 0
+        While Not def(j).Kw("FUNCTION")
+            j += 1
+        End While
+        j += 1
+        Lexer.Object_Name(def, j)
+        Dim r As Integer = Top_Level_Index(def, "RETURNS", j)
+        Dim vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        Dim k As Integer = 0
+        For Each p In Rewriter.Split_Args(def, j + 1, r - 1)
+            If p.Count > 0 AndAlso p(0).Kind = TK.Var Then
+                vars(p(0).Text) = If(k < args.Count, args(k), DBNull.Value)
+                k += 1
+            End If
+        Next
+        Dim retVar As String = If(def(r + 1).Kind = TK.Var, def(r + 1).Text, Nothing)
+        Dim asIdx As Integer = Top_Level_Index(def, "AS", r)
+        Dim body As List(Of Tok)
+        If retVar Is Nothing Then
+            ' inline: RETURN (SELECT ...) becomes SELECT ... INTO tmp
+            body = def.GetRange(asIdx + 1, def.Count - asIdx - 1).Where(Function(x) Not x.Kw("RETURN")).ToList()
+            If body.Count > 1 AndAlso body(0).IsOp("(") Then body = body.GetRange(1, Rewriter.Close_Paren(body, 0) - 1)
+            body.InsertRange(Top_Level_Index(body, "FROM", Math.Max(0, Top_Level_Index(body, "SELECT"))), {New Tok(TK.Word, "INTO"), New Tok(TK.Quoted, tmp)})
+        Else
+            Dim ddl As New List(Of Tok) From {New Tok(TK.Word, "CREATE"), New Tok(TK.Word, "TABLE"), New Tok(TK.Quoted, tmp)}
+            ddl.AddRange(def.GetRange(r + 3, asIdx - r - 3))
+            Exec_Statement(ddl, New List(Of Outcome))
+            body = def.GetRange(asIdx + 1, def.Count - asIdx - 1).Select(Function(x) If(x.Kind = TK.Var AndAlso x.Up = retVar.ToUpperInvariant(), New Tok(TK.Quoted, tmp), x)).ToList()
+        End If
+        Program.Log(m_Spid, "  run", "function " & name & " into " & tmp)
+        Dim saved = m_Vars, savedNoCount As Boolean = m_NoCount
+        Try
+            m_Vars = vars
+            Dim i As Integer = 0
+            Exec_Range(body, i, body.Count, New List(Of Outcome))
+        Catch ex As ReturnSignal
+        Finally
+            m_Vars = saved
+            m_NoCount = savedNoCount
+        End Try
+    End Sub
+
+    Private Sub Exec_Dml_Core(st As List(Of Tok), outs As List(Of Outcome))
         Dim first As String = st(0).Up
-        ' SELECT @a = expr, @b = expr FROM ...: variable assignment
-        If first = "SELECT" AndAlso st.Count > 2 AndAlso st(1).Kind = TK.Var AndAlso st(2).IsOp("=") Then
-            Exec_Select_Assign(st)
-            Return
+        ' [WITH ...] SELECT [TOP n] @a = expr, @b = expr FROM ...: variable assignment
+        Dim a As Integer = If(first = "WITH", Top_Level_Index(st, "SELECT"), If(first = "SELECT", 0, -1))
+        If a >= 0 Then
+            a += 1
+            If a < st.Count AndAlso st(a).Kw("TOP") Then a = If(a + 1 < st.Count AndAlso st(a + 1).IsOp("("), Rewriter.Close_Paren(st, a + 1) + 1, a + 2)
+            If a + 1 < st.Count AndAlso st(a).Kind = TK.Var AndAlso st(a + 1).IsOp("=") Then
+                Exec_Select_Assign(st, a)
+                Return
+            End If
         End If
         If m_FmtOnly AndAlso first <> "SELECT" Then
             Program.Log(m_Spid, "  not run", Lexer.Emit(st) & " (FMTONLY)")
             Return
         End If
-        ' SELECT ... INTO newtable FROM ...
-        If first = "SELECT" Then
-            Dim into As Integer = Top_Level_Index(st, "INTO")
-            If into > 0 Then
+        ' [WITH ...] SELECT ... INTO newtable FROM ...
+        If first = "SELECT" OrElse first = "WITH" Then
+            Dim into As Integer = Top_Level_Index(st, "INTO", Math.Max(0, Top_Level_Index(st, "SELECT")))
+            If into > 0 AndAlso Not st(into - 1).Kw("INSERT") Then
                 Dim k As Integer = into + 1
                 Dim target As String = Lexer.Object_Name(st, k)
                 Dim sel As New List(Of Tok)(st.GetRange(0, into))
@@ -821,10 +1048,48 @@ Public Class SqlSession
         End If
         Dim rw As New Rewriter(Me)
         Dim sql As String = rw.Rewrite_Dml(st)
+        If first = "DELETE" AndAlso Instead_Of_Delete(st, sql, rw, outs) Then Return
         Dim o As Outcome = Run_Sqlite(sql, rw, first = "SELECT" OrElse first = "WITH")
         If m_FmtOnly AndAlso o.Result IsNot Nothing Then o.Result.Rows.Clear()
         Add_Outcome(outs, o)
     End Sub
+
+    Private ReadOnly m_InTrigger As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>A DELETE on a table with a kept INSTEAD OF DELETE trigger: the rows it would delete
+    ''' become the table "deleted" and the trigger's body runs in its place (not again for its own deletes).</summary>
+    Private Function Instead_Of_Delete(st As List(Of Tok), sql As String, rw As Rewriter, outs As List(Of Outcome)) As Boolean
+        Dim k As Integer = If(st.Count > 1 AndAlso st(1).Kw("FROM"), 2, 1)
+        Dim table As String = Lexer.Object_Name(st, k)
+        If m_InTrigger.Contains(table) OrElse Not sql.StartsWith("DELETE FROM ", StringComparison.OrdinalIgnoreCase) Then Return False
+        Dim body As List(Of Tok) = Nothing
+        For Each r In Query(Conn(), "SELECT definition FROM __objects WHERE type = 'TR' AND parent = @p0", table)
+            Dim t As List(Of Tok) = Lexer.Tokenize(CStr(r(0)))
+            Dim a As Integer = Top_Level_Index(t, "AS")
+            Dim i As Integer = Top_Level_Index(t, "INSTEAD")
+            If i > 0 AndAlso a > i AndAlso t.GetRange(i, a - i).Any(Function(x) x.Kw("DELETE")) Then body = t.GetRange(a + 1, t.Count - a - 1)
+        Next
+        If body Is Nothing Then Return False
+        Run_Logged("DROP TABLE IF EXISTS temp.""deleted""")
+        Run_Sqlite("CREATE TEMP TABLE ""deleted"" AS SELECT * FROM " & sql.Substring(12), rw, False)
+        Dim n As Long = Convert.ToInt64(Query(Conn(), "SELECT count(*) FROM temp.""deleted""")(0)(0))
+        Dim saved = m_Vars, savedNoCount As Boolean = m_NoCount
+        m_InTrigger.Add(table)
+        Program.Log(m_Spid, "  run", "INSTEAD OF DELETE trigger on " & table & " for " & n & " rows")
+        Try
+            m_Vars = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+            Dim i As Integer = 0
+            Exec_Range(body, i, body.Count, New List(Of Outcome))
+        Catch ex As ReturnSignal
+        Finally
+            m_InTrigger.Remove(table)
+            m_Vars = saved
+            m_NoCount = savedNoCount
+            Run_Logged("DROP TABLE IF EXISTS temp.""deleted""")
+        End Try
+        Add_Outcome(outs, New Outcome With {.RowCount = n})
+        Return True
+    End Function
 
     Private Sub Add_Outcome(outs As List(Of Outcome), o As Outcome)
         m_LastRowCount = Math.Max(0, o.RowCount)
@@ -832,11 +1097,11 @@ Public Class SqlSession
         outs.Add(o)
     End Sub
 
-    Private Sub Exec_Select_Assign(st As List(Of Tok))
+    Private Sub Exec_Select_Assign(st As List(Of Tok), itemStart As Integer)
         ' turn "@a = expr" items into "expr AS x" and assign from the last row
         Dim items As New List(Of Tok)
         Dim targets As New List(Of String)
-        Dim i As Integer = 1
+        Dim i As Integer = itemStart
         Dim depth As Integer = 0
         Dim fromIdx As Integer = st.Count
         Dim cur As New List(Of Tok)
@@ -864,7 +1129,7 @@ Public Class SqlSession
             i += 1
         End While
         Flush()
-        Dim sel As New List(Of Tok) From {New Tok(TK.Word, "SELECT")}
+        Dim sel As New List(Of Tok)(st.GetRange(0, itemStart))
         sel.AddRange(items)
         sel.AddRange(st.GetRange(fromIdx, st.Count - fromIdx))
         Dim rw As New Rewriter(Me)
@@ -935,6 +1200,7 @@ Public Class SqlSession
                             If Not IsDBNull(br("BaseTableName")) AndAlso CStr(br("BaseTableName")).Length > 0 Then c.BaseTable = CStr(br("BaseTableName"))
                             If Not IsDBNull(br("BaseColumnName")) Then c.BaseColumn = CStr(br("BaseColumnName"))
                             c.IsKey = Not IsDBNull(br("IsKey")) AndAlso CBool(br("IsKey"))
+                            c.NotNull = Not IsDBNull(br("AllowDBNull")) AndAlso Not CBool(br("AllowDBNull"))
                         End If
                         rs.Columns.Add(c)
                     Next

@@ -15,6 +15,7 @@ Public Class ColumnInfo
     Public BaseTable As String
     Public BaseColumn As String
     Public IsKey As Boolean
+    Public NotNull As Boolean
     Public Sub New()
     End Sub
     Public Sub New(name As String, sqlType As String)
@@ -478,7 +479,7 @@ Public Class TdsSession
         w.Write(CUShort(cols.Count))
         For Each c As ColumnInfo In cols
             w.Write(CUInt(0))
-            w.Write(CUShort(If(c.IsIdentity, &H10 Or &H9, &H9)))
+            w.Write(CUShort(If(c.IsIdentity, &H10, 0) Or If(c.NotNull, &H8, &H9)))
             Write_TypeInfo(w, c)
             Write_BVarChar(w, c.Name)
         Next

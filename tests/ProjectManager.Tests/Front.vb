@@ -13,10 +13,8 @@ Friend Class Front
     ''' <summary>The stand-in's address as serve.sh starts it; any login is accepted there.</summary>
     Friend Shared ReadOnly Server As String = If(Environment.GetEnvironmentVariable("SQLSERVER_STANDIN"), "127.0.0.1,14330")
 
-    ''' <summary>The tables the part reads and writes, in their plainest form.</summary>
+    ''' <summary>The other tables the part reads and writes, in their plainest form.</summary>
     Private Const Schema As String =
-        "CREATE TABLE tblPJItem (Id uniqueidentifier NOT NULL PRIMARY KEY, ParentId uniqueidentifier NULL, IType tinyint NOT NULL, ILabel nvarchar(255) NULL, IValue nvarchar(max) NULL, ISort smallint NOT NULL, IEnabled bit NOT NULL, IReqOr bit NOT NULL, IExtraInfo nvarchar(max) NULL);" &
-        "CREATE TABLE tblPJItemPreReq (ItemId uniqueidentifier NOT NULL, RItemId uniqueidentifier NOT NULL, RSort smallint NOT NULL, ROperator tinyint NOT NULL, RNot bit NOT NULL, RValue nvarchar(255) NULL, PRIMARY KEY (ItemId, RItemId));" &
         "CREATE TABLE tblCustomer (CustomerId uniqueidentifier NOT NULL PRIMARY KEY, ParentId uniqueidentifier NULL, RecordType int NOT NULL, Deleted bit NOT NULL, CName nvarchar(100) NULL, CIsActive bit NOT NULL, CJobStatus int NOT NULL, CEMail nvarchar(100) NULL);" &
         "CREATE TABLE tblUser (UserId int NOT NULL PRIMARY KEY, UFullName nvarchar(100) NULL, UIsActive bit NOT NULL);" &
         "CREATE TABLE tblAssets (AssetId uniqueidentifier NOT NULL PRIMARY KEY, AName nvarchar(100) NULL);" &
@@ -38,6 +36,15 @@ Friend Class Front
         Exec("master", "IF DB_ID('" & db & "') IS NOT NULL DROP DATABASE " & db)
         Exec("master", "CREATE DATABASE " & db)
         Exec(db, Schema)
+        ' tblPJItem, tblPJItemPreReq, the delete trigger and the uspPJ* procedures as 004 creates them
+        For Each o As UpgradeDatabase.TableBase In {New UpgradeDatabase.tblPJItem(Nothing, Nothing), New UpgradeDatabase.tblPJItemPreReq(Nothing, Nothing),
+                New UpgradeDatabase.trgtblPJItem_Delete(Nothing, Nothing), New UpgradeDatabase.uspPJGetProjectList(Nothing, Nothing),
+                New UpgradeDatabase.uspPJGetCollection(Nothing, Nothing), New UpgradeDatabase.uspPJCopyCollection(Nothing, Nothing),
+                New UpgradeDatabase.uspPJInsertUpdate(Nothing, Nothing), New UpgradeDatabase.uspPJRefresh(Nothing, Nothing),
+                New UpgradeDatabase.uspPJDelete(Nothing, Nothing), New UpgradeDatabase.uspPJReqInsertUpdate(Nothing, Nothing),
+                New UpgradeDatabase.uspPJReqDelete(Nothing, Nothing)}
+            Exec(db, o.Create_Table_Sql("1.0.76"))
+        Next
         For Each r In rows
             Exec(db, r)
         Next

@@ -7,16 +7,6 @@ Imports ProjectManager
 ''' </summary>
 Public Class Jobs
 
-#If PROCS Then
-    Private Const NeedsProcedures As String = Nothing
-    Private Const ProceduresNotRun As String = "the stand-in runs the procedure: Opening_a_project_shows_its_name_phases_and_items covers this"
-#Else
-    Private Const ProceduresNotRun As String = Nothing
-    ''' <summary>Every job below loads its project through uspPJGetCollection (and the list through
-    ''' uspPJGetProjectList); build with -p:StandInRunsProcedures=true once the stand-in runs them.</summary>
-    Private Const NeedsProcedures As String = "stubs/SqlServer keeps stored procedures without running them, so no project loads there"
-#End If
-
     Private Const P As String = "10000000-0000-0000-0000-000000000001"
     Private Const PH As String = "10000000-0000-0000-0000-000000000002"
     Private Const A As String = "10000000-0000-0000-0000-000000000003"
@@ -40,18 +30,7 @@ Public Class Jobs
         Return f.Find(Of DataGridView)("PhaseItemsGrid")
     End Function
 
-    <Fact(Skip:=ProceduresNotRun)>
-    Public Sub Opening_a_project_asks_the_server_for_it_by_id()
-        Using f As New Front("pm_ask", Project())
-            f.Pmc.EditMode = 1
-            ' The stand-in answers the procedure with no rows, so the control finds no project there.
-            Record.Exception(Sub() f.Pmc.OpenProjectId = P)
-            Dim log = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "stubs", "SqlServer", "run", "sqlserver.log")
-            Assert.Contains(("[pm_ask] received: rpc uspPJGetCollection @Id='" & P & "'").ToUpperInvariant(), IO.File.ReadAllText(log).ToUpperInvariant())
-        End Using
-    End Sub
-
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub Opening_a_project_shows_its_name_phases_and_items()
         Using f As New Front("pm_open", Project(Front.Item(A, PH, ItemType.TextItem, "Pressure", "42", 0)))
             Dim items = Open(f, 1)
@@ -61,7 +40,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub A_blank_new_project_refuses_a_taken_name_and_is_saved_for_the_customer()
         Using f As New Front("pm_new", Project().Concat({"INSERT INTO tblCustomer VALUES ('" & C & "', NULL, 0, 0, 'Acme', 1, 0, 'a@acme.test')"}).ToArray())
             f.Pmc.EditMode = 1
@@ -75,7 +54,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub A_new_project_from_a_template_copies_it_under_the_new_name()
         Using f As New Front("pm_tmpl", Front.Item(P, Nothing, ItemType.ProjectItem, "Pump Check", Nothing, 0, Front.Extra("ISTEMPLATE", "True")),
                                         Front.Item(PH, P, ItemType.PhaseItem, "Inspect", Nothing, 0))
@@ -92,7 +71,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub Data_entered_in_an_item_is_saved_at_once()
         Using f As New Front("pm_data", Project(Front.Item(A, PH, ItemType.TextItem, "Pressure", Nothing, 0)))
             Dim items = Open(f, 1)
@@ -101,7 +80,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub Design_adds_a_phase_and_an_item_reorders_and_saves_under_new_ids()
         Using f As New Front("pm_design", Project(Front.Item(A, PH, ItemType.TextItem, "First", Nothing, 0),
                                                   Front.Item(B, PH, ItemType.TextItem, "Second", Nothing, 1)))
@@ -128,7 +107,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub Design_renames_then_deletes_the_project()
         Using f As New Front("pm_rename", Project())
             Open(f, 2)
@@ -143,7 +122,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub Prerequisites_added_in_design_are_saved_with_the_project()
         ' On a phase: Mono merges one menu into another only once, so the item menu of design mode
         ' (two merges) lacks the entry there; the phase menu has it.
@@ -167,11 +146,11 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub A_prerequisite_removed_in_data_entry_is_deleted()
         Using f As New Front("pm_unreq", Project(Front.Item(A, PH, ItemType.TextItem, "Pressure", Nothing, 0),
                                                   Front.Item(B, PH, ItemType.CheckItem, "Passed", Nothing, 1),
-                                                  "INSERT INTO tblPJItemPreReq VALUES ('" & B & "', '" & A & "', 0, 3, 0, NULL)"))
+                                                  "INSERT INTO tblPJItemPreReq (ItemId, RItemId, RSort, ROperator, RNot, RValue) VALUES ('" & B & "', '" & A & "', 0, 3, 0, NULL)"))
             Dim items = Open(f, 1)
             Dim form = CType(f.Find(Of Control)("MainProjectForm1"), MainProjectForm)
             items.CurrentCell = items.Rows(1).Cells("PhaseItemLabelColumn")
@@ -188,11 +167,11 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub An_item_whose_prerequisites_are_met_asks_then_has_the_front_end_create_the_job()
         Using f As New Front("pm_trigger", Project(Front.Item(A, PH, ItemType.TextItem, "Pressure", Nothing, 0),
                                                     Front.Item(B, PH, ItemType.JobItem, "Repair", Nothing, 1, Front.Extra("ISTRIGGERCREATE", "True")),
-                                                    "INSERT INTO tblPJItemPreReq VALUES ('" & B & "', '" & A & "', 0, 3, 0, NULL)",
+                                                    "INSERT INTO tblPJItemPreReq (ItemId, RItemId, RSort, ROperator, RNot, RValue) VALUES ('" & B & "', '" & A & "', 0, 3, 0, NULL)",
                                                     "INSERT INTO tblCustomer VALUES ('" & J & "', NULL, 2, 0, 'Job 17', 1, 1, NULL)"))
             ' 4 = CreateNewJob: the front end creates the job and answers "<job id>|<name>".
             f.Reply = Function(t, m) If(t = 4, J & "|Job 17", Nothing)
@@ -205,7 +184,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub The_email_item_dialog_sends_through_the_front_end_and_marks_the_item_sent()
         Const TPL As String = "30000000-0000-0000-0000-000000000001"
         Using f As New Front("pm_email", Project(Front.Item(A, PH, ItemType.EmailItem, "Welcome", Nothing, 0, Front.Extra("TEMPLATEID", TPL, "TO", "a@acme.test")),
@@ -234,7 +213,7 @@ Public Class Jobs
         End Using
     End Sub
 
-    <Fact(Skip:=NeedsProcedures)>
+    <Fact>
     Public Sub The_project_list_opens_the_chosen_project()
         Using f As New Front("pm_list", Project())
             f.Pmc.EditMode = 2

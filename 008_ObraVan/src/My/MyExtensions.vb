@@ -44,13 +44,17 @@ Namespace My
         End Function
 
         ''' <summary>
-        ''' The front end's temporary Access database: an ODBC connection string goes through ODBC,
-        ''' anything else is taken as the database file.
+        ''' The front end's temporary Access database: an ODBC connection string goes through ODBC
+        ''' (one whose driver is SQL Server through SqlClient, as ConnectionString does), anything
+        ''' else is taken as the database file.
         ''' </summary>
         Public Function GetAccessTempDatabase(pConnectionString As String) As Database
             If pConnectionString.StartsWith("ODBC;", StringComparison.OrdinalIgnoreCase) Then pConnectionString = pConnectionString.Substring(5)
             If pConnectionString.IndexOf("DRIVER=", StringComparison.OrdinalIgnoreCase) >= 0 _
                 OrElse pConnectionString.IndexOf("DSN=", StringComparison.OrdinalIgnoreCase) >= 0 Then
+                If pConnectionString.IndexOf("SQL Server", StringComparison.OrdinalIgnoreCase) >= 0 Then
+                    Return New Database(DataObject.DATABASE_TYPE.SQL, Database.SQLServer_ODBC_to_OLEDB(pConnectionString))
+                End If
                 Return New Database(DataObject.DATABASE_TYPE.ODBC, pConnectionString)
             End If
             Return New Database(DataObject.DATABASE_TYPE.MSAccess, pConnectionString)

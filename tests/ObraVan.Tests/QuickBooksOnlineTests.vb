@@ -1,0 +1,281 @@
+Imports Newtonsoft.Json.Linq
+
+''' <summary>
+''' QuickBooks Online jobs of QBFunctions against the Intuit SDK stand-in (stubs/Intuit.Ipp, a
+''' company store in QBO_COMPANY_STORE) and the SQL Server stand-in; the front end's request
+''' objects come from the QBFC stand-in.
+''' </summary>
+<Collection("QuickBooks")>
+Public Class QuickBooksOnlineTests
+
+    Private Const Realm As String = "9130356"
+    Private ReadOnly mStore As String = IO.Path.Combine(IO.Path.GetTempPath(), "qbostore_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly mCustomer As Guid = Guid.NewGuid()
+    Private ReadOnly mDb As New SqlDatabase(
+        "CREATE TABLE USysInfo (qb_mode smallint NOT NULL, EcrmCid int NULL, EcrmEid nvarchar(50) NULL)",
+        "CREATE TABLE tblQboKeysEx (RealmId nvarchar(450) NULL, AccessToken nvarchar(4000) NULL, RefreshToken nvarchar(4000) NULL, ATutcDate datetime NULL, RTutcDate datetime NULL)",
+        "CREATE TABLE tblSetup (SQBUSorCA nvarchar(2) NULL, QBOSendCustomerMemo smallint NULL, MsgCustomerInvoice nvarchar(1000) NULL, MsgCustomerEstimate nvarchar(1000) NULL, " &
+            "SAddress1 nvarchar(50) NULL, SAddress2 nvarchar(50) NULL, SCity nvarchar(50) NULL, SState nvarchar(50) NULL, SZip nvarchar(50) NULL, ImagesDir nvarchar(255) NULL, QBAdvancedInventory smallint NOT NULL DEFAULT 0)",
+        "CREATE TABLE tblSetup2 (BatchInvoiceItemDescType int NOT NULL DEFAULT 0, UseOfficeAddressOnInvoice smallint NOT NULL DEFAULT 0)",
+        "CREATE TABLE tblCustomer (CustomerId uniqueidentifier NOT NULL PRIMARY KEY, CEMail nvarchar(255) NULL, GlobalTaxCalc tinyint NULL, CJobInstructions nvarchar(1000) NULL, SchedDate datetime NULL)",
+        "CREATE TABLE tblJobItem (CustomerId uniqueidentifier NOT NULL, JItemRef nvarchar(255) NULL, JItemDesc nvarchar(1000) NULL, JItemQuantity float NULL, JItemRate decimal(18, 7) NULL, " &
+            "JItemAmount decimal(18, 2) NULL, JItemSalesTaxCode nvarchar(10) NULL, JItemClass nvarchar(255) NULL, JItemGroupType nvarchar(10) NULL, JItemPrintOnWO smallint NOT NULL, JItemSortOrder smallint NOT NULL)",
+        "CREATE TABLE tblItemList (FullName nvarchar(255) NOT NULL, ListType smallint NOT NULL, ListId nvarchar(50) NULL)",
+        "CREATE TABLE tblQBLists (QBName nvarchar(255) NULL, QBListID nvarchar(50) NULL, ListType smallint NOT NULL)",
+        "CREATE TABLE tblSalesTax (CItemSalesTaxRef nvarchar(255) NULL, CQboTaxRefId nvarchar(50) NULL, CItemSalesTaxPercent decimal(12, 7) NULL, CQboComponentTax smallint NOT NULL DEFAULT 0)",
+        "CREATE TABLE tblPurchaseOrderItem (POItemID uniqueidentifier NOT NULL, TxnID nvarchar(50) NULL, TxnLineID nvarchar(50) NULL, POItemRef nvarchar(255) NULL, POItemDesc nvarchar(1000) NULL, " &
+            "POItemQuantity float NULL, POItemRate decimal(18, 7) NULL, POItemAmount decimal(18, 2) NULL, POItemClass nvarchar(255) NULL, CListID nvarchar(50) NULL, SortOrder smallint NULL)",
+        "CREATE TABLE tblBillItem (BItemID uniqueidentifier NOT NULL, TxnID nvarchar(50) NULL, TxnLineID nvarchar(50) NULL, BItemRef nvarchar(255) NULL, BItemDesc nvarchar(1000) NULL, " &
+            "BItemQuantity float NULL, BItemRate decimal(18, 7) NULL, BItemAmount decimal(18, 2) NULL, BItemClass nvarchar(255) NULL, CListID nvarchar(50) NULL, BillableStatus smallint NULL)")
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(mStore)
+        Environment.SetEnvironmentVariable("QBO_COMPANY_STORE", mStore)
+        IO.File.WriteAllText(IO.Path.Combine(mStore, Realm & ".json"), New JObject From {
+            {"AccessTokens", New JArray("tok-" & Realm)},
+            {"NextId", 100},
+            {"Entities", JObject.Parse(
+                "{ 'Customer': [{ 'Id': '1', 'SyncToken': '0', 'DisplayName': 'Acme', 'FullyQualifiedName': 'Acme', 'Active': true, 'ActiveSpecified': true, 'MetaData': {} }]," &
+                "  'TaxRate': [{ 'Id': '5', 'Name': 'IL', 'RateValue': 8.0, 'RateValueSpecified': true }]," &
+                "  'TaxCode': [{ 'Id': '3', 'Name': 'IL', 'SalesTaxRateList': { 'TaxRateDetail': [{ 'TaxRateRef': { 'Value': '5' } }] } }]," &
+                "  'Employee': [{ 'Id': '7', 'DisplayName': 'Pat Lee', 'Active': true }]," &
+                "  'Vendor': [{ 'Id': '8', 'DisplayName': 'Parts Co', 'Active': true }]," &
+                "  'Item': [{ 'Id': '20', 'Name': 'Labor', 'FullyQualifiedName': 'Labor', 'Active': true, 'Type': 'Service', 'TypeSpecified': true, 'UnitPrice': 85, 'UnitPriceSpecified': true, 'Description': 'Hourly labor' }," &
+                "           { 'Id': '22', 'Name': 'Old part', 'FullyQualifiedName': 'Old part', 'Active': false, 'Type': 'Inventory', 'TypeSpecified': true }]," &
+                "  'Invoice': [{ 'Id': '50', 'SyncToken': '0', 'DocNumber': '900', 'TxnDate': '2026-11-20T00:00:00', 'TxnDateSpecified': true, 'CustomerRef': { 'Value': '1' }, 'TotalAmt': 64.8, 'TotalAmtSpecified': true," &
+                "      'TxnTaxDetail': { 'TotalTax': 4.8, 'TotalTaxSpecified': true }, 'MetaData': {}," &
+                "      'Line': [{ 'Id': '1', 'Amount': 60, 'AmountSpecified': true, 'Description': 'Tune-up', 'DetailType': 'SalesItemLineDetail', 'DetailTypeSpecified': true," &
+                "                 'AnyIntuitObject': { '$type': 'Intuit.Ipp.Data.SalesItemLineDetail, Intuit.Ipp', 'ItemRef': { 'Value': '20', 'name': 'Labor' }, 'Qty': 1, 'QtySpecified': true, 'TaxCodeRef': { 'Value': 'TAX' } } }] }] }")}}.ToString)
+        mDb.Execute("insert USysInfo (qb_mode) values (1)")
+        mDb.Execute("insert tblQboKeysEx (RealmId, AccessToken, RefreshToken, ATutcDate, RTutcDate) values (@p0, @p1, 'refresh', @p2, @p2)", Realm, "tok-" & Realm, Date.UtcNow.AddHours(1))
+        mDb.Execute("insert tblSetup (SQBUSorCA, QBOSendCustomerMemo) values ('US', 0); insert tblSetup2 (BatchInvoiceItemDescType) values (0)")
+        mDb.Execute("insert tblCustomer (CustomerId, CEMail) values (@p0, 'ap@acme.example')", mCustomer)
+        mDb.Execute("insert tblItemList (FullName, ListType, ListId) values ('Labor', 0, '20'); insert tblItemList (FullName, ListType, ListId) values ('Filter', 1, '21')")
+        mDb.Execute("insert tblSalesTax (CItemSalesTaxRef, CQboTaxRefId, CItemSalesTaxPercent) values ('Illinois', '3', 8)")
+        mDb.Execute("insert tblJobItem (CustomerId, JItemRef, JItemDesc, JItemQuantity, JItemRate, JItemAmount, JItemSalesTaxCode, JItemPrintOnWO, JItemSortOrder) values (@p0, 'Labor', 'Two hours', 2, 85, 170, 'Non', -1, 1)", mCustomer)
+        mDb.Execute("insert tblJobItem (CustomerId, JItemRef, JItemDesc, JItemQuantity, JItemRate, JItemAmount, JItemSalesTaxCode, JItemPrintOnWO, JItemSortOrder) values (@p0, 'Filter', 'Air filter', 1, 30, 30, 'Tax', -1, 2)", mCustomer)
+        Global.ObraVan.My.MyExtensions.ConnectionString = mDb.OdbcConnectionString
+        Global.ObraVan.MyQbo.QboEx.ResetTokens()
+    End Sub
+
+    Private Function Stored(entity As String) As JArray
+        Return CType(JObject.Parse(IO.File.ReadAllText(IO.Path.Combine(mStore, Realm & ".json")))("Entities")(entity), JArray)
+    End Function
+
+    ''' <summary>What the front end builds: an invoice request from the QBFC session manager.</summary>
+    Private Function InvoiceRequest() As Interop.QBFC16.IInvoiceAdd
+        Dim rq = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0)
+        Dim inv = rq.AppendInvoiceAddRq()
+        inv.CustomerRef.ListID.SetValue("1")
+        inv.RefNumber.SetValue("1001")
+        inv.TxnDate.SetValue(#2026-12-10#)
+        inv.ItemSalesTaxRef.FullName.SetValue("Illinois")
+        inv.BillAddress.Addr1.SetValue("1 Main St")
+        inv.BillAddress.City.SetValue("Springfield")
+        inv.IsToBeEmailed.SetValue(True)
+        Return inv
+    End Function
+
+    <Fact>
+    Public Sub SendInvoice_PutsTheJobItemsAndTaxIntoTheCompany()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim data(,) As String = Nothing
+        qbf.SendInvoice(mCustomer.ToString, False, 0, data, InvoiceRequest(), Nothing, Nothing, Nothing)
+
+        Dim inv = Stored("Invoice").Single(Function(i) i("Id").ToString = data(0, 1))
+        Assert.Equal("1001", inv("DocNumber").ToString)
+        Assert.Equal(2, inv("Line").Count)
+        Assert.Equal("TAX", inv("Line")(1)("AnyIntuitObject")("TaxCodeRef")("Value").ToString)
+        ' 170 + 30 and 8% on the taxable 30.
+        Assert.Equal(2.4D, CDec(inv("TxnTaxDetail")("TotalTax")))
+        Assert.Equal(202.4D, CDec(inv("TotalAmt")))
+        Assert.Equal("NeedToSend", [Enum].GetName(GetType(Intuit.Ipp.Data.EmailStatusEnum), CInt(inv("EmailStatus"))))
+        Assert.Equal(inv("Id").ToString, data(0, 1))
+        Assert.Equal("200.0", CDec(data(2, 1)).ToString("0.0", Globalization.CultureInfo.InvariantCulture))
+        Assert.Equal("Illinois", data(4, 1))
+    End Sub
+
+    <Fact>
+    Public Sub SendPayment_ThenVoid_MovesTheInvoiceBalance()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim pay = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendReceivePaymentAddRq()
+        pay.CustomerRef.ListID.SetValue("1")
+        pay.TotalAmount.SetValue(50)
+        Dim applied = pay.ORApplyPayment.AppliedToTxnAddList.Append()
+        applied.TxnID.SetValue("50")
+        applied.PaymentAmount.SetValue(50)
+        Dim paymentId As String = Nothing
+
+        qbf.SendPayment(pay, paymentId)
+        Assert.Equal(14.8D, CDec(Stored("Invoice").Single()("Balance")))
+
+        qbf.VoidQBPayment(paymentId)
+        Assert.Equal(64.8D, CDec(Stored("Invoice").Single()("Balance")))
+        Assert.Equal(0D, CDec(Stored("Payment").Single()("Line")(0)("Amount")))
+    End Sub
+
+    <Fact>
+    Public Sub SendEstimate_AddsTheEstimate()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim est = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendEstimateAddRq()
+        est.CustomerRef.ListID.SetValue("1")
+        est.RefNumber.SetValue("E-7")
+        qbf.SendEstimate(mCustomer.ToString, est)
+
+        Dim e = Stored("Estimate").Single()
+        Assert.Equal("E-7", e("DocNumber").ToString)
+        Assert.Equal(200D, CDec(e("TotalAmt")))
+    End Sub
+
+    <Fact>
+    Public Sub SendTimeActivity_NamesTheEmployeeAndTheHours()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim tt = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendTimeTrackingAddRq()
+        tt.TxnDate.SetValue(#2026-12-11#)
+        tt.EntityRef.FullName.SetValue("Pat Lee")
+        tt.CustomerRef.ListID.SetValue("1")
+        tt.Duration.SetValue(2, 30, 0, False)
+        qbf.SendTimeActivity(tt, #1899-12-30#, #1899-12-30#)
+
+        Dim ta = Stored("TimeActivity").Single()
+        Assert.Equal("7", ta("EmployeeRef")("Value").ToString)
+        Assert.Equal(2, CInt(ta("Hours")))
+        Assert.Equal(30, CInt(ta("Minutes")))
+
+        ' A worker who is neither an employee nor a vendor is refused.
+        tt.EntityRef.FullName.SetValue("Nobody")
+        Assert.ThrowsAny(Of Exception)(Sub() qbf.SendTimeActivity(tt, #1899-12-30#, #1899-12-30#))
+    End Sub
+
+    <Fact>
+    Public Sub AddPurchaseOrderAndBill_SendTheLocalItemsAndWriteBackTheLineIds()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim poItem As Guid = Guid.NewGuid(), billItem As Guid = Guid.NewGuid()
+        mDb.Execute("insert tblPurchaseOrderItem (POItemID, POItemRef, POItemDesc, POItemQuantity, POItemRate, POItemAmount) values (@p0, 'Filter', 'Air filter', 4, 12.5, 50)", poItem)
+        mDb.Execute("insert tblBillItem (BItemID, BItemRef, BItemDesc, BItemQuantity, BItemRate, BItemAmount, CListID, BillableStatus) values (@p0, 'Filter', 'Air filter', 4, 12.5, 50, '1', 0)", billItem)
+        Dim rq = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0)
+        Dim po = rq.AppendPurchaseOrderAddRq()
+        po.VendorRef.FullName.SetValue("Parts Co")
+        Dim bill = rq.AppendBillAddRq()
+        bill.VendorRef.ListID.SetValue("8")
+        bill.RefNumber.SetValue("INV-55")
+
+        Dim poTxn As String = Nothing, poSeq As String = Nothing, billTxn As String = Nothing, billSeq As String = Nothing
+        qbf.AddPurchaseOrder({poItem.ToString}, po, poTxn, poSeq)
+        qbf.AddBill({billItem.ToString}, bill, billTxn, billSeq, -1)
+
+        Assert.Equal("0", poSeq)
+        Assert.Equal("8", Stored("PurchaseOrder").Single()("VendorRef")("Value").ToString)
+        Assert.Equal(poTxn, CStr(mDb.Execute("select TxnID from tblPurchaseOrderItem where POItemID = @p0", poItem)))
+        Assert.False(IsDBNull(mDb.Execute("select TxnLineID from tblPurchaseOrderItem where POItemID = @p0", poItem)))
+        Dim storedBill = Stored("Bill").Single()
+        Assert.Equal(billTxn, storedBill("Id").ToString)
+        Assert.Equal("21", storedBill("Line")(0)("AnyIntuitObject")("ItemRef")("Value").ToString)
+        Assert.Equal(billSeq, qbf.GetBillEditSequence(billTxn))
+    End Sub
+
+    <Fact>
+    Public Sub AddCustomer_ThenInactivate_ReadsBackTheJob()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim id As String = Nothing, fullName As String = Nothing
+        qbf.AddCustomer("Warehouse", id, fullName, "1")
+        Assert.Equal("Acme:Warehouse", fullName)
+        Assert.Equal(id, qbf.GetCustomerId("Acme:Warehouse"))
+
+        Dim syncToken As String = qbf.UpdateIsActive(id, False)
+        Assert.Equal("1", syncToken)
+        Assert.Equal(syncToken, qbf.GetEditSequence(id))
+        Assert.False(CBool(Stored("Customer").Single(Function(c) c("Id").ToString = id)("Active")))
+        ' Inactive customers are no longer found by name.
+        Assert.Equal("", qbf.GetCustomerId("Acme:Warehouse"))
+    End Sub
+
+    <Fact>
+    Public Sub ImportInvoices_WritesTheInvoicesOfTheRangeToTheTemporaryTables()
+        ' The front end's temporary tables (its Access database, which binds the code's @-named
+        ' markers by position and takes decimals), here in a database of the SQL Server stand-in.
+        Dim tmp As New SqlDatabase("create table tmpTransactionsImport (CListID varchar(50), TxnID varchar(50), TxnType varchar(50), TxnDate varchar(50), [Number] varchar(50), Subtotal decimal(18, 2), SalesTaxTotal decimal(18, 2))",
+            "create table tmpTransactionsImportItems (ItemID varchar(50), TxnID varchar(50), ItemRef varchar(255), ItemDesc varchar(255), ItemQuantity float, ItemRate decimal(18, 2), ItemAmount decimal(18, 2), ItemSalesTaxCode varchar(10), ItemOrder int, ItemClass varchar(255))")
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+
+        qbf.ImportInvoices(tmp.OdbcConnectionString, #2026-11-01#, #2026-11-30#)
+
+        Assert.Equal("900", CStr(tmp.Execute("select [Number] from tmpTransactionsImport where TxnID = '50'")))
+        Assert.Equal(60D, CDec(tmp.Execute("select Subtotal from tmpTransactionsImport where TxnID = '50'")))
+        Assert.Equal(4.8D, CDec(tmp.Execute("select SalesTaxTotal from tmpTransactionsImport where TxnID = '50'")))
+        Assert.Equal("Labor", CStr(tmp.Execute("select ItemRef from tmpTransactionsImportItems where TxnID = '50'")))
+
+        ' An invoice outside the range is not imported.
+        qbf.ImportInvoices(tmp.OdbcConnectionString, #2026-12-01#, #2026-12-31#)
+        Assert.Equal(0, CInt(tmp.Execute("select count(*) from tmpTransactionsImport")))
+    End Sub
+
+    <Fact>
+    Public Sub GetQBOItems_CopiesTheActiveItemsToTheBulkUpdateList()
+        ' As 004_UpgradeDatabase (tblBulkUpdateItemList) creates it: only Id and PrintItemInGroup have defaults.
+        mDb.Execute("CREATE TABLE [dbo].[tblBulkUpdateItemList]([Id] [uniqueidentifier] NOT NULL CONSTRAINT [DF_tblBulkUpdateItemList_Id] DEFAULT (newid()), " &
+            "[FullName] [nvarchar](255) NOT NULL, [Desc] [nvarchar](max) NULL, [Price] [decimal](18, 7) NOT NULL, [SalesTaxCodeRef] [nvarchar](50) NULL, [ListType] [smallint] NOT NULL, " &
+            "[ListId] nvarchar(50) NULL, [Class] nvarchar(255) NULL, [GroupItemListId] nvarchar(50) NULL, [DiscountPercent] [decimal](12, 7) NOT NULL, [GroupItem] [nvarchar](255) NULL, " &
+            "[GroupItemQty] [float] NOT NULL, [GroupItemOrder] [smallint] NOT NULL, [PrintItemInGroup] [smallint] NOT NULL CONSTRAINT [DF_tblBulkUpdateItemList_PrintItemInGroup] DEFAULT ((0)), " &
+            "[OnHand] [float] NOT NULL, [PurchaseCost] [decimal](18, 7) NOT NULL, [PurchaseDesc] [nvarchar](max) NULL, [ManufacturerPartNumber] nvarchar(255) NULL, " &
+            "[PreferredVendor] nvarchar(255) NULL, [IsActive] [bit] NOT NULL, CONSTRAINT [PK_tblBulkUpdateItemList] PRIMARY KEY CLUSTERED ([Id] ASC) ON [PRIMARY])")
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+
+        Using owner As New Windows.Forms.Form
+            Assert.True(CBool(qbf.GetQBOItems(mDb.OdbcConnectionString, owner.Handle.ToInt32)))
+        End Using
+
+        Assert.Equal(1, CInt(mDb.Execute("select count(*) from tblBulkUpdateItemList")))
+        Assert.Equal(85D, CDec(mDb.Execute("select Price from tblBulkUpdateItemList where FullName = 'Labor'")))
+    End Sub
+
+    <Fact>
+    Public Sub Authorise_StoresTheKeysTheServiceIssuedAndConnects()
+        ' The QBO web service stand-in (stubs/QboWeb, 127.0.0.1:18462) signs in to the companies of its store.
+        Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not IO.Directory.Exists(IO.Path.Combine(dir.FullName, "stubs", "QboWeb"))
+            dir = dir.Parent
+        End While
+        Dim store = IO.Path.Combine(dir.FullName, "stubs", "QboWeb", "run", "store")
+        Dim realm = "77" & DateTime.Now.Ticks.ToString().Substring(8)
+        IO.File.WriteAllText(IO.Path.Combine(store, realm & ".json"), "{ 'Entities': { 'Customer': [{ 'Id': '1', 'SyncToken': '4', 'DisplayName': 'Acme', 'Active': true }] } }")
+        Environment.SetEnvironmentVariable("QBO_COMPANY_STORE", store)
+        mDb.Execute("delete from tblQboKeysEx")
+        Global.ObraVan.MyQbo.QboEx.ResetTokens()
+        Using settings As New SSSettings.UserSettings
+            settings.AppSetting("QboWebBaseUrl") = "http://127.0.0.1:18462"
+        End Using
+        Try
+            ' The browser's part: the sign-in page sends it back with the realm.
+            Dim signIn = CType(Net.WebRequest.Create(Global.ObraVan.MyQbo.QboEx.RedirectUrl), Net.HttpWebRequest)
+            signIn.AllowAutoRedirect = False
+            Dim location As String
+            Using r = signIn.GetResponse()
+                location = r.Headers("Location")
+            End Using
+            ' What frmQBOAuthEx does with that page.
+            Dim realmId = SSEncrypt.CryptographyHelper.DecryptData(Web.HttpUtility.ParseQueryString(New Uri(New Uri("http://x"), location).Query)("realmId"), "ENCRYPTION_KEY_PLACEHOLDER")
+            Assert.Equal(realm, realmId)
+            Global.ObraVan.MyQbo.CylerexQboWebCommunicationsEx.GetKeysFromServer(realmId)
+
+            Assert.Equal(realm, CStr(mDb.Execute("select RealmId from tblQboKeysEx")))
+            Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+            Assert.Equal("4", qbf.GetEditSequence("1"))
+        Finally
+            Using settings As New SSSettings.UserSettings
+                settings.AppSetting("QboWebBaseUrl") = ""
+            End Using
+            IO.File.Delete(IO.Path.Combine(store, realm & ".json"))
+            IO.File.Delete(IO.Path.Combine(store, realm & ".keys.json"))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnInvalidTokenComesBackAsTheServiceError()
+        mDb.Execute("update tblQboKeysEx set AccessToken = 'stale'")
+        Global.ObraVan.MyQbo.QboEx.ResetTokens()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() qbf.GetEditSequence("1"))
+        Assert.Contains("3200 - The access token is not valid", ex.Message)
+    End Sub
+End Class
