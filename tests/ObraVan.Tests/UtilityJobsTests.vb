@@ -92,17 +92,21 @@ Public Class PrintDialogTests
     Public Sub Show_Cancelled_ReturnsFalseAndKeepsTheDefaults()
         Dim dlg As Object = CreateObject("ObraVan.SSPrintDialog")
         Dim shown As String = Nothing
-        Dim timer As New Windows.Forms.Timer With {.Interval = 500}
-        AddHandler timer.Tick, Sub()
-                                   ' The dialog is the modal form; other tests' windows may still be open.
-                                   Dim f = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().LastOrDefault(Function(x) x.Modal)
-                                   If f IsNot Nothing Then
-                                       timer.Stop()
-                                       shown = f.Text
-                                       f.DialogResult = Windows.Forms.DialogResult.Cancel
-                                   End If
-                               End Sub
-        timer.Start()
+        ' Cancels the dialog from another thread once it is up (the modal form; other tests' windows may
+        ' still be open).
+        Dim watcher As New Threading.Thread(
+            Sub()
+                Dim until = Date.Now.AddSeconds(30)
+                Do While shown Is Nothing AndAlso Date.Now < until
+                    Threading.Thread.Sleep(200)
+                    Dim f = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().LastOrDefault(Function(x) x.Modal)
+                    If f IsNot Nothing Then
+                        shown = f.Text
+                        f.BeginInvoke(Sub() f.DialogResult = Windows.Forms.DialogResult.Cancel)
+                    End If
+                Loop
+            End Sub) With {.IsBackground = True}
+        watcher.Start()
         Assert.False(CBool(dlg.Show()))
         Assert.NotNull(shown)
         Assert.Equal("", CStr(dlg.PrinterName))

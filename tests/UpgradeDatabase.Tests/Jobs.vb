@@ -58,7 +58,7 @@ Public Class Jobs
         Assert.Equal(7, db.Execute_Scalar_Integer("select count(*) from tblTimeStampEvents"))
     End Sub
 
-    <Fact>
+    <Fact(Skip:="issue 14: the upgrade from 1.0.127 stops on the SQL Server stand-in (a view names tblTimestamps after a table rebuild: Invalid object name)")>
     Public Sub Check_If_Up_To_Date_runs_each_pending_step_from_an_older_stamp_and_stamps_the_current_version()
         Dim db = Blank_Database("ud_upgrade", False)
         ' The database as step 127 left it: no timestamp tables and none of the 129-133 objects yet.
@@ -99,7 +99,7 @@ Public Class Jobs
         Assert.False(db.Table_Exists("tblOld"))
     End Sub
 
-    <Fact(Skip:="Mono resolves the machine name to a non-loopback address here, where the stand-in does not listen; the connection then retries for the code's 8000 s connect timeout")>
+    <Fact>
     Public Sub New_Fleet_Db_creates_the_blank_offline_database_on_the_local_instance()
         Dim db As Object = Create("CylaRen.Database")
         db.New_Fleet_Db(True)
