@@ -16,6 +16,23 @@ Public Module SchemaInfo
     End Function
 
     ''' <summary>True when every table column of that name is declared as a character type.</summary>
+    ''' <summary>
+    ''' Name, cid, column, type, notnull, default and pk of every table and view, by name and cid. A view
+    ''' that names a table no longer there is left out, as SQL Server keeps such a view without columns.
+    ''' </summary>
+    Friend Function All_Columns(s As SqlSession) As List(Of Object())
+        Dim rows As New List(Of Object())
+        For Each m In s.Query_Rows("SELECT name FROM sqlite_master WHERE type IN ('table','view') ORDER BY name")
+            Try
+                For Each p In s.Query_Rows("SELECT cid, name, type, ""notnull"", dflt_value, pk FROM pragma_table_info(@p0) ORDER BY cid", CStr(m(0)))
+                    rows.Add({m(0), p(0), p(1), p(2), p(3), p(4), p(5)})
+                Next
+            Catch ex As Exception
+            End Try
+        Next
+        Return rows
+    End Function
+
     Public Function Is_Text_Column(s As SqlSession, name As String) As Boolean
         Dim sig As String = Signature(s)
         Dim key As String = s.Database.ToLowerInvariant()
@@ -26,9 +43,9 @@ Public Module SchemaInfo
         End SyncLock
         If map Is Nothing Then
             map = New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
-            For Each r In s.Query_Rows("SELECT p.name, p.type FROM sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type IN ('table','view')")
-                Dim isText As Boolean = Values.Column_From_Declared("", If(TypeOf r(1) Is DBNull, "", CStr(r(1)))).SqlType = "nvarchar"
-                Dim cn As String = CStr(r(0))
+            For Each r In All_Columns(s)
+                Dim isText As Boolean = Values.Column_From_Declared("", If(TypeOf r(3) Is DBNull, "", CStr(r(3)))).SqlType = "nvarchar"
+                Dim cn As String = CStr(r(2))
                 If map.ContainsKey(cn) Then map(cn) = map(cn) AndAlso isText Else map(cn) = isText
             Next
             SyncLock m_Lock
@@ -168,8 +185,7 @@ Public Module Catalog
             objs.Add(New ObjRow With {.Name = CStr(r(0)), .Type = CStr(r(1)), .Parent = If(TypeOf r(2) Is DBNull, Nothing, CStr(r(2))),
                      .Definition = If(TypeOf r(3) Is DBNull, "", CStr(r(3))), .Extra = If(TypeOf r(4) Is DBNull, "", CStr(r(4)))})
         Next
-        Dim cols = s.Query_Rows("SELECT m.name, p.cid, p.name, p.type, p.""notnull"", p.dflt_value, p.pk FROM sqlite_master m JOIN pragma_table_info(m.name) p " &
-                                "WHERE m.type IN ('table','view') AND m.name NOT LIKE 'sqlite%' AND substr(m.name,1,2) <> '__' ORDER BY m.name, p.cid")
+        Dim cols = All_Columns(s).Where(Function(col) Not CStr(col(0)).StartsWith("sqlite", StringComparison.OrdinalIgnoreCase) AndAlso Not CStr(col(0)).StartsWith("__")).ToList()
         Const created As String = "2000-01-01 00:00:00.000"
         Dim defaults As New Dictionary(Of String, String)
         For Each o In objs

@@ -119,8 +119,6 @@ Public Class SqlSession
         c = New SqliteConnection("Data Source=" & Database_File(db) & ";Version=3;BinaryGUID=False;Journal Mode=WAL;Default Timeout=30;")
         c.Open()
         Raw(c, "PRAGMA busy_timeout=20000")
-        ' A table rebuilt under its own name keeps the views that name it (as SQL Server keeps them).
-        Raw(c, "PRAGMA legacy_alter_table=ON")
         Raw(c, "CREATE TABLE IF NOT EXISTS __objects (name TEXT PRIMARY KEY COLLATE NOCASE, type TEXT, parent TEXT COLLATE NOCASE, definition TEXT, extra TEXT)")
         m_Conns(db) = c
         Return c
