@@ -361,6 +361,7 @@ Namespace Global.Intuit.Ipp.Data
         Public Property Name As String
         Public Property TaxGroup As Boolean
         Public Property SalesTaxRateList As TaxRateList
+        Public Property Active As Boolean
     End Class
 
     Partial Public Class TaxRateList
@@ -377,6 +378,7 @@ Namespace Global.Intuit.Ipp.Data
         Public Property Name As String
         Public Property RateValue As Decimal
         Public Property RateValueSpecified As Boolean
+        Public Property Active As Boolean
     End Class
 
     Partial Public Class Account

@@ -360,6 +360,11 @@ Namespace Global.Intuit.Ipp.DataService
                 n += 1
                 If String.IsNullOrEmpty(l.Id) Then l.Id = n.ToString()
                 l.LineNum = n.ToString()
+                ' As the service answers, a line's item reference carries the item's name.
+                Dim itemRefProperty = l.AnyIntuitObject?.GetType().GetProperty("ItemRef")
+                Dim itemRef = If(itemRefProperty Is Nothing, Nothing, TryCast(itemRefProperty.GetValue(l.AnyIntuitObject), Intuit.Ipp.Data.ReferenceType))
+                Dim item = TryCast(session.Find(GetType(Intuit.Ipp.Data.Item), itemRef?.Value), Intuit.Ipp.Data.Item)
+                If item IsNot Nothing AndAlso String.IsNullOrEmpty(itemRef.name) Then itemRef.name = item.FullyQualifiedName
                 Dim g = TryCast(l.AnyIntuitObject, Intuit.Ipp.Data.GroupLineDetail)
                 If g IsNot Nothing AndAlso g.Line IsNot Nothing Then
                     For Each sl In g.Line

@@ -537,7 +537,8 @@ Public Class TdsSession
             Case "date" : w.Write(CByte(&H28))
             Case "uniqueidentifier" : w.Write(CByte(&H24)) : w.Write(CByte(16))
             Case "varbinary" : w.Write(CByte(&HA5)) : w.Write(CUShort(&HFFFF))
-            Case Else : w.Write(CByte(&HE7)) : w.Write(CUShort(&HFFFF)) : w.Write(Collation)
+            ' A key column is never nvarchar(max) in SQL Server (SqlCommandBuilder passes over long columns).
+            Case Else : w.Write(CByte(&HE7)) : w.Write(If(c.IsKey, CUShort(8000), CUShort(&HFFFF))) : w.Write(Collation)
         End Select
     End Sub
 
@@ -590,6 +591,12 @@ Public Class TdsSession
                 If isNull Then w.Write(ULong.MaxValue) : Return
                 Write_Plp(w, Values.To_Bytes(v))
             Case Else
+                If c.IsKey Then
+                    If isNull Then w.Write(CUShort(&HFFFF)) : Return
+                    Dim text As Byte() = Encoding.Unicode.GetBytes(Values.To_Text(v))
+                    w.Write(CUShort(text.Length)) : w.Write(text)
+                    Return
+                End If
                 If isNull Then w.Write(ULong.MaxValue) : Return
                 Write_Plp(w, Encoding.Unicode.GetBytes(Values.To_Text(v)))
         End Select

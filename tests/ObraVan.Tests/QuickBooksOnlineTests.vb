@@ -12,7 +12,7 @@ Public Class QuickBooksOnlineTests
     Private ReadOnly mStore As String = IO.Path.Combine(IO.Path.GetTempPath(), "qbostore_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly mCustomer As Guid = Guid.NewGuid()
     Private ReadOnly mDb As New SqlDatabase(
-        "CREATE TABLE USysInfo (qb_mode smallint NOT NULL, EcrmCid int NULL, EcrmEid nvarchar(50) NULL)",
+        "CREATE TABLE USysInfo (qb_mode smallint NOT NULL, EcrmCid int NULL, EcrmEid nvarchar(50) NULL, Patch163 int NOT NULL DEFAULT 1)",
         "CREATE TABLE tblQboKeysEx (RealmId nvarchar(450) NULL, AccessToken nvarchar(4000) NULL, RefreshToken nvarchar(4000) NULL, ATutcDate datetime NULL, RTutcDate datetime NULL)",
         "CREATE TABLE tblSetup (SQBUSorCA nvarchar(2) NULL, QBOSendCustomerMemo smallint NULL, MsgCustomerInvoice nvarchar(1000) NULL, MsgCustomerEstimate nvarchar(1000) NULL, " &
             "SAddress1 nvarchar(50) NULL, SAddress2 nvarchar(50) NULL, SCity nvarchar(50) NULL, SState nvarchar(50) NULL, SZip nvarchar(50) NULL, ImagesDir nvarchar(255) NULL, QBAdvancedInventory smallint NOT NULL DEFAULT 0)",
@@ -22,7 +22,9 @@ Public Class QuickBooksOnlineTests
             "JItemAmount decimal(18, 2) NULL, JItemSalesTaxCode nvarchar(10) NULL, JItemClass nvarchar(255) NULL, JItemGroupType nvarchar(10) NULL, JItemPrintOnWO smallint NOT NULL, JItemSortOrder smallint NOT NULL)",
         "CREATE TABLE tblItemList (FullName nvarchar(255) NOT NULL, ListType smallint NOT NULL, ListId nvarchar(50) NULL)",
         "CREATE TABLE tblQBLists (QBName nvarchar(255) NULL, QBListID nvarchar(50) NULL, ListType smallint NOT NULL)",
-        "CREATE TABLE tblSalesTax (CItemSalesTaxRef nvarchar(255) NULL, CQboTaxRefId nvarchar(50) NULL, CItemSalesTaxPercent decimal(12, 7) NULL, CQboComponentTax smallint NOT NULL DEFAULT 0)",
+        "CREATE TABLE tblSalesTax (CItemSalesTaxRef nvarchar(255) NOT NULL PRIMARY KEY, CQboTaxRefId nvarchar(50) NULL, CItemSalesTaxPercent decimal(12, 7) NULL, CQboComponentTax smallint NOT NULL DEFAULT 0, " &
+            "CItemTaxGroup smallint NOT NULL DEFAULT 0, QboDupPref smallint NULL, IsUserDefined smallint NOT NULL DEFAULT 0)",
+        "CREATE TABLE tblSalesTaxGroup (Id uniqueidentifier NOT NULL PRIMARY KEY DEFAULT newid(), CItemSalesTaxGroupRef nvarchar(255) NULL, CItemSalesTaxRef nvarchar(255) NULL)",
         "CREATE TABLE tblPurchaseOrderItem (POItemID uniqueidentifier NOT NULL, TxnID nvarchar(50) NULL, TxnLineID nvarchar(50) NULL, POItemRef nvarchar(255) NULL, POItemDesc nvarchar(1000) NULL, " &
             "POItemQuantity float NULL, POItemRate decimal(18, 7) NULL, POItemAmount decimal(18, 2) NULL, POItemClass nvarchar(255) NULL, CListID nvarchar(50) NULL, SortOrder smallint NULL)",
         "CREATE TABLE tblBillItem (BItemID uniqueidentifier NOT NULL, TxnID nvarchar(50) NULL, TxnLineID nvarchar(50) NULL, BItemRef nvarchar(255) NULL, BItemDesc nvarchar(1000) NULL, " &
@@ -36,8 +38,8 @@ Public Class QuickBooksOnlineTests
             {"NextId", 100},
             {"Entities", JObject.Parse(
                 "{ 'Customer': [{ 'Id': '1', 'SyncToken': '0', 'DisplayName': 'Acme', 'FullyQualifiedName': 'Acme', 'Active': true, 'ActiveSpecified': true, 'MetaData': {} }]," &
-                "  'TaxRate': [{ 'Id': '5', 'Name': 'IL', 'RateValue': 8.0, 'RateValueSpecified': true }]," &
-                "  'TaxCode': [{ 'Id': '3', 'Name': 'IL', 'SalesTaxRateList': { 'TaxRateDetail': [{ 'TaxRateRef': { 'Value': '5' } }] } }]," &
+                "  'TaxRate': [{ 'Id': '5', 'Name': 'IL', 'RateValue': 8.0, 'RateValueSpecified': true, 'Active': true }]," &
+                "  'TaxCode': [{ 'Id': '3', 'Name': 'IL', 'Active': true, 'SalesTaxRateList': { 'TaxRateDetail': [{ 'TaxRateRef': { 'Value': '5' } }] } }]," &
                 "  'Employee': [{ 'Id': '7', 'DisplayName': 'Pat Lee', 'Active': true }]," &
                 "  'Vendor': [{ 'Id': '8', 'DisplayName': 'Parts Co', 'Active': true }]," &
                 "  'Item': [{ 'Id': '20', 'Name': 'Labor', 'FullyQualifiedName': 'Labor', 'Active': true, 'Type': 'Service', 'TypeSpecified': true, 'UnitPrice': 85, 'UnitPriceSpecified': true, 'Description': 'Hourly labor' }," &
@@ -227,6 +229,17 @@ Public Class QuickBooksOnlineTests
 
         Assert.Equal(1, CInt(mDb.Execute("select count(*) from tblBulkUpdateItemList")))
         Assert.Equal(85D, CDec(mDb.Execute("select Price from tblBulkUpdateItemList where FullName = 'Labor'")))
+    End Sub
+
+    <Fact>
+    Public Sub GetTaxItems_ReplacesTheSalesTaxListWithTheActiveCodesAndTheirRates()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        qbf.GetTaxItems()
+
+        ' The code and its one rate share a name, so each gets its id; the old local tax is gone.
+        Assert.Equal(2, CInt(mDb.Execute("select count(*) from tblSalesTax")))
+        Assert.Equal(0.08D, CDec(mDb.Execute("select CItemSalesTaxPercent from tblSalesTax where CQboTaxRefId = '3' and CQboComponentTax = 0")))
+        Assert.Equal("IL(r5)", CStr(mDb.Execute("select CItemSalesTaxRef from tblSalesTax where CQboTaxRefId = '5' and CQboComponentTax <> 0")))
     End Sub
 
     <Fact>
