@@ -4,6 +4,7 @@
 # Usage: bash start.sh ProgId [step] ...
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+export MONO_BROWSER_ENGINE=webkit
 if [ -z "${IN_TEST_NETNS:-}" ]; then
   [ -f AccessHost/bin/AccessHost.exe ] || dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
   exec env IN_TEST_NETNS=1 unshare -n bash -c 'ip link set lo up && exec bash "$0" "$@"' "$0" "$@"

@@ -65,14 +65,28 @@ Public Module Host
         ElseIf s.StartsWith("shot:") Then
             If Not Window.Visible Then Window.Show()
             Pump(300)
-            Using bmp As New Drawing.Bitmap(Window.Width, Window.Height)
-                ' From the screen: Mono's DrawToBitmap paints the window without its controls.
-                Using g = Drawing.Graphics.FromImage(bmp)
-                    g.CopyFromScreen(Window.Location, Drawing.Point.Empty, bmp.Size)
-                End Using
-                bmp.Save(s.Substring(5), Drawing.Imaging.ImageFormat.Png)
-            End Using
-            Console.WriteLine("saved " & s.Substring(5))
+            Shot(Window.Bounds, s.Substring(5))
+        ElseIf s.StartsWith("dialog:") Then
+            ' The window the next step opens modally (a form, a message box) is activated when it opens, as a window
+            ' manager would (Xvfb has none), then pictured and closed after ms, as the user would close it, so that
+            ' the step returns.
+            Dim parts = s.Substring(7).Split({":"c}, 2)
+            Dim opened As Date? = Nothing
+            Dim t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                                   If f Is Nothing Then Return
+                                   If opened Is Nothing Then
+                                       opened = Date.Now
+                                       f.WindowTarget.OnMessage(Message.Create(f.Handle, &H6, New IntPtr(1), IntPtr.Zero)) ' WM_ACTIVATE
+                                   ElseIf (Date.Now - opened.Value).TotalMilliseconds >= CInt(parts(0)) Then
+                                       t.Stop()
+                                       If parts.Length > 1 Then Shot(f.Bounds, parts(1))
+                                       Console.WriteLine("closing " & f.Text)
+                                       f.Close()
+                                   End If
+                               End Sub
+            t.Start()
         ElseIf s = "run" Then
             If Not Window.Visible Then Window.Show()
             Application.Run(Window)
@@ -82,6 +96,17 @@ Public Module Host
             Dim result = p.Statement()
             If Not p.IsAssignment Then Console.WriteLine("= " & Describe(result))
         End If
+    End Sub
+
+    ''' <summary>Saves a picture of an area of the screen (Mono's DrawToBitmap paints a window without its controls).</summary>
+    Private Sub Shot(area As Drawing.Rectangle, file As String)
+        Using bmp As New Drawing.Bitmap(area.Width, area.Height)
+            Using g = Drawing.Graphics.FromImage(bmp)
+                g.CopyFromScreen(area.Location, Drawing.Point.Empty, bmp.Size)
+            End Using
+            bmp.Save(file, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        Console.WriteLine("saved " & file)
     End Sub
 
     Public Sub Pump(ms As Integer)

@@ -66,7 +66,7 @@ Public Class SmartRoutesControl
     ''' LoadTestResponse on the object for scripting.
     ''' </summary>
     Private Sub mBrowser_FrameLoadEnd(sender As Object, e As FrameLoadEndEventArgs) Handles mBrowser.FrameLoadEnd
-        mBrowser.ExecuteScriptAsync("testIfPageIsLoaded")
+        mBrowser.ExecuteScriptAsync("testIfPageIsLoaded();")
     End Sub
 
     ''' <summary>

@@ -182,7 +182,8 @@ Namespace CefSharp.WinForms
         ''' script is kept and shown.
         ''' </summary>
         Public Sub ExecuteScriptAsync(script As String) Implements IWebBrowser.ExecuteScriptAsync
-            mScriptLog.Add(If(script.Length > 200, script.Substring(0, 200) & "…", script))
+            ' shown in full, each element of a JSON array argument (a map's stops, say) on a line of its own
+            mScriptLog.Add(Regex.Replace(script, "\},\s*\{", "}," & vbCrLf & "    {"))
             Invalidate()
             Dim m As Match = Regex.Match(script, "^\s*(\w+)\.(\w+)\((.*)\)\s*;?\s*$", RegexOptions.Singleline)
             If m.Success AndAlso mBound.ContainsKey(m.Groups(1).Value) Then

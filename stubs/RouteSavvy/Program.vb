@@ -5,8 +5,8 @@
 ' Listens on http://127.0.0.1:<port>/ (any path). For the AppId given on its command line it orders the stops by
 ' nearest neighbour from StartLocation (straight-line distance): RoundTrip ends back at the start,
 ' FixedStartFixedEnd keeps EndLocation last, the other route types end at the last stop reached; it answers the
-' ordered locations and, for GetStopOptWithRouteDetails, one leg per pair of consecutive stops (miles, minutes at
-' 30 mph). Any other AppId gets ErrorCode 1.
+' ordered locations and, for GetStopOptWithRouteDetails, one leg per pair of consecutive stops (miles, and the drive
+' time in seconds at 30 mph). Any other AppId gets ErrorCode 1.
 ' Usage: mono RouteSavvy.exe <port> <app id>
 Imports System.Globalization
 Imports System.IO
@@ -80,7 +80,7 @@ Module Program
                         Dim mi = Miles(a, b)
                         legs.Add(New XElement(DataNs + "RouteLeg",
                             New XElement(DataNs + "DriveDistance", Math.Round(mi, 2).ToString(Inv)),
-                            New XElement(DataNs + "DriveTime", Math.Round(mi / 30 * 60).ToString(Inv)),
+                            New XElement(DataNs + "DriveTime", Math.Round(mi / 30 * 3600).ToString(Inv)),
                             New XElement(DataNs + "FromLocationLatitude", a.Lat), New XElement(DataNs + "FromLocationLongitude", a.Lon),
                             New XElement(DataNs + "FromLocationName", a.Name), New XElement(DataNs + "LegId", (i + 1).ToString()),
                             New XElement(DataNs + "ToLocationLatitude", b.Lat), New XElement(DataNs + "ToLocationLongitude", b.Lon),

@@ -19,6 +19,7 @@ Public Class Rewriter
 
     Public Sub New(s As SqlSession)
         m_S = s
+        SqlSession.Calling = s
     End Sub
 
     Public Function Rewrite(toks As List(Of Tok)) As String
@@ -27,6 +28,7 @@ Public Class Rewriter
 
     Public Function Transform(toks As List(Of Tok)) As List(Of Tok)
         Dim t As List(Of Tok) = Normalize(toks, 0, toks.Count)
+        Wrap_Top_Members(t)
         Do_Top(t)
         Do_Offset(t)
         Do_Concat(t)
@@ -285,6 +287,7 @@ Public Class Rewriter
             End While
             segs(0) = sg
         End If
+        Update_From_Target_Joins(segs, conds, target)
         Dim nt As New List(Of Tok) From {W("UPDATE"), New Tok(TK.Quoted, realTable)}
         If Not String.Equals(realTable, target, StringComparison.OrdinalIgnoreCase) Then
             nt.Add(W("AS"))
@@ -311,6 +314,62 @@ Public Class Rewriter
         toks.Clear()
         toks.AddRange(nt)
     End Sub
+
+    ''' <summary>UPDATE ... FROM: an inner join whose ON names the target (which SQLite's FROM can't see) becomes a
+    ''' comma join, its ON a WHERE term.</summary>
+    Private Shared Sub Update_From_Target_Joins(segs As List(Of List(Of Tok)), conds As List(Of List(Of Tok)), target As String)
+        For i As Integer = 1 To segs.Count - 1
+            Dim sg As List(Of Tok) = segs(i)
+            Dim onIdx As Integer = sg.FindIndex(Function(x) x.Kw("ON"))
+            If onIdx < 0 OrElse Not sg(0).Kw("INNER", "JOIN") OrElse Not sg.Skip(onIdx).Any(Function(x) x.IsName AndAlso String.Equals(x.Text, target, StringComparison.OrdinalIgnoreCase)) Then Continue For
+            conds.Add(sg.GetRange(onIdx + 1, sg.Count - onIdx - 1))
+            Dim p As Integer = 0
+            While sg(p).Kw("INNER", "JOIN")
+                p += 1
+            End While
+            segs(i) = New List(Of Tok) From {O(",")}
+            segs(i).AddRange(sg.GetRange(p, onIdx - p))
+        Next
+    End Sub
+
+    ''' <summary>A SELECT TOP n that is one member of a UNION / EXCEPT / INTERSECT becomes SELECT * FROM (SELECT TOP n ...),
+    ''' so that its LIMIT stays with that member and does not limit the whole compound.</summary>
+    Private Shared Sub Wrap_Top_Members(t As List(Of Tok))
+        Dim s As Integer = 0
+        While s < t.Count - 1
+            Dim p As Integer = If(t(s + 1).Kw("DISTINCT", "ALL"), s + 2, s + 1)
+            If Not t(s).Kw("SELECT") OrElse p >= t.Count OrElse Not t(p).Kw("TOP") Then
+                s += 1
+                Continue While
+            End If
+            Dim member As Boolean = s > 0 AndAlso t(s - 1).Kw("UNION", "ALL", "EXCEPT", "INTERSECT")
+            Dim depth As Integer = 0, e As Integer = s + 1
+            While e < t.Count
+                If t(e).IsOp("(") Then depth += 1
+                If t(e).IsOp(")") Then depth -= 1
+                If depth < 0 OrElse depth = 0 AndAlso (t(e).IsOp(";") OrElse t(e).Kw("ORDER")) Then Exit While
+                If depth = 0 AndAlso t(e).Kw("UNION", "EXCEPT", "INTERSECT") Then
+                    member = True
+                    Exit While
+                End If
+                e += 1
+            End While
+            If member Then
+                t.Insert(e, O(")"))
+                t.InsertRange(s, {W("SELECT"), O("*"), W("FROM"), O("(")})
+                s += 4
+            End If
+            s += 1
+        End While
+    End Sub
+
+    ''' <summary>dbo.f( where f is a kept user scalar function becomes TSQL_UDF('f', (see ScalarFunctions.vb).</summary>
+    Private Function Scalar_Function_Call(out As List(Of Tok), name As Tok, toks As List(Of Tok), paren As Integer) As Boolean
+        If m_S.Object_Type(name.Text) <> "FN" Then Return False
+        out.AddRange({W("TSQL_UDF"), O("("), New Tok(TK.Str, name.Text)})
+        If paren + 1 < toks.Count AndAlso Not toks(paren + 1).IsOp(")") Then out.Add(O(","))
+        Return True
+    End Function
 
     Private Shared Sub Remove_Top_Arg(toks As List(Of Tok), p As Integer)
         Dim e As Integer = p + 2
@@ -443,6 +502,8 @@ Public Class Rewriter
                     Dim c As String = "information_schema_" & last.Text.ToLowerInvariant()
                     Catalog.Add(c)
                     out.Add(W(c))
+                ElseIf parts.Count = 1 AndAlso schemaAt >= 0 AndAlso j < endEx AndAlso toks(j).IsOp("(") AndAlso Scalar_Function_Call(out, last, toks, j) Then
+                    j += 1
                 ElseIf parts.Count = 1 Then
                     Dim c As String = If(last.IsName, Catalog_Word(last.Text), Nothing)
                     If c IsNot Nothing Then

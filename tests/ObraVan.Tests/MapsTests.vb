@@ -179,7 +179,7 @@ Public Class MapsTests
         Dim messages As New List(Of String)
         Dim result = WhileShown(Of Global.ObraVan.ObraVan.frmSmartFindBingAjax)(
             Function() CInt(smartFind.ShowSmartFindBing(Clark)),
-            Function(f) FindText(f, "200 Oak Ave") AndAlso FindText(f, "62702"), messages)
+            Function(f) FindText(f, "200 Oak Ave") AndAlso FindText(f, "62702") AndAlso Not PageIsInitializing(f), messages)
 
         Assert.True(messages.Count = 0, String.Join(vbLf, messages))
         Assert.Equal(CInt(DialogResult.Cancel), result)
@@ -196,6 +196,11 @@ Public Class MapsTests
         Assert.True(messages.Count = 0, String.Join(vbLf, messages))
         Assert.Equal(CInt(DialogResult.Cancel), result)
     End Sub
+
+    ''' <summary>The form loads its map on its timer's first tick; closed before that, the tick would come to a closed form.</summary>
+    Private Shared Function PageIsInitializing(f As Form) As Boolean
+        Return CBool(f.GetType().GetField("PageIsInitializing", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f))
+    End Function
 
     Private Shared Function FindText(parent As Control, text As String) As Boolean
         For Each c As Control In parent.Controls
@@ -247,6 +252,8 @@ Public Class MapsTests
                 End While
             End Using
             Assert.True(starts(Adams) < starts(Clark) AndAlso starts(Clark) < starts(Baker))
+            ' The drive from the depot comes before the first visit (8:00 + 5 minutes, the optimiser's leg rounded to 5).
+            Assert.Equal(485, starts(Adams))
         End Using
     End Sub
 

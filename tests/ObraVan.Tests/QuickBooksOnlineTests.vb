@@ -258,18 +258,27 @@ Public Class QuickBooksOnlineTests
         Using settings As New SSSettings.UserSettings
             settings.AppSetting("QboWebBaseUrl") = "http://127.0.0.1:18462"
         End Using
+        ' Xvfb has no window manager to activate the dialog, which starts its sign-in: a watcher thread sends it the
+        ' WM_ACTIVATE one would, then clicks Close, as the user does, once the keys are stored (or after 60 s).
+        Dim watcher As New Threading.Thread(
+            Sub()
+                Dim until = Date.Now.AddSeconds(60), f As Windows.Forms.Form = Nothing
+                Do While f Is Nothing AndAlso Date.Now < until
+                    Threading.Thread.Sleep(200)
+                    f = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().LastOrDefault(Function(x) x.Name = "frmQBOAuthEx" AndAlso x.Visible)
+                Loop
+                If f Is Nothing Then Return
+                f.BeginInvoke(Sub() f.WindowTarget.OnMessage(Windows.Forms.Message.Create(f.Handle, &H6, New IntPtr(1), IntPtr.Zero)))
+                Do While CInt(mDb.Execute("select count(*) from tblQboKeysEx")) = 0 AndAlso Date.Now < until
+                    Threading.Thread.Sleep(200)
+                Loop
+                f.BeginInvoke(Sub() f.CancelButton.PerformClick())
+            End Sub) With {.IsBackground = True}
         Try
-            ' The browser's part: the sign-in page sends it back with the realm.
-            Dim signIn = CType(Net.WebRequest.Create(Global.ObraVan.MyQbo.QboEx.RedirectUrl), Net.HttpWebRequest)
-            signIn.AllowAutoRedirect = False
-            Dim location As String
-            Using r = signIn.GetResponse()
-                location = r.Headers("Location")
+            watcher.Start()
+            Using owner As New Windows.Forms.Form
+                CreateObject("ObraVan.ObraVanInfo").AuthorizeQbo(owner.Handle.ToInt32)
             End Using
-            ' What frmQBOAuthEx does with that page.
-            Dim realmId = SSEncrypt.CryptographyHelper.DecryptData(Web.HttpUtility.ParseQueryString(New Uri(New Uri("http://x"), location).Query)("realmId"), "ENCRYPTION_KEY_PLACEHOLDER")
-            Assert.Equal(realm, realmId)
-            Global.ObraVan.MyQbo.CylerexQboWebCommunicationsEx.GetKeysFromServer(realmId)
 
             Assert.Equal(realm, CStr(mDb.Execute("select RealmId from tblQboKeysEx")))
             Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
