@@ -12,6 +12,8 @@ Imports System.Reflection
 '''   Prop=expr        set a property          $v=expr     keep a result
 '''   expr             evaluate and print      wait:ms     let events and timers run
 '''   shot:file.png    picture of the window   run         leave the window open until closed
+'''   dialog:ms:file.png  activate the window the next step opens modally, picture and close it after ms
+'''   answer:Button    from then on, answer each message box with that button (OK, Yes, No, ...) and print it
 ''' expr: 12  1.5  "text"  #2026-12-14#  true  false  nothing  @hwnd  $v  $me
 '''       Member(args).Member ...  on the object (or $v.Member ...)   new Class.Name(args)
 ''' </summary>
@@ -19,10 +21,13 @@ Public Module Host
 
     Private ReadOnly Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
     Private Window As Form
+    ''' <summary>The button that answers each message box (step answer:OK), as the user at the screen would.</summary>
+    Private Answer As String
+    Private ReadOnly Answerer As New Timer With {.Interval = 100}
 
     Public Function Main(args As String()) As Integer
         If args.Length = 0 Then
-            Console.WriteLine("usage: AccessHost ProgId [Prop=expr | $v=expr | expr | wait:ms | shot:file.png | run] ...")
+            Console.WriteLine("usage: AccessHost ProgId [Prop=expr | $v=expr | expr | wait:ms | shot:file.png | dialog:ms:file.png | answer:Button | run] ...")
             Return 2
         End If
         Try
@@ -87,6 +92,11 @@ Public Module Host
                                    End If
                                End Sub
             t.Start()
+        ElseIf s.StartsWith("answer:") Then
+            Answer = s.Substring(7)
+            RemoveHandler Answerer.Tick, AddressOf AnswerBoxes
+            AddHandler Answerer.Tick, AddressOf AnswerBoxes
+            Answerer.Start()
         ElseIf s = "run" Then
             If Not Window.Visible Then Window.Show()
             Application.Run(Window)
@@ -96,6 +106,17 @@ Public Module Host
             Dim result = p.Statement()
             If Not p.IsAssignment Then Console.WriteLine("= " & Describe(result))
         End If
+    End Sub
+
+    ''' <summary>Presses the answer button of each message box that is up (the timer ticks in the box's modal loop).</summary>
+    Private Sub AnswerBoxes(sender As Object, e As EventArgs)
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.GetType().Name = "MessageBoxForm").ToList()
+            Dim b = f.Controls.OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "").Equals(Answer, StringComparison.OrdinalIgnoreCase))
+            If b Is Nothing Then Continue For
+            Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+            Console.WriteLine("box """ & f.Text & """: " & CStr(text).Trim() & " -> " & Answer)
+            b.PerformClick()
+        Next
     End Sub
 
     ''' <summary>Saves a picture of an area of the screen (Mono's DrawToBitmap paints a window without its controls).</summary>

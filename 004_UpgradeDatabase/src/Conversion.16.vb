@@ -446,15 +446,36 @@ Partial Public Class Conversion
 			m_Target.Execute_Sql("alter table dbo.USysInfo add Converted132 bit not null constraint DF_USysInfo_Converted132 default ((0));")
 		End If
 
-		Dim pTables() As ITable = {New fnDateOnlyForConversion(Nothing, m_Target), New fnTimeDuration(Nothing, m_Target),
-			New fnTimeDurationInMinutes(Nothing, m_Target), New fnTimeMinsToHrs(Nothing, m_Target), New vwTimestampTotal(Nothing, m_Target),
-			New fnVersionCompare(Nothing, m_Target), New uspBackupNow(Nothing, m_Target), New trgCustomerObsoleteTimeFields(Nothing, m_Target),
-			New trgJobAdditionalTimeObsoleteTimeFields(Nothing, m_Target), New trgJobCustomDatesObsoleteTimeFields(Nothing, m_Target)}
-		For Each pTable As ITable In pTables
-			If Not do_Table(Nothing, pTable, Nothing, Nothing) Then
-				Throw New Exception("Upgrade failed on " & pTable.TableName & ".")
-			End If
-		Next
+		If Not do_Table(Nothing, New fnDateOnlyForConversion(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on fnDateOnlyForConversion.")
+		End If
+		If Not do_Table(Nothing, New fnTimeDuration(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on fnTimeDuration.")
+		End If
+		If Not do_Table(Nothing, New fnTimeDurationInMinutes(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on fnTimeDurationInMinutes.")
+		End If
+		If Not do_Table(Nothing, New fnTimeMinsToHrs(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on fnTimeMinsToHrs.")
+		End If
+		If Not do_Table(Nothing, New vwTimestampTotal(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on vwTimestampTotal.")
+		End If
+		If Not do_Table(Nothing, New fnVersionCompare(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on fnVersionCompare.")
+		End If
+		If Not do_Table(Nothing, New uspBackupNow(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on uspBackupNow.")
+		End If
+		If Not do_Table(Nothing, New trgCustomerObsoleteTimeFields(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on trgCustomerObsoleteTimeFields.")
+		End If
+		If Not do_Table(Nothing, New trgJobAdditionalTimeObsoleteTimeFields(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on trgJobAdditionalTimeObsoleteTimeFields.")
+		End If
+		If Not do_Table(Nothing, New trgJobCustomDatesObsoleteTimeFields(Nothing, m_Target), Nothing, Nothing) Then
+			Throw New Exception("Upgrade failed on trgJobCustomDatesObsoleteTimeFields.")
+		End If
 	End Sub
 
 	Public Sub do_Update_1_0_133()

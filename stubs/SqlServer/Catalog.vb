@@ -210,7 +210,7 @@ Public Module Catalog
                     If want IsNot Nothing Then rows = rows.Where(Function(r) CStr(r(2)) = want).ToList()
                 Case "sys_triggers"
                     For Each o In objs.Where(Function(x) x.Type = "TR")
-                        rows.Add(New Object() {L(o.Name), o.Name, L(o.Parent), 1, "TR", "SQL_TRIGGER", 0, If(o.Definition.ToUpperInvariant().Contains("INSTEAD OF"), 1, 0), created, created, 0})
+                        rows.Add(New Object() {L(o.Name), o.Name, L(o.Parent), 1, "TR", "SQL_TRIGGER", If(o.Extra = "disabled", 1, 0), If(o.Definition.ToUpperInvariant().Contains("INSTEAD OF"), 1, 0), created, created, 0})
                     Next
                 Case "sys_foreign_keys"
                     For Each o In objs.Where(Function(x) x.Type = "F")

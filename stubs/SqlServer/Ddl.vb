@@ -420,7 +420,7 @@ Public Module Ddl
             End If
         Next
         If Not found Then Throw New SqlFailure("Invalid column name '" & col & "'.", 207)
-        Dim indexes = s.Query_Rows("SELECT sql FROM sqlite_master WHERE type = 'index' AND tbl_name = @p0 AND sql IS NOT NULL", realName)
+        Dim indexes = s.Query_Rows("SELECT sql FROM sqlite_master WHERE type IN ('index', 'trigger') AND tbl_name = @p0 AND sql IS NOT NULL", realName)
         Dim tmp As String = "__rebuild_" & realName
         Dim colNames As String = String.Join(", ", s.Query_Rows("SELECT name FROM pragma_table_info(@p0)", realName).Select(Function(r) Q(CStr(r(0)))))
         s.Run_Raw("SAVEPOINT rebuild")
@@ -428,7 +428,10 @@ Public Module Ddl
             s.Run_Logged("CREATE TABLE " & Q(tmp) & " (" & String.Join(", ", defs) & ")")
             s.Run_Logged("INSERT INTO " & Q(tmp) & " (" & colNames & ") SELECT " & colNames & " FROM " & Q(realName))
             s.Run_Logged("DROP TABLE " & Q(realName))
+            ' the views that name the table keep naming it (SQLite would check them against the table dropped)
+            s.Run_Raw("PRAGMA legacy_alter_table=ON")
             s.Run_Logged("ALTER TABLE " & Q(tmp) & " RENAME TO " & Q(realName))
+            s.Run_Raw("PRAGMA legacy_alter_table=OFF")
             For Each ix In indexes
                 s.Run_Logged(CStr(ix(0)))
             Next

@@ -1,6 +1,7 @@
 ' Part of the SQL Server stand-in (see Program.vb): one SqlSession per TDS connection. It runs
 ' T-SQL batches statement by statement against one SQLite file per database: control flow (IF,
-' ELSE, BEGIN...END, WHILE), variables (DECLARE, SET, SELECT @v =), USE, transactions, and each
+' ELSE, BEGIN...END, WHILE), variables (DECLARE, SET, SELECT @v =; a table variable is a temporary
+' table of its scope), ENABLE/DISABLE TRIGGER, USE, transactions, and each
 ' statement rewritten by Rewriter. CREATE PROCEDURE/FUNCTION/TRIGGER are kept by name in the
 ' table __objects of the database, and so are constraints SQLite cannot add afterwards. A kept
 ' procedure is run when called if every statement of its body runs here; else the call is
@@ -232,6 +233,11 @@ Public Class SqlSession
         Try
             Exec_Range(toks, i, toks.Count, outs)
         Catch ex As ReturnSignal
+        Finally
+            ' the batch's table variables end with it
+            For Each v In m_Vars.Values.OfType(Of Tok)()
+                Raw(Conn(), "DROP TABLE IF EXISTS temp." & Q(v.Text))
+            Next
         End Try
     End Sub
 
@@ -415,7 +421,7 @@ Public Class SqlSession
 
     Private Shared ReadOnly StartWords As New HashSet(Of String)(New String() {"SELECT", "INSERT", "UPDATE", "DELETE", "SET", "CREATE", "DROP", "ALTER",
         "DECLARE", "IF", "WHILE", "EXEC", "EXECUTE", "PRINT", "BEGIN", "COMMIT", "ROLLBACK", "USE", "TRUNCATE", "RETURN", "RAISERROR", "GRANT",
-        "WITH", "MERGE", "GO", "DBCC", "CHECKPOINT", "DENY", "REVOKE", "SAVE", "THROW", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "BREAK", "CONTINUE", "WAITFOR", "RECONFIGURE"})
+        "WITH", "MERGE", "GO", "DBCC", "CHECKPOINT", "DENY", "REVOKE", "SAVE", "THROW", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "BREAK", "CONTINUE", "WAITFOR", "RECONFIGURE", "ENABLE", "DISABLE"})
 
     Private Sub Exec_Range(toks As List(Of Tok), ByRef i As Integer, endIdx As Integer, outs As List(Of Outcome))
         While i < endIdx
@@ -620,7 +626,7 @@ Public Class SqlSession
                     cont = Not (j + 2 < endIdx AndAlso toks(j + 1).IsName AndAlso (toks(j + 2).Kw("AS") OrElse toks(j + 2).IsOp("(")) AndAlso Not toks(j + 1).Kw("CHECK", "NOCHECK"))
                 Case "IF"
                     cont = prev = "TABLE" OrElse prev = "VIEW" OrElse prev = "PROCEDURE" OrElse prev = "PROC" OrElse prev = "FUNCTION" OrElse prev = "INDEX" OrElse prev = "TRIGGER" OrElse prev = "DATABASE"
-                Case "CLOSE", "OPEN"
+                Case "CLOSE", "OPEN", "ENABLE", "DISABLE"
                     cont = first = "ALTER" OrElse prev = "SET"
                 Case "BEGIN", "COMMIT", "ROLLBACK", "SAVE"
                     cont = prev = "WITH"
@@ -631,6 +637,7 @@ Public Class SqlSession
     End Function
 
     Private Function Eval_Condition(cond As List(Of Tok)) As Boolean
+        cond = Table_Vars(cond)
         Dim rw As New Rewriter(Me)
         Dim sql As String = "SELECT CASE WHEN (" & rw.Rewrite(cond) & ") THEN 1 ELSE 0 END"
         Dim o As Outcome = Run_Sqlite(sql, rw, True)
@@ -667,6 +674,7 @@ Public Class SqlSession
     ''' <summary>Value of an expression, evaluated by SQLite.</summary>
     Private Function Eval(expr As List(Of Tok)) As Object
         If expr.Count = 0 Then Return DBNull.Value
+        expr = Table_Vars(expr)
         If expr.Count = 1 AndAlso expr(0).Kind = TK.Str Then Return expr(0).Text
         If expr.Count = 1 AndAlso expr(0).Kind = TK.Var AndAlso Not expr(0).Text.StartsWith("@@") Then Return Get_Var(expr(0).Text)
         Dim rw As New Rewriter(Me)
@@ -677,8 +685,14 @@ Public Class SqlSession
 
     ' ---------------------------------------------------------------- statements
 
+    ''' <summary>The tokens with each table variable of this scope (DECLARE @t TABLE) as its temporary table.</summary>
+    Private Function Table_Vars(toks As List(Of Tok)) As List(Of Tok)
+        Return toks.Select(Function(x) If(x.Kind = TK.Var AndAlso m_Vars.ContainsKey(x.Text) AndAlso TypeOf m_Vars(x.Text) Is Tok, CType(m_Vars(x.Text), Tok), x)).ToList()
+    End Function
+
     Private Sub Exec_Statement(st As List(Of Tok), outs As List(Of Outcome))
         If st.Count = 0 Then Return
+        st = Table_Vars(st)
         Dim text As String = Lexer.Emit(st)
         Try
             Dispatch(st, outs)
@@ -772,6 +786,15 @@ Public Class SqlSession
                 Throw New SqlFailure(msg, 50000)
             Case "EXEC", "EXECUTE"
                 Exec_Exec(st, outs)
+            Case "ENABLE", "DISABLE"
+                ' ENABLE / DISABLE TRIGGER name | ALL ON table: kept with the trigger (a disabled one does not run)
+                Dim k As Integer = 2
+                Dim trg As String = Lexer.Object_Name(st, k)
+                k += 1
+                Run_Raw("UPDATE __objects SET extra = @p0 WHERE type = 'TR' AND (name = @p1 OR @p1 = 'ALL' COLLATE NOCASE AND parent = @p2)", If(first = "DISABLE", "disabled", ""), trg, Lexer.Object_Name(st, k))
+                Bump_Objects()
+                Program.Log(m_Spid, "  ran", Lexer.Emit(st))
+                outs.Add(New Outcome)
             Case "CREATE", "ALTER", "DROP", "TRUNCATE"
                 Ddl.Execute(Me, st, outs)
             Case "GRANT", "DENY", "REVOKE", "DBCC", "CHECKPOINT", "OPEN", "FETCH", "CLOSE", "DEALLOCATE", "MERGE", "WAITFOR", "RECONFIGURE"
@@ -846,6 +869,14 @@ Public Class SqlSession
                 j += 1
             End While
             If st(i + 1).Kw("CURSOR") Then Throw New SqlFailure("Cursors are not supported by the stand-in.")
+            If st(i + 1).Kw("TABLE") Then
+                ' DECLARE @t TABLE (...): a temporary table named from the variable, for this scope
+                Dim tmp As New Tok(TK.Quoted, "#" & name & "_" & Threading.Interlocked.Increment(m_TvfCount))
+                Dim ddl As New List(Of Tok) From {New Tok(TK.Word, "CREATE"), New Tok(TK.Word, "TABLE"), tmp}
+                ddl.AddRange(st.GetRange(i + 2, j - i - 2))
+                Exec_Statement(ddl, New List(Of Outcome))
+                m_Vars(name) = tmp
+            End If
             If eq > 0 Then m_Vars(name) = Eval(st.GetRange(eq + 1, j - eq - 1))
             Program.Log(m_Spid, "  ran", "DECLARE " & name & " = " & Values.To_Log(m_Vars(name)))
             i = j + 1
@@ -1063,7 +1094,7 @@ Public Class SqlSession
         Dim table As String = Lexer.Object_Name(st, k)
         If m_InTrigger.Contains(table) OrElse Not sql.StartsWith("DELETE FROM ", StringComparison.OrdinalIgnoreCase) Then Return False
         Dim body As List(Of Tok) = Nothing
-        For Each r In Query(Conn(), "SELECT definition FROM __objects WHERE type = 'TR' AND parent = @p0", table)
+        For Each r In Query(Conn(), "SELECT definition FROM __objects WHERE type = 'TR' AND parent = @p0 AND coalesce(extra, '') <> 'disabled'", table)
             Dim t As List(Of Tok) = Lexer.Tokenize(CStr(r(0)))
             Dim a As Integer = Top_Level_Index(t, "AS")
             Dim i As Integer = Top_Level_Index(t, "INSTEAD")

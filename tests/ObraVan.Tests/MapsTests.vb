@@ -197,6 +197,48 @@ Public Class MapsTests
         Assert.Equal(CInt(DialogResult.Cancel), result)
     End Sub
 
+    <Fact>
+    Public Sub ShowSmartFind_LookupOffersTheSlotsOfTheTechniciansNearestTheCustomer()
+        ' The application's database as 004 makes it, with JD's jobs at Adams and Evans and AB's at Baker and Dover
+        ' on one day, and Clark to fit in (a technician's slot is next to one of his jobs).
+        Dim app As New SqlDatabase()
+        Dim target As New UpgradeDatabase.Database With {.ServerName = SqlDatabase.Server, .UserName = "sa", .Password = "sa", .DatabaseName = app.Name}
+        Assert.True(New UpgradeDatabase.Conversion With {.TargetDb = target}.Create_Blank_Database(False))
+        app.Execute("SET IDENTITY_INSERT tblUser ON; " &
+            "INSERT INTO tblUser (UserId, UInitial, UIsActive, UFullName, UDepartment) VALUES (2, 'JD', -1, 'John Doe', 'Service'); " &
+            "INSERT INTO tblUser (UserId, UInitial, UIsActive, UFullName, UDepartment) VALUES (3, 'AB', -1, 'Ann Brown', 'Service'); SET IDENTITY_INSERT tblUser OFF")
+        For Each c As Object() In New Object()() {New Object() {Adams, "Adams", "100 Main St", "Springfield", "62701", 2, 540, 39.8017, -89.6437}, New Object() {Baker, "Baker", "600 River Rd", "Petersburg", "62675", 3, 540, 40.0117, -89.8484},
+                       New Object() {Clark, "Clark", "200 Oak Ave", "Springfield", "62702", 0, 0, 39.8251, -89.6503}, New Object() {Guid.NewGuid(), "Dover", "300 Elm St", "Chatham", "62629", 3, 720, 39.6761, -89.7044},
+                       New Object() {Guid.NewGuid(), "Evans", "400 Pine Rd", "Rochester", "62563", 2, 780, 39.7495, -89.5318}}
+            app.Execute("INSERT INTO tblCustomer (CustomerId, CName, CSAddr2, CSCity, CSState, CSPostalCode, CIsActive, RecordType, CJobStatus, SchedUserId, SchedDate, SchedStart, SchedEnd) " &
+                "VALUES (@p0, @p1, @p2, @p3, 'IL', @p4, -1, 2, CASE WHEN @p5 = 0 THEN 0 ELSE 1 END, @p5, @p9, @p6, @p6 + 60); " &
+                "INSERT INTO tblCustomerGeoData (CustomerId, Latitude, Longitude) VALUES (@p0, @p7, @p8)", c.Concat({If(CInt(c(5)) = 0, DBNull.Value, CObj(#2026-12-16#))}).ToArray())
+        Next
+        Dim slots As ListView = Nothing
+        Dim messages As New List(Of String)
+        WhileShown(Of Global.ObraVan.ObraVan.frmSmartFind)(
+            Function() CInt(CreateObject("ObraVan.SmartFind").ShowSmartFind(app.OdbcConnectionString, Clark)),
+            Function(f)
+                If slots Is Nothing Then
+                    slots = DirectCast(FormField(f, "m_lvTimeSlots"), ListView)
+                    DirectCast(FormField(f, "m_txtStartDate"), TextBox).Text = #2026-12-16#.ToShortDateString()
+                    DirectCast(FormField(f, "m_btnLookupSlots"), Button).PerformClick()
+                End If
+                Return slots.Items.Count > 0
+            End Function, messages)
+
+        Assert.True(messages.Count = 0, String.Join(vbLf, messages))
+        Dim offered = slots.Items.Cast(Of ListViewItem)().Select(Function(i) DirectCast(i.Tag, MiroRia.Data.DataList)).ToList()
+        Assert.Equal({"AB", "JD"}, offered.Select(Function(d) d("UInitial").ToString()).Distinct().OrderBy(Function(u) u))
+        ' JD's job at Adams, 1.6 miles away, is the nearest.
+        Assert.Equal("JD", offered.OrderBy(Function(d) d("AvailMilesToTarget").ToDecimal()).First()("UInitial").ToString())
+    End Sub
+
+    Private Shared Function FormField(f As Form, name As String) As Object
+        ' A WithEvents field is a property.
+        Return GetType(Global.ObraVan.ObraVan.frmSmartFindStaticBing).GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)
+    End Function
+
     ''' <summary>The form loads its map on its timer's first tick; closed before that, the tick would come to a closed form.</summary>
     Private Shared Function PageIsInitializing(f As Form) As Boolean
         Return CBool(f.GetType().GetField("PageIsInitializing", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f))

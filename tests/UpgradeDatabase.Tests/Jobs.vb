@@ -58,7 +58,7 @@ Public Class Jobs
         Assert.Equal(7, db.Execute_Scalar_Integer("select count(*) from tblTimeStampEvents"))
     End Sub
 
-    <Fact(Skip:="issue 14: the upgrade from 1.0.127 stops on the SQL Server stand-in at a later step that uses a table variable (declare @t table …), which the stand-in cannot run")>
+    <Fact>
     Public Sub Check_If_Up_To_Date_runs_each_pending_step_from_an_older_stamp_and_stamps_the_current_version()
         Dim db = Blank_Database("ud_upgrade", False)
         ' The database as step 127 left it: no timestamp tables and none of the 129-133 objects yet.
