@@ -17,9 +17,25 @@ done
 XUNIT="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0; failed=0
 for dll in tests/*.Tests/bin/*.Tests.dll; do
-  out=$(timeout 1500 xvfb-run -a mono "$XUNIT" "$dll" -noshadow 2>&1); rc=$?
+  log=$(mktemp)
+  timeout 1500 xvfb-run -a mono "$XUNIT" "$dll" -noshadow -verbose >"$log" 2>&1 & pid=$!
+  # Mono may hang unloading the test domain after the last test (its timer thread aborted): once the tests
+  # have finished, it gets a minute to print its summary, and is then stopped.
+  waited=0
+  while kill -0 $pid 2>/dev/null; do
+    sleep 1
+    grep -q "^  Finished: " "$log" && waited=$((waited + 1))
+    [ $waited -ge 60 ] && pkill -P $pid; [ $waited -ge 60 ] && pkill -f "$XUNIT $dll"
+  done
+  wait $pid; rc=$?
+  out=$(cat "$log"); rm -f "$log"
   echo "$out"
   line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" | tail -1)
+  if [ -z "$line" ] && echo "$out" | grep -q "^  Finished: "; then
+    # no summary after all tests finished: counted from the test lines
+    line="Total: $(echo "$out" | grep -c "\[FINISHED\]"), Errors: 0, Failed: $(echo "$out" | grep -c "\[FAIL\]"), Skipped: 0"
+    echo "$dll: the runner hung after its tests finished; $line"; rc=0
+  fi
   if [ -z "$line" ]; then echo "no summary from $dll"; failed=$((failed + 1)); continue; fi
   total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
   errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')

@@ -121,6 +121,7 @@ Public Module Host
 
     ''' <summary>Saves a picture of an area of the screen (Mono's DrawToBitmap paints a window without its controls).</summary>
     Private Sub Shot(area As Drawing.Rectangle, file As String)
+        area.Intersect(Screen.PrimaryScreen.Bounds) ' X refuses to read outside the screen
         Using bmp As New Drawing.Bitmap(area.Width, area.Height)
             Using g = Drawing.Graphics.FromImage(bmp)
                 g.CopyFromScreen(area.Location, Drawing.Point.Empty, bmp.Size)
