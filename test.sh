@@ -25,7 +25,7 @@ for dll in tests/*.Tests/bin/*.Tests.dll; do
   while kill -0 $pid 2>/dev/null; do
     sleep 1
     grep -q "^  Finished: " "$log" && waited=$((waited + 1))
-    [ $waited -ge 60 ] && pkill -P $pid; [ $waited -ge 60 ] && pkill -f "$XUNIT $dll"
+    if [ $waited -ge 60 ]; then pkill -P $pid; pkill -f "$XUNIT $dll"; fi
   done
   wait $pid; rc=$?
   out=$(cat "$log"); rm -f "$log"

@@ -11,23 +11,17 @@ Partial Public Class SqlSession
     <ThreadStatic> Friend Shared Calling As SqlSession
 
     Friend Function Run_Scalar_Function(name As String, args As Object()) As Object
-        Dim st As List(Of Tok) = Lexer.Tokenize(CStr(Query(Conn(), "SELECT definition FROM __objects WHERE name = @p0", name)(0)(0)))
-        Dim j As Integer = st.FindIndex(Function(x) x.Kw("FUNCTION")) + 1
-        Lexer.Object_Name(st, j)
-        Dim ret As Integer = Top_Level_Index(st, "RETURNS", j)
+        Dim ret As Integer
+        Dim params As New List(Of KeyValuePair(Of String, String))
+        Dim st As List(Of Tok) = Function_Definition(name, ret, params)
         Dim asIdx As Integer = Top_Level_Index(st, "AS", ret)
         Dim vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-        Dim a As Integer = 0
-        For Each item In Rewriter.Split_Args(st, j + 1, ret - 1)
-            If item.Count = 0 OrElse item(0).Kind <> TK.Var Then Continue For
-            Dim e As Integer = item.FindIndex(Function(x) x.IsOp("="))
-            Dim type As String = Lexer.Emit(item.GetRange(1, If(e < 0, item.Count, e) - 1).Where(Function(x) Not x.Kw("AS", "READONLY")))
-            vars(item(0).Text) = If(a < args.Length, args(a), DBNull.Value)
+        For a As Integer = 0 To params.Count - 1
+            vars(params(a).Key) = If(a < args.Length, args(a), DBNull.Value)
             Try
-                vars(item(0).Text) = SqlFunctions.Convert_To(type, vars(item(0).Text), DBNull.Value)
+                vars(params(a).Key) = SqlFunctions.Convert_To(params(a).Value, vars(params(a).Key), DBNull.Value)
             Catch
             End Try
-            a += 1
         Next
         Dim saved = m_Vars, notRunBefore As Integer = m_NotRun
         Dim result As Object = DBNull.Value

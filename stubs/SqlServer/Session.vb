@@ -1001,22 +1001,28 @@ Public Class SqlSession
 
     ''' <summary>Runs a kept table-valued function into the temporary table tmp: RETURNS @t TABLE (...)
     ''' with a body that fills @t, or RETURNS TABLE AS RETURN (SELECT ...).</summary>
-    Private Sub Run_Table_Function(name As String, args As List(Of Object), tmp As String)
+    ''' <summary>A kept function's definition, the index of its RETURNS, and its parameters in order (name and
+    ''' declared type).</summary>
+    Friend Function Function_Definition(name As String, ByRef returnsAt As Integer, params As List(Of KeyValuePair(Of String, String))) As List(Of Tok)
         Dim def As List(Of Tok) = Lexer.Tokenize(CStr(Query(Conn(), "SELECT definition FROM __objects WHERE name = @p0", name)(0)(0)))
-        Dim j As Integer = 0
-        While Not def(j).Kw("FUNCTION")
-            j += 1
-        End While
-        j += 1
+        Dim j As Integer = def.FindIndex(Function(x) x.Kw("FUNCTION")) + 1
         Lexer.Object_Name(def, j)
-        Dim r As Integer = Top_Level_Index(def, "RETURNS", j)
+        returnsAt = Top_Level_Index(def, "RETURNS", j)
+        For Each item In Rewriter.Split_Args(def, j + 1, returnsAt - 1)
+            If item.Count = 0 OrElse item(0).Kind <> TK.Var Then Continue For
+            Dim e As Integer = item.FindIndex(Function(x) x.IsOp("="))
+            params.Add(New KeyValuePair(Of String, String)(item(0).Text, Lexer.Emit(item.GetRange(1, If(e < 0, item.Count, e) - 1).Where(Function(x) Not x.Kw("AS", "READONLY")))))
+        Next
+        Return def
+    End Function
+
+    Private Sub Run_Table_Function(name As String, args As List(Of Object), tmp As String)
+        Dim r As Integer
+        Dim params As New List(Of KeyValuePair(Of String, String))
+        Dim def As List(Of Tok) = Function_Definition(name, r, params)
         Dim vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-        Dim k As Integer = 0
-        For Each p In Rewriter.Split_Args(def, j + 1, r - 1)
-            If p.Count > 0 AndAlso p(0).Kind = TK.Var Then
-                vars(p(0).Text) = If(k < args.Count, args(k), DBNull.Value)
-                k += 1
-            End If
+        For k As Integer = 0 To params.Count - 1
+            vars(params(k).Key) = If(k < args.Count, args(k), DBNull.Value)
         Next
         Dim retVar As String = If(def(r + 1).Kind = TK.Var, def(r + 1).Text, Nothing)
         Dim asIdx As Integer = Top_Level_Index(def, "AS", r)
