@@ -350,6 +350,7 @@ Namespace Global.Intuit.Ipp.Data
     Partial Public Class Term
         Inherits IntuitEntity
         Public Property Name As String
+        Public Property Active As Boolean
         Public Property Type As String
         Public Property AnyIntuitObjects As Object()
         Public Property ItemsElementName As ItemsChoiceType()
@@ -387,23 +388,27 @@ Namespace Global.Intuit.Ipp.Data
         Public Property AcctNum As String
         Public Property ParentRef As ReferenceType
         Public Property AccountType As AccountTypeEnum
+        Public Property Active As Boolean
     End Class
 
     Partial Public Class [Class]
         Inherits IntuitEntity
         Public Property FullyQualifiedName As String
         Public Property ParentRef As ReferenceType
+        Public Property Active As Boolean
     End Class
 
     Partial Public Class CustomerType
         Inherits IntuitEntity
         Public Property ParentRef As ReferenceType
         Public Property Name As String
+        Public Property Active As Boolean
     End Class
 
     Partial Public Class PaymentMethod
         Inherits IntuitEntity
         Public Property Name As String
+        Public Property Active As Boolean
     End Class
 
     Partial Public Class CompanyInfo
@@ -491,6 +496,9 @@ Namespace Global.Intuit.Ipp.Data
 
     Public Enum ItemsChoiceType
         NotSet
+        DueDays
+        DayOfMonthDue
+        DueNextMonthDays
     End Enum
 
     Public Enum BillableStatusEnum
@@ -516,8 +524,13 @@ Namespace Global.Intuit.Ipp.Data
         Cash
     End Enum
 
+    ''' <summary>A value's name on the wire (in queries and the service's JSON) is its EnumMember value.</summary>
     Public Enum AccountTypeEnum
         NotSet
+        <System.Runtime.Serialization.EnumMember(Value:="Other Current Asset")>
+        OtherCurrentAsset
+        <System.Runtime.Serialization.EnumMember(Value:="Accounts Receivable")>
+        AccountsReceivable
     End Enum
 
     Public Enum GTMConfigTypeEnum

@@ -2,8 +2,9 @@
 ' Exception, Security). QuickBooks Online can't be reached here: each realm's company is a JSON file,
 ' <realmId>.json, in the folder that the environment variable QBO_COMPANY_STORE names. Adds give ids and sync
 ' tokens, updates check and advance the sync token, sparse updates merge, voids zero the amounts, deletes mark
-' the entity deleted, and queries (select ... from Entity where ... StartPosition n MaxResults m) are evaluated
-' on the stored entities. Access tokens are checked against the ones the sign-in stand-in issued for the realm.
+' the entity deleted, a transaction naming a customer, item, vendor or employee that isn't there is refused, and
+' queries (select ... from Entity where ... StartPosition n MaxResults m) are evaluated on the stored entities.
+' Access tokens are checked against the ones the sign-in stand-in issued for the realm.
 Imports System.Collections.ObjectModel
 Imports System.Reflection
 Imports Newtonsoft.Json
@@ -240,7 +241,7 @@ Namespace Global.Intuit.Ipp.DataService
             Return _context.OpenCompany().Use(
                 Function(session)
                     Dim e As T = CompanyStore.Copy(entity)
-                    Validate(e)
+                    Validate(session, e)
                     e.Id = session.NextId()
                     e.SyncToken = "0"
                     e.MetaData = New Intuit.Ipp.Data.ModificationMetaData With {.CreateTime = Date.Now, .LastUpdatedTime = Date.Now, .LastUpdatedTimeSpecified = True}
@@ -268,7 +269,7 @@ Namespace Global.Intuit.Ipp.DataService
                     End If
                     Dim e As T = CompanyStore.Copy(entity)
                     If e.sparse Then e = Merge(DirectCast(stored, T), e)
-                    Validate(e)
+                    Validate(session, e)
                     e.SyncToken = (CInt(stored.SyncToken) + 1).ToString()
                     e.MetaData = New Intuit.Ipp.Data.ModificationMetaData With {.CreateTime = stored.MetaData.CreateTime, .LastUpdatedTime = Date.Now, .LastUpdatedTimeSpecified = True}
                     e.sparse = False
@@ -472,10 +473,34 @@ Namespace Global.Intuit.Ipp.DataService
             Next
         End Sub
 
-        Private Shared Sub Validate(ByVal e As Intuit.Ipp.Data.IntuitEntity)
+        Private Shared Sub Validate(ByVal session As StoreSession, ByVal e As Intuit.Ipp.Data.IntuitEntity)
             Dim st = TryCast(e, Intuit.Ipp.Data.SalesTransaction)
             If st IsNot Nothing AndAlso (st.CustomerRef Is Nothing OrElse String.IsNullOrEmpty(st.CustomerRef.Value)) Then
                 Throw New Intuit.Ipp.Exception.ValidationException("Required param missing, need to supply the required value for the API", "2020", "Required parameter CustomerRef is missing in the request")
+            End If
+            If TypeOf e Is Intuit.Ipp.Data.Transaction OrElse TypeOf e Is Intuit.Ipp.Data.TimeActivity Then CheckReferences(session, e)
+        End Sub
+
+        ''' <summary>The entity lists that a transaction's references (its own and its lines') name.</summary>
+        Private Shared ReadOnly ReferenceLists As New Dictionary(Of String, Type) From {
+            {"CustomerRef", GetType(Intuit.Ipp.Data.Customer)}, {"ItemRef", GetType(Intuit.Ipp.Data.Item)}, {"GroupItemRef", GetType(Intuit.Ipp.Data.Item)},
+            {"VendorRef", GetType(Intuit.Ipp.Data.Vendor)}, {"EmployeeRef", GetType(Intuit.Ipp.Data.Employee)}}
+
+        ''' <summary>As the service does, a reference to a customer, item, vendor or employee not in the company is refused.</summary>
+        Private Shared Sub CheckReferences(ByVal session As StoreSession, ByVal o As Object)
+            If o Is Nothing Then Return
+            For Each kv In ReferenceLists
+                Dim p = o.GetType().GetProperty(kv.Key)
+                Dim r = If(p Is Nothing, Nothing, TryCast(p.GetValue(o), Intuit.Ipp.Data.ReferenceType))
+                If r IsNot Nothing AndAlso Not String.IsNullOrEmpty(r.Value) AndAlso session.Find(kv.Value, r.Value) Is Nothing Then
+                    Throw New Intuit.Ipp.Exception.ValidationException("Invalid Reference Id", "2500", $"Invalid Reference Id : {kv.Value.Name} {r.Value} does not exist in this company ({kv.Key}).")
+                End If
+            Next
+            Dim lines = TryCast(o.GetType().GetProperty("Line")?.GetValue(o), Intuit.Ipp.Data.Line())
+            If lines IsNot Nothing Then
+                For Each l In lines
+                    CheckReferences(session, l.AnyIntuitObject)
+                Next
             End If
         End Sub
 
@@ -646,7 +671,10 @@ Namespace Global.Intuit.Ipp.QueryFilter
             If TypeOf v Is Boolean Then Return CBool(v).CompareTo(Boolean.Parse(s))
             If TypeOf v Is Date Then Return CDate(v).CompareTo(DateTimeOffset.Parse(s, Globalization.CultureInfo.InvariantCulture).LocalDateTime)
             If TypeOf v Is Decimal OrElse TypeOf v Is Integer OrElse TypeOf v Is Double Then Return CDec(v).CompareTo(Decimal.Parse(s, Globalization.CultureInfo.InvariantCulture))
-            If TypeOf v Is [Enum] Then Return String.Compare(v.ToString(), s, StringComparison.OrdinalIgnoreCase)
+            If TypeOf v Is [Enum] Then
+                Dim wire = TryCast(Attribute.GetCustomAttribute(v.GetType().GetField(v.ToString()), GetType(Runtime.Serialization.EnumMemberAttribute)), Runtime.Serialization.EnumMemberAttribute)
+                Return String.Compare(If(wire Is Nothing, v.ToString(), wire.Value), s, StringComparison.OrdinalIgnoreCase)
+            End If
             Return String.Compare(v.ToString(), s, StringComparison.OrdinalIgnoreCase)
         End Function
 

@@ -13,15 +13,18 @@ Public Class QuickBooksOnlineTests
     Private ReadOnly mCustomer As Guid = Guid.NewGuid()
     Private ReadOnly mDb As New SqlDatabase(
         "CREATE TABLE USysInfo (qb_mode smallint NOT NULL, EcrmCid int NULL, EcrmEid nvarchar(50) NULL, Patch163 int NOT NULL DEFAULT 1)",
-        "CREATE TABLE tblQboKeysEx (RealmId nvarchar(450) NULL, AccessToken nvarchar(4000) NULL, RefreshToken nvarchar(4000) NULL, ATutcDate datetime NULL, RTutcDate datetime NULL)",
+        "CREATE TABLE tblQboKeysEx (RealmId nvarchar(450) NULL, AccessToken nvarchar(4000) NULL, RefreshToken nvarchar(4000) NULL, ATutcDate datetime NULL, RTutcDate datetime NULL, TSheetAccessToken nvarchar(4000) NULL)",
         "CREATE TABLE tblSetup (SQBUSorCA nvarchar(2) NULL, QBOSendCustomerMemo smallint NULL, MsgCustomerInvoice nvarchar(1000) NULL, MsgCustomerEstimate nvarchar(1000) NULL, " &
-            "SAddress1 nvarchar(50) NULL, SAddress2 nvarchar(50) NULL, SCity nvarchar(50) NULL, SState nvarchar(50) NULL, SZip nvarchar(50) NULL, ImagesDir nvarchar(255) NULL, QBAdvancedInventory smallint NOT NULL DEFAULT 0)",
+            "SAddress1 nvarchar(50) NULL, SAddress2 nvarchar(50) NULL, SCity nvarchar(50) NULL, SState nvarchar(50) NULL, SZip nvarchar(50) NULL, ImagesDir nvarchar(255) NULL, QBAdvancedInventory smallint NOT NULL DEFAULT 0, TSheetEnabled smallint NOT NULL DEFAULT 0)",
         "CREATE TABLE tblSetup2 (BatchInvoiceItemDescType int NOT NULL DEFAULT 0, UseOfficeAddressOnInvoice smallint NOT NULL DEFAULT 0)",
         "CREATE TABLE tblCustomer (CustomerId uniqueidentifier NOT NULL PRIMARY KEY, CEMail nvarchar(255) NULL, GlobalTaxCalc tinyint NULL, CJobInstructions nvarchar(1000) NULL, SchedDate datetime NULL)",
         "CREATE TABLE tblJobItem (CustomerId uniqueidentifier NOT NULL, JItemRef nvarchar(255) NULL, JItemDesc nvarchar(1000) NULL, JItemQuantity float NULL, JItemRate decimal(18, 7) NULL, " &
             "JItemAmount decimal(18, 2) NULL, JItemSalesTaxCode nvarchar(10) NULL, JItemClass nvarchar(255) NULL, JItemGroupType nvarchar(10) NULL, JItemPrintOnWO smallint NOT NULL, JItemSortOrder smallint NOT NULL)",
         "CREATE TABLE tblItemList (FullName nvarchar(255) NOT NULL, ListType smallint NOT NULL, ListId nvarchar(50) NULL)",
-        "CREATE TABLE tblQBLists (QBName nvarchar(255) NULL, QBListID nvarchar(50) NULL, ListType smallint NOT NULL)",
+        "CREATE TABLE tblQBLists (Id uniqueidentifier NOT NULL PRIMARY KEY DEFAULT newid(), QBName nvarchar(255) NOT NULL, QBListID nvarchar(50) NOT NULL, QBParentId nvarchar(50) NOT NULL, " &
+            "ListType smallint NOT NULL, AccountType nvarchar(255) NULL, OtherData nvarchar(50) NOT NULL)",
+        "CREATE TABLE tblQBTerms (TermsName nvarchar(50) NOT NULL PRIMARY KEY, ListId nvarchar(50) NULL, TermsType smallint NOT NULL DEFAULT 0, DueDays smallint NOT NULL DEFAULT 0, " &
+            "DayOfMonthDue smallint NOT NULL DEFAULT 0, DueNextMonthDays smallint NOT NULL DEFAULT 0)",
         "CREATE TABLE tblSalesTax (CItemSalesTaxRef nvarchar(255) NOT NULL PRIMARY KEY, CQboTaxRefId nvarchar(50) NULL, CItemSalesTaxPercent decimal(12, 7) NULL, CQboComponentTax smallint NOT NULL DEFAULT 0, " &
             "CItemTaxGroup smallint NOT NULL DEFAULT 0, QboDupPref smallint NULL, IsUserDefined smallint NOT NULL DEFAULT 0)",
         "CREATE TABLE tblSalesTaxGroup (Id uniqueidentifier NOT NULL PRIMARY KEY DEFAULT newid(), CItemSalesTaxGroupRef nvarchar(255) NULL, CItemSalesTaxRef nvarchar(255) NULL)",
@@ -43,7 +46,13 @@ Public Class QuickBooksOnlineTests
                 "  'Employee': [{ 'Id': '7', 'DisplayName': 'Pat Lee', 'Active': true }]," &
                 "  'Vendor': [{ 'Id': '8', 'DisplayName': 'Parts Co', 'Active': true }]," &
                 "  'Item': [{ 'Id': '20', 'Name': 'Labor', 'FullyQualifiedName': 'Labor', 'Active': true, 'Type': 'Service', 'TypeSpecified': true, 'UnitPrice': 85, 'UnitPriceSpecified': true, 'Description': 'Hourly labor' }," &
+                "           { 'Id': '21', 'Name': 'Filter', 'FullyQualifiedName': 'Filter', 'Active': true, 'Type': 'NonInventory', 'TypeSpecified': true, 'UnitPrice': 30, 'UnitPriceSpecified': true }," &
                 "           { 'Id': '22', 'Name': 'Old part', 'FullyQualifiedName': 'Old part', 'Active': false, 'Type': 'Inventory', 'TypeSpecified': true }]," &
+                "  'Term': [{ 'Id': '30', 'Name': 'Net 30', 'Active': true, 'Type': 'STANDARD', 'AnyIntuitObjects': [30], 'ItemsElementName': ['DueDays'] }]," &
+                "  'PaymentMethod': [{ 'Id': '31', 'Name': 'Check', 'Active': true }, { 'Id': '32', 'Name': 'Barter', 'Active': false }]," &
+                "  'Class': [{ 'Id': '33', 'FullyQualifiedName': 'Service', 'Active': true }]," &
+                "  'CustomerType': [{ 'Id': '34', 'Name': 'Residential', 'Active': true }]," &
+                "  'Account': [{ 'Id': '35', 'FullyQualifiedName': 'Accounts Receivable (A/R)', 'AcctNum': '1200', 'AccountType': 'Accounts Receivable', 'Active': true }]," &
                 "  'Invoice': [{ 'Id': '50', 'SyncToken': '0', 'DocNumber': '900', 'TxnDate': '2026-11-20T00:00:00', 'TxnDateSpecified': true, 'CustomerRef': { 'Value': '1' }, 'TotalAmt': 64.8, 'TotalAmtSpecified': true," &
                 "      'TxnTaxDetail': { 'TotalTax': 4.8, 'TotalTaxSpecified': true }, 'MetaData': {}," &
                 "      'Line': [{ 'Id': '1', 'Amount': 60, 'AmountSpecified': true, 'Description': 'Tune-up', 'DetailType': 'SalesItemLineDetail', 'DetailTypeSpecified': true," &
@@ -98,6 +107,18 @@ Public Class QuickBooksOnlineTests
     End Sub
 
     <Fact>
+    Public Sub SendInvoice_ToACustomerNotInTheCompany_IsRefusedAsTheServiceRefusesIt()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim inv = InvoiceRequest()
+        inv.CustomerRef.ListID.SetValue("999")
+        Dim data(,) As String = Nothing
+
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() qbf.SendInvoice(mCustomer.ToString, False, 0, data, inv, Nothing, Nothing, Nothing))
+        Assert.StartsWith("2500 - Invalid Reference Id", ex.Message)
+        Assert.Single(Stored("Invoice"))
+    End Sub
+
+    <Fact>
     Public Sub SendPayment_ThenVoid_MovesTheInvoiceBalance()
         Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
         Dim pay = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendReceivePaymentAddRq()
@@ -147,6 +168,40 @@ Public Class QuickBooksOnlineTests
         ' A worker who is neither an employee nor a vendor is refused.
         tt.EntityRef.FullName.SetValue("Nobody")
         Assert.ThrowsAny(Of Exception)(Sub() qbf.SendTimeActivity(tt, #1899-12-30#, #1899-12-30#))
+    End Sub
+
+    <Fact>
+    Public Sub SendTimeActivity_ForAQuickBooksTimeCompany_GoesToQuickBooksTime()
+        ' The worker is a QuickBooks Time user; with no QuickBooks Time token stored its post stops before the request.
+        mDb.Execute("update tblSetup set TSheetEnabled = -1")
+        mDb.Execute("CREATE TABLE tblQBNames (QBName nvarchar(255) NOT NULL, NameType tinyint NOT NULL, TSheetId int NULL, TSheetDate datetime NULL)")
+        mDb.Execute("insert tblQBNames (QBName, NameType, TSheetId) values ('Pat Lee', 0, 7)")
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim tt = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendTimeTrackingAddRq()
+        tt.EntityRef.FullName.SetValue("Pat Lee")
+        tt.Duration.SetValue(1, 0, 0, False)
+
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() qbf.SendTimeActivity(tt, #1899-12-30#, #1899-12-30#))
+        Assert.Contains("No QuickBooks Time API application Access Token has been applied.", ex.Message)
+        Assert.Null(Stored("TimeActivity"))
+    End Sub
+
+    <Fact>
+    Public Sub GetComboLists_FillTheListTablesWithTheActiveEntries()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        qbf.GetComboListTermsRef()
+        qbf.GetComboListPaymentMethod()
+        qbf.GetComboListCustClass()
+        qbf.GetComboListCustType()
+        qbf.GetComboListARAccount()
+
+        ' One row for each list (by QB_LIST_TYPE); the inactive payment method is left out.
+        Assert.Equal(5, CInt(mDb.Execute("select count(*) from tblQBLists")))
+        For Each listed In {Tuple.Create(0, "Service", "33"), Tuple.Create(1, "Accounts Receivable (A/R)", "35"), Tuple.Create(2, "Residential", "34"), Tuple.Create(3, "Net 30", "30"), Tuple.Create(7, "Check", "31")}
+            Assert.Equal(listed.Item3, CStr(mDb.Execute("select QBListID from tblQBLists where ListType = @p0 and QBName = @p1", listed.Item1, listed.Item2)))
+        Next
+        Assert.Equal("AccountsReceivable", CStr(mDb.Execute("select AccountType from tblQBLists where ListType = 1")))
+        Assert.Equal(30, CInt(mDb.Execute("select DueDays from tblQBTerms where ListId = '30'")))
     End Sub
 
     <Fact>
@@ -227,7 +282,7 @@ Public Class QuickBooksOnlineTests
             Assert.True(CBool(qbf.GetQBOItems(mDb.OdbcConnectionString, owner.Handle.ToInt32)))
         End Using
 
-        Assert.Equal(1, CInt(mDb.Execute("select count(*) from tblBulkUpdateItemList")))
+        Assert.Equal(2, CInt(mDb.Execute("select count(*) from tblBulkUpdateItemList")))
         Assert.Equal(85D, CDec(mDb.Execute("select Price from tblBulkUpdateItemList where FullName = 'Labor'")))
     End Sub
 

@@ -420,6 +420,10 @@ Namespace ObraVan
                     If endTime > New Date(1900, 1, 1) Then
                         dEndTime = endTime
                     End If
+                    If MyQbo.TimeTrackingActivated Then
+                        MyTSheetsModule.SendTimeActivity(iTimeTracking, dStartTime, dEndTime)
+                        Exit Sub
+                    End If
 
                     Dim qboFunction As New qboTimeActivityOperations
 
