@@ -126,7 +126,7 @@ Public Class CustomerEditControl
         DefForeColor = Me.ForeColor
         DefBackColor = Me.BackColor
         DefLinkColor = lblCustomerLink.LinkColor
-        PMC = pmc
+        Me.PMC = pmc
     End Sub
 
     Public Property Item() As CustomerItem

@@ -129,7 +129,7 @@ Public Class LocationEditControl
         ' them.
         DefBackColor = Me.BackColor
         DefLinkColor = lblLocationLink.LinkColor
-        PMC = pmc
+        Me.PMC = pmc
     End Sub
 
     Public Property Item As LocationItem

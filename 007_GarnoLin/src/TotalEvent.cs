@@ -7,8 +7,9 @@ namespace GarnoLin
     /// </summary>
     public class TotalEvent
     {
-        private int _dayLength;
-        private short _showSummaryJobTotal;
+        // Set for every total by the two-argument form, as GetSchedule makes one before counting.
+        private static int _dayLength;
+        private static short _showSummaryJobTotal;
 
         public string ID = string.Empty;
         public DateTime SchDate;

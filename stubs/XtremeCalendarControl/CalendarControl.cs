@@ -243,12 +243,12 @@ namespace XtremeCalendarControl
     public class CalendarSchedulesClass : CalendarSchedules
     {
         private readonly List<CalendarSchedule> items = new List<CalendarSchedule>();
-        private int lastId;
+        private int nextId;
         public int Count { get { return items.Count; } }
         public CalendarSchedule this[int Index] { get { return items[Index]; } }
         public bool AddNewSchedule(string ScheduleName)
         {
-            items.Add(new CalendarScheduleClass { Id = ++lastId, Name = ScheduleName });
+            items.Add(new CalendarScheduleClass { Id = nextId++, Name = ScheduleName });
             return true;
         }
         /// <summary>Removes the schedule with that id; false when there is none.</summary>

@@ -168,6 +168,29 @@ Public Class Jobs
     End Sub
 
     <Fact>
+    Public Sub A_customer_and_a_location_picked_in_their_cells_are_saved()
+        Using f As New Front("pm_pick", Project(Front.Item(A, PH, ItemType.CustomerItem, "Customer", Nothing, 0),
+                                                 Front.Item(B, PH, ItemType.LocationItem, "Site", Nothing, 1),
+                                                 "INSERT INTO tblCustomer VALUES ('" & C & "', NULL, 0, 0, 'Acme', 1, 0, NULL)",
+                                                 "INSERT INTO tblCustomer VALUES ('" & J & "', '" & C & "', 1, 0, 'Acme Depot', 1, 0, NULL)"))
+            Dim items = Open(f, 1)
+            Dim pick As Action(Of Form) = Sub(d)
+                                              d.Controls.Find("PickListBox", True).OfType(Of ListBox)().Single().SelectedIndex = 0
+                                              Front.Click("btnSelect")(d)
+                                          End Sub
+            f.Answer(pick, pick)
+            ' The "..." button of each cell's edit control, as the user clicks it.
+            For Each editor In {"CustomerEditControl", "LocationEditControl"}
+                items.Controls.Cast(Of Control)().Single(Function(c) c.GetType().Name = editor).Controls.Find("btnSelect", True).OfType(Of Button)().Single().PerformClick()
+            Next
+            Dim saved = f.Query("select IValue, IExtraInfo from tblPJItem where Id in ('" & A & "', '" & B & "') order by ISort").Rows
+            Assert.Equal({"Acme", "Acme Depot"}, saved.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+            Assert.Contains(C, saved(0)(1).ToString(), StringComparison.OrdinalIgnoreCase)
+            Assert.Contains(J, saved(1)(1).ToString(), StringComparison.OrdinalIgnoreCase)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub An_item_whose_prerequisites_are_met_asks_then_has_the_front_end_create_the_job()
         Using f As New Front("pm_trigger", Project(Front.Item(A, PH, ItemType.TextItem, "Pressure", Nothing, 0),
                                                     Front.Item(B, PH, ItemType.JobItem, "Repair", Nothing, 1, Front.Extra("ISTRIGGERCREATE", "True")),
