@@ -32,7 +32,8 @@ function testIfPageIsLoaded() { host('LoadTestResponse', map !== null ? 'true' :
 
 function initShowingDirections(flag) { showingDirections = (flag === '1'); }
 
-function toColor(json) { var c = JSON.parse(json); return new Microsoft.Maps.Color(c.a, c.r, c.g, c.b); }
+// ColorList's colours are RGB values with no alpha ("a":0): drawn opaque.
+function toColor(json) { var c = JSON.parse(json); return new Microsoft.Maps.Color(c.a || 1, c.r, c.g, c.b); }
 
 function letters(i) { var s = ''; i += 1; while (i > 0) { var m = (i - 1) % 26; s = String.fromCharCode(65 + m) + s; i = Math.floor((i - 1) / 26); } return s; }
 

@@ -31,7 +31,7 @@ Public Class SortableListViewSubItemCollection
 
         ' Anything added straight to the base collection skips m_List and misaligns columns with
         ' values.
-        MyBase.Add(pItem.Text)
+        CType(m_ListViewItem, ListViewItem).SubItems.Add(pItem.Text)
 
     End Sub
 

@@ -1,10 +1,9 @@
 ' Stand-in for the fleet sync server that 006's FleetClient (ClientRequest.Send_Request) posts to at
 ' the user setting SyncServerUrl. It takes the multipart upload, decrypts it with key 3 (SSEncrypt),
 ' unzips it, checks the userlogin.txt user against a users file, keeps the uploaded table rows and
-' attachments in memory, and answers with an empty body when it holds nothing new for that user, with
-' a short text when the login is refused, or else with a zip encrypted with key 4 holding the rows and
-' attachments that other users uploaded since this user's last sync (all of them on forcesetup or
-' forcejobs).
+' attachments in memory, and answers with a short text when the login is refused, or else with a zip
+' encrypted with key 4 holding the rows and attachments that other users uploaded since this user's
+' last sync (all of them on forcesetup or forcejobs), an empty zip when there are none.
 '
 ' Usage: mono SyncServer.exe <port> <usersFile>   (users file: one "name<TAB>password" a line)
 ' Binds 127.0.0.1 only; every request is logged on standard output.
@@ -185,7 +184,6 @@ Public Module Program
     Private Function Build_Reply(pUser As String, pSince As Integer) As Byte()
         Dim rows = m_Rows.Values.Where(Function(r) r.Seq > pSince AndAlso r.User <> pUser).OrderBy(Function(r) r.Seq).ToList()
         Dim atts = m_Attachments.Where(Function(a) a.Value.Seq > pSince AndAlso a.Value.User <> pUser).ToList()
-        If rows.Count = 0 AndAlso atts.Count = 0 Then Return New Byte() {}
         Using ms As New MemoryStream()
             Using zos As New ZipOutputStream(ms)
                 zos.NameTransform = Nothing ' keep "CListID\file" as the client splits it

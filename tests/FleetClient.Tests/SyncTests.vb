@@ -56,6 +56,9 @@ Public Class SyncTests
         File.WriteAllBytes(Path.Combine(laptopA, "Attachments", clist, "photo.jpg"), photo)
         OfflineDb.Add_Customer(custId, clist, "Fleet Test", corrId, "photo.jpg")
         Sync("fleet1", "fleet1pw", laptopA)
+        ' Nothing came back for fleet1, yet its upload was taken: the change log is cleared and the sync stamped.
+        Assert.Equal("0", OfflineDb.Scalar("select count(*) from USysChangedRecords"))
+        Assert.Equal("1", OfflineDb.Scalar("select count(*) from tblLastSync"))
 
         ' Laptop B signs in by user id: the name and password come from its tblUser.
         OfflineDb.Reset()

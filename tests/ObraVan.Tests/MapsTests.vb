@@ -224,7 +224,11 @@ Public Class MapsTests
                     DirectCast(FormField(f, "m_txtStartDate"), TextBox).Text = #2026-12-16#.ToShortDateString()
                     DirectCast(FormField(f, "m_btnLookupSlots"), Button).PerformClick()
                 End If
-                Return slots.Items.Count > 0
+                If slots.Items.Count = 0 Then Return False
+                ' The nearest slot is chosen (its drive is drawn on the map) and taken, which closes the form.
+                slots.Items.Cast(Of ListViewItem)().OrderBy(Function(i) DirectCast(i.Tag, MiroRia.Data.DataList)("AvailMilesToTarget").ToDecimal()).First().Selected = True
+                DirectCast(FormField(f, "m_btnUseSlot"), Button).PerformClick()
+                Return True
             End Function, messages)
 
         Assert.True(messages.Count = 0, String.Join(vbLf, messages))
@@ -232,6 +236,9 @@ Public Class MapsTests
         Assert.Equal({"AB", "JD"}, offered.Select(Function(d) d("UInitial").ToString()).Distinct().OrderBy(Function(u) u))
         ' JD's job at Adams, 1.6 miles away, is the nearest.
         Assert.Equal("JD", offered.OrderBy(Function(d) d("AvailMilesToTarget").ToDecimal()).First()("UInitial").ToString())
+        Assert.All(slots.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal(9, i.SubItems.Count))
+        Assert.Equal(2, CInt(app.Execute("SELECT SchedUserId FROM tblCustomer WHERE CustomerId = @p0", Clark)))
+        Assert.Equal(#2026-12-16#, CDate(app.Execute("SELECT SchedDate FROM tblCustomer WHERE CustomerId = @p0", Clark)))
     End Sub
 
     Private Shared Function FormField(f As Form, name As String) As Object
