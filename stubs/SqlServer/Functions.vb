@@ -233,6 +233,18 @@ Public Class F_IsNumeric
     End Function
 End Class
 
+''' <summary>datetime + / - datetime (or a number of days): both counted from 1900-01-01, as SQL Server does.</summary>
+<SqliteFunction(Name:="TSQL_DATEMATH", Arguments:=3, FuncType:=FunctionType.Scalar)>
+Public Class F_DateMath
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args As Object()) As Object
+        If SqlFunctions.IsNull(args(1)) OrElse SqlFunctions.IsNull(args(2)) Then Return DBNull.Value
+        Dim origin As New DateTime(1900, 1, 1)
+        Dim ticks = Function(v As Object) If(TypeOf v Is String AndAlso Values.Looks_Like_Date(CStr(v)), (Values.To_Date(v) - origin).Ticks, TimeSpan.FromDays(Values.To_Double(v)).Ticks)
+        Return Values.Date_Text(origin.AddTicks(If(CStr(args(0)) = "+", ticks(args(1)) + ticks(args(2)), ticks(args(1)) - ticks(args(2)))))
+    End Function
+End Class
+
 <SqliteFunction(Name:="DATEADD", Arguments:=3, FuncType:=FunctionType.Scalar)>
 Public Class F_DateAdd
     Inherits SqliteFunction

@@ -32,7 +32,86 @@ Public Class Rewriter
         Do_Top(t)
         Do_Offset(t)
         Do_Concat(t)
-        Return t
+        Return Date_Math(t)
+    End Function
+
+    ''' <summary>+ and - next to a call of a kept function that returns a datetime become TSQL_DATEMATH, as SQL Server
+    ''' adds and subtracts datetimes (x - dbo.fnDateOnly(x) is x's time of day). Innermost parentheses first.</summary>
+    Private Function Date_Math(t As List(Of Tok)) As List(Of Tok)
+        Dim out As New List(Of Tok)
+        Dim i As Integer = 0
+        While i < t.Count
+            If t(i).IsOp("(") Then
+                Dim c As Integer = Close_Paren(t, i)
+                out.Add(t(i))
+                out.AddRange(Date_Math(t.GetRange(i + 1, c - i - 1)))
+                out.Add(t(c))
+                i = c + 1
+            Else
+                out.Add(t(i))
+                i += 1
+            End If
+        End While
+        Dim k As Integer = 1
+        While k < out.Count - 1
+            Dim a As Integer = If(out(k).IsOp("+") OrElse out(k).IsOp("-"), Operand_Start(out, k - 1), -1)
+            Dim e As Integer = If(a >= 0, Operand_End(out, k + 1), -1)
+            If e > k AndAlso (Date_Call(out, a) OrElse Date_Call(out, k + 1)) AndAlso Not (a > 0 AndAlso out(a - 1).Kind = TK.Op AndAlso "*/%".Contains(out(a - 1).Text)) AndAlso
+               Not (e + 1 < out.Count AndAlso out(e + 1).Kind = TK.Op AndAlso "*/%".Contains(out(e + 1).Text)) Then
+                Dim calc As New List(Of Tok) From {W("TSQL_DATEMATH"), O("("), New Tok(TK.Str, out(k).Text), O(",")}
+                calc.AddRange(out.GetRange(a, k - a))
+                calc.Add(O(","))
+                calc.AddRange(out.GetRange(k + 1, e - k))
+                calc.Add(O(")"))
+                out.RemoveRange(a, e - a + 1)
+                out.InsertRange(a, calc)
+                k = a + calc.Count
+            Else
+                k += 1
+            End If
+        End While
+        Return out
+    End Function
+
+    ''' <summary>First token of the operand that ends at e: a name, value, call, parenthesis or CASE; -1 for none.</summary>
+    Private Shared Function Operand_Start(t As List(Of Tok), e As Integer) As Integer
+        Dim depth As Integer = 0
+        If t(e).IsOp(")") OrElse t(e).Kw("END") Then
+            For p As Integer = e To 0 Step -1
+                If t(p).IsOp(")") OrElse t(p).Kw("END") Then depth += 1
+                If t(p).IsOp("(") OrElse t(p).Kw("CASE") Then depth -= 1
+                If depth = 0 Then Return If(t(p).IsOp("(") AndAlso p > 0 AndAlso t(p - 1).Kind = TK.Word AndAlso Not Keywords.Contains(t(p - 1).Up), p - 1, p)
+            Next
+            Return -1
+        End If
+        If Not (t(e).IsName OrElse t(e).Kind = TK.Num OrElse t(e).Kind = TK.Str OrElse t(e).Kind = TK.Var) Then Return -1
+        Return If(e >= 2 AndAlso t(e - 1).IsOp(".") AndAlso t(e - 2).IsName, e - 2, e)
+    End Function
+
+    ''' <summary>Last token of the operand that starts at s; -1 for none.</summary>
+    Private Shared Function Operand_End(t As List(Of Tok), s As Integer) As Integer
+        If t(s).IsOp("(") Then Return Close_Paren(t, s)
+        If t(s).Kw("CASE") Then
+            Dim depth As Integer = 0
+            For p As Integer = s To t.Count - 1
+                If t(p).Kw("CASE") Then depth += 1
+                If t(p).Kw("END") Then depth -= 1
+                If depth = 0 Then Return p
+            Next
+            Return -1
+        End If
+        If t(s).Kind = TK.Word AndAlso s + 1 < t.Count AndAlso t(s + 1).IsOp("(") Then Return Close_Paren(t, s + 1)
+        If Not (t(s).IsName OrElse t(s).Kind = TK.Num OrElse t(s).Kind = TK.Str OrElse t(s).Kind = TK.Var) Then Return -1
+        Return If(s + 2 < t.Count AndAlso t(s + 1).IsOp(".") AndAlso t(s + 2).IsName, s + 2, s)
+    End Function
+
+    ''' <summary>A call at a of TSQL_DATEMATH or of a kept function declared to return datetime.</summary>
+    Private Function Date_Call(t As List(Of Tok), a As Integer) As Boolean
+        If t(a).Kw("TSQL_DATEMATH") Then Return True
+        If Not (t(a).Kw("TSQL_UDF") AndAlso a + 2 < t.Count AndAlso t(a + 2).Kind = TK.Str) Then Return False
+        Dim r As Integer
+        Dim def As List(Of Tok) = m_S.Function_Definition(t(a + 2).Text, r, New List(Of KeyValuePair(Of String, String)))
+        Return r >= 0 AndAlso r + 1 < def.Count AndAlso Values.Column_From_Declared("", def(r + 1).Text).SqlType = "datetime"
     End Function
 
     ''' <summary>OFFSET n ROWS [FETCH NEXT m ROWS ONLY] becomes LIMIT m OFFSET n.</summary>
@@ -60,6 +139,19 @@ Public Class Rewriter
             Case "INSERT"
                 If toks.Count > 1 AndAlso toks(1).Kw("TOP") Then Remove_Top_Arg(toks, 1)
                 If Not toks(1).Kw("INTO") Then toks.Insert(1, New Tok(TK.Word, "INTO"))
+                ' without a column list the values go to the columns other than the IDENTITY one
+                Dim n As Integer = 2
+                Dim columns = m_S.Query_Rows("SELECT name, type, pk FROM pragma_table_info(@p0)", Lexer.Object_Name(toks, n))
+                If n < toks.Count AndAlso toks(n).Kw("VALUES", "SELECT") AndAlso columns.Any(Function(c) Is_Identity(CStr(c(1)), c(2))) Then
+                    Dim list As New List(Of Tok) From {New Tok(TK.Op, "(")}
+                    For Each c In columns.Where(Function(x) Not Is_Identity(CStr(x(1)), x(2)))
+                        If list.Count > 1 Then list.Add(New Tok(TK.Op, ","))
+                        list.Add(New Tok(TK.Quoted, CStr(c(0))))
+                    Next
+                    list.Add(New Tok(TK.Op, ")"))
+                    toks.InsertRange(n, list)
+                End If
+                Date_Literals(toks, n, columns)
                 Dim o As Integer = SqlSession.Top_Level_Index(toks, "OUTPUT")
                 If o > 0 Then
                     Dim e As Integer = o + 1
@@ -166,7 +258,32 @@ Public Class Rewriter
         Return Rewrite(toks)
     End Function
 
-    ''' <summary>OUTER/CROSS APPLY (SELECT TOP 1 a, b FROM ... ) x: each x.a becomes a scalar subquery.</summary>
+    ''' <summary>INSERT ... VALUES: a date written as text into a datetime column is kept in the column's form,
+    ''' as SQL Server converts it to the column's type.</summary>
+    Private Shared Sub Date_Literals(toks As List(Of Tok), n As Integer, columns As List(Of Object()))
+        Dim v As Integer = SqlSession.Top_Level_Index(toks, "VALUES", n)
+        If v < 0 Then Return
+        Dim decl As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        For Each r In columns
+            decl(CStr(r(0))) = CStr(r(1))
+        Next
+        Dim cols As List(Of String) = If(toks(n).IsOp("("), Split_Args(toks, n + 1, Close_Paren(toks, n)).Select(Function(c) c(c.Count - 1).Text).ToList(), decl.Keys.ToList())
+        Dim p As Integer = v + 1
+        While p < toks.Count AndAlso toks(p).IsOp("(")
+            Dim at As Integer = p + 1, k As Integer = 0
+            For Each item In Split_Args(toks, p + 1, Close_Paren(toks, p))
+                If k < cols.Count AndAlso decl.ContainsKey(cols(k)) AndAlso item.Count = 1 AndAlso item(0).Kind = TK.Str AndAlso Values.Looks_Like_Date(item(0).Text) AndAlso
+                   Values.Column_From_Declared("", decl(cols(k))).SqlType = "datetime" Then toks(at) = New Tok(TK.Str, Values.Date_Text(Values.To_Date(item(0).Text)))
+                at += item.Count + 1
+                k += 1
+            Next
+            p = Close_Paren(toks, p) + 1
+            If p < toks.Count AndAlso toks(p).IsOp(",") Then p += 1
+        End While
+    End Sub
+
+    ''' <summary>OUTER/CROSS APPLY (SELECT TOP 1 a, b FROM ... ) x: each x.a becomes a scalar subquery; CROSS APPLY
+    ''' (VALUES ...) x(a, b) a join.</summary>
     Private Shared Sub Do_Apply(toks As List(Of Tok))
         Do
             Dim a As Integer = -1
@@ -184,34 +301,60 @@ Public Class Rewriter
             Dim aliasName As String = toks(e).Text
             e += 1
             Dim inner As List(Of Tok) = toks.GetRange(open + 1, close - open - 1)
-            Dim p As Integer = 1
-            Dim top As New List(Of Tok) From {W("TOP"), New Tok(TK.Num, "1")}
-            If inner(p).Kw("TOP") Then
-                Dim te As Integer = If(inner(p + 1).IsOp("("), Close_Paren(inner, p + 1) + 1, p + 2)
-                top = inner.GetRange(p, te - p)
-                p = te
-            End If
-            Dim fromIdx As Integer = SqlSession.Top_Level_Index(inner, "FROM", p)
-            Dim rest As List(Of Tok) = inner.GetRange(fromIdx, inner.Count - fromIdx)
             Dim map As New Dictionary(Of String, List(Of Tok))(StringComparer.OrdinalIgnoreCase)
-            For Each it In Split_Args(inner, p, fromIdx)
-                If it.Count = 0 Then Continue For
-                Dim name As String = it(it.Count - 1).Text
-                Dim expr As List(Of Tok) = it
-                If it.Count >= 3 AndAlso it(it.Count - 2).Kw("AS") Then expr = it.GetRange(0, it.Count - 2)
-                Dim sq As New List(Of Tok) From {O("("), W("SELECT")}
-                sq.AddRange(top)
-                sq.AddRange(expr)
-                sq.AddRange(rest)
-                sq.Add(O(")"))
-                map(name) = sq
-            Next
+            Dim join As New List(Of Tok)
+            If inner(0).Kw("VALUES") Then
+                ' (VALUES (...), (...)) t(c1, ...): a join to the rows' numbers (SQLite has no lateral join), each t.cK
+                ' the K-th value of its row
+                Dim cols = Split_Args(toks, e + 1, Close_Paren(toks, e))
+                e = Close_Paren(toks, e) + 1
+                Dim rows = Split_Args(inner, 1, inner.Count).Select(Function(r) Split_Args(r, 1, r.Count - 1)).ToList()
+                join.AddRange({W("CROSS"), W("JOIN"), O("(")})
+                For r As Integer = 0 To rows.Count - 1
+                    If r > 0 Then join.AddRange({W("UNION"), W("ALL")})
+                    join.AddRange({W("SELECT"), New Tok(TK.Num, CStr(r + 1)), W("AS"), W("apply_row")})
+                Next
+                join.AddRange({O(")"), New Tok(TK.Quoted, aliasName)})
+                For k As Integer = 0 To cols.Count - 1
+                    Dim cs As New List(Of Tok) From {O("("), W("CASE"), New Tok(TK.Quoted, aliasName), O("."), W("apply_row")}
+                    For r As Integer = 0 To rows.Count - 1
+                        cs.AddRange({W("WHEN"), New Tok(TK.Num, CStr(r + 1)), W("THEN")})
+                        cs.AddRange(rows(r)(k))
+                    Next
+                    cs.AddRange({W("END"), O(")")})
+                    map(cols(k)(0).Text) = cs
+                Next
+            Else
+                Dim p As Integer = 1
+                Dim top As New List(Of Tok) From {W("TOP"), New Tok(TK.Num, "1")}
+                If inner(p).Kw("TOP") Then
+                    Dim te As Integer = If(inner(p + 1).IsOp("("), Close_Paren(inner, p + 1) + 1, p + 2)
+                    top = inner.GetRange(p, te - p)
+                    p = te
+                End If
+                Dim fromIdx As Integer = SqlSession.Top_Level_Index(inner, "FROM", p)
+                Dim rest As List(Of Tok) = inner.GetRange(fromIdx, inner.Count - fromIdx)
+                For Each it In Split_Args(inner, p, fromIdx)
+                    If it.Count = 0 Then Continue For
+                    Dim name As String = it(it.Count - 1).Text
+                    Dim expr As List(Of Tok) = it
+                    If it.Count >= 3 AndAlso it(it.Count - 2).Kw("AS") Then expr = it.GetRange(0, it.Count - 2)
+                    Dim sq As New List(Of Tok) From {O("("), W("SELECT")}
+                    sq.AddRange(top)
+                    sq.AddRange(expr)
+                    sq.AddRange(rest)
+                    sq.Add(O(")"))
+                    map(name) = sq
+                Next
+            End If
             toks.RemoveRange(a, e - a)
+            toks.InsertRange(a, join)
             For k As Integer = toks.Count - 3 To 0 Step -1
                 If toks(k).IsName AndAlso String.Equals(toks(k).Text, aliasName, StringComparison.OrdinalIgnoreCase) AndAlso toks(k + 1).IsOp(".") AndAlso map.ContainsKey(toks(k + 2).Text) Then
                     Dim sq As New List(Of Tok)(map(toks(k + 2).Text))
-                    ' in the select list the column keeps its name
-                    If k > 0 AndAlso (toks(k - 1).Kw("SELECT") OrElse toks(k - 1).IsOp(",")) AndAlso (k + 3 >= toks.Count OrElse toks(k + 3).IsOp(",") OrElse toks(k + 3).Kw("FROM")) Then
+                    ' in the select list (not among a call's arguments) the column keeps its name
+                    If k > 0 AndAlso (toks(k - 1).Kw("SELECT") OrElse toks(k - 1).IsOp(",")) AndAlso (k + 3 >= toks.Count OrElse toks(k + 3).IsOp(",") OrElse toks(k + 3).Kw("FROM")) AndAlso
+                       Not In_Call(toks, k) Then
                         sq.Add(W("AS"))
                         sq.Add(New Tok(TK.Quoted, toks(k + 2).Text))
                     End If
@@ -222,11 +365,30 @@ Public Class Rewriter
         Loop
     End Sub
 
+    ''' <summary>True when toks(k) stands within parentheses opened after the SELECT of its list: a call's argument.</summary>
+    Private Shared Function In_Call(toks As List(Of Tok), k As Integer) As Boolean
+        Dim depth As Integer = 0
+        For j As Integer = k - 1 To 0 Step -1
+            If toks(j).IsOp(")") Then depth += 1
+            If toks(j).IsOp("(") Then
+                If depth = 0 Then Return True
+                depth -= 1
+            End If
+            If depth = 0 AndAlso toks(j).Kw("SELECT") Then Return False
+        Next
+        Return False
+    End Function
+
     ''' <summary>UPDATE alias SET ... FROM table AS alias JOIN ...: SQLite names the target only once, after UPDATE.</summary>
     Private Shared Sub Update_From(toks As List(Of Tok))
         Dim s As Integer = SqlSession.Top_Level_Index(toks, "SET")
         Dim f As Integer = SqlSession.Top_Level_Index(toks, "FROM", Math.Max(s, 0))
         If s < 0 OrElse f < 0 Then Return
+        ' FROM (a JOIN b ON ...) JOIN c ...: the first joins are the same without their parentheses
+        While f + 2 < toks.Count AndAlso toks(f + 1).IsOp("(") AndAlso Not toks(f + 2).Kw("SELECT")
+            toks.RemoveAt(Close_Paren(toks, f + 1))
+            toks.RemoveAt(f + 1)
+        End While
         Dim wIdx As Integer = SqlSession.Top_Level_Index(toks, "WHERE", f)
         Dim fromEnd As Integer = If(wIdx > 0, wIdx, toks.Count)
         If toks(fromEnd - 1).IsOp(";") Then fromEnd -= 1
@@ -536,8 +698,11 @@ Public Class Rewriter
                         Case Else : out.Add(W("NULL"))
                     End Select
                 Else
+                    ' one spelling per variable (T-SQL names ignore case, SQLite's parameters do not)
+                    Dim spelled As String = Nothing
                     VarNames.Add(t.Text)
-                    out.Add(t)
+                    VarNames.TryGetValue(t.Text, spelled)
+                    out.Add(New Tok(TK.Var, spelled))
                 End If
                 i += 1
                 Continue While
@@ -852,7 +1017,32 @@ Public Class Rewriter
             Next
             Return False
         End If
+        If x.Kw("END") Then
+            ' a CASE: stringy when one of its results is
+            Dim depth As Integer = 0
+            For m As Integer = j To 0 Step -1
+                If t(m).Kw("END") Then depth += 1
+                If t(m).Kw("CASE") Then depth -= 1
+                If depth = 0 Then Return Stringy_Case(t, m)
+            Next
+            Return False
+        End If
         If x.IsName Then Return Text_Column(x.Text)
+        Return False
+    End Function
+
+    ''' <summary>A CASE (at f) one of whose THEN / ELSE results is stringy.</summary>
+    Private Function Stringy_Case(t As List(Of Tok), f As Integer) As Boolean
+        Dim depth As Integer = 0
+        For k As Integer = f + 1 To t.Count - 2
+            If t(k).Kw("CASE") OrElse t(k).IsOp("(") Then depth += 1
+            If t(k).IsOp(")") Then depth -= 1
+            If t(k).Kw("END") Then
+                If depth = 0 Then Return False
+                depth -= 1
+            End If
+            If depth = 0 AndAlso t(k).Kw("THEN", "ELSE") AndAlso Stringy_After(t, k + 1) Then Return True
+        Next
         Return False
     End Function
 
@@ -862,6 +1052,7 @@ Public Class Rewriter
         If x.Kind = TK.Str Then Return True
         If x.Kind = TK.Var Then Return m_S.Has_Var(x.Text) AndAlso TypeOf m_S.Get_Var(x.Text) Is String
         If x.IsOp("(") Then Return Stringy_After(t, j + 1)
+        If x.Kw("CASE") Then Return Stringy_Case(t, j)
         If x.Kind = TK.Word AndAlso j + 1 < t.Count AndAlso t(j + 1).IsOp("(") Then Return Stringy_Call(t, j)
         If x.IsName AndAlso j + 2 < t.Count AndAlso t(j + 1).IsOp(".") Then Return Text_Column(t(j + 2).Text)
         If x.IsName Then Return Text_Column(x.Text)

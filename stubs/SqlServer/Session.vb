@@ -20,6 +20,8 @@ Public Class SqlSession
     Private m_FmtOnly As Boolean
     Private m_BrowseInfo As Boolean
     Private m_Vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>The declared types of the variables of the running scope: a SET converts to them.</summary>
+    Private m_Types As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private m_LastRowCount As Long
     Private m_BulkTable As String
     Private ReadOnly m_CatalogCache As New Dictionary(Of String, String)
@@ -230,10 +232,17 @@ Public Class SqlSession
         ' a batch that begins with a name, not a statement word, calls that procedure
         If toks.Count > 0 AndAlso toks(0).IsName AndAlso Not (toks(0).Kind = TK.Word AndAlso StartWords.Contains(toks(0).Up)) Then toks.Insert(0, New Tok(TK.Word, "EXEC"))
         Dim i As Integer = 0
+        Dim options As Boolean() = {m_NoCount, m_FmtOnly, m_BrowseInfo}
         Try
             Exec_Range(toks, i, toks.Count, outs)
         Catch ex As ReturnSignal
         Finally
+            ' SET options set inside sp_executesql are put back when it returns
+            If kind = "sp_executesql" Then
+                m_NoCount = options(0)
+                m_FmtOnly = options(1)
+                m_BrowseInfo = options(2)
+            End If
             ' the batch's table variables end with it
             For Each v In m_Vars.Values.OfType(Of Tok)()
                 Raw(Conn(), "DROP TABLE IF EXISTS temp." & Q(v.Text))
@@ -320,7 +329,7 @@ Public Class SqlSession
         Dim r As New ProcResult
         Dim vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Dim types As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-        Dim saved = m_Vars, savedNoCount As Boolean = m_NoCount, notRunBefore As Integer = m_NotRun
+        Dim saved = m_Vars, savedNoCount As Boolean = m_NoCount, notRunBefore As Integer = m_NotRun, savedTypes = m_Types
         Dim temps As List(Of Object()) = Query(Conn(), "SELECT name FROM sqlite_temp_master WHERE type = 'table'")
         Dim mine As New List(Of Outcome)
         Dim ran As Boolean = True
@@ -356,6 +365,7 @@ Public Class SqlSession
             Next
             Program.Log(m_Spid, "  run", "procedure " & name & " " & String.Join(", ", r.Names.Select(Function(n) n & "=" & Values.To_Log(vars(n)))))
             m_Vars = vars
+            m_Types = types
             Dim i As Integer = asIdx + 1
             Try
                 Exec_Range(st, i, st.Count, mine)
@@ -370,9 +380,10 @@ Public Class SqlSession
                 r.Finals(k) = vars(k)
             Next
             m_Vars = saved
+            m_Types = savedTypes
             m_NoCount = savedNoCount
-            ' temporary tables made by the procedure end with it
-            For Each t In Query(Conn(), "SELECT name FROM sqlite_temp_master WHERE type = 'table'")
+            ' temporary tables made by the procedure end with it (SQLite's own sqlite_sequence stays)
+            For Each t In Query(Conn(), "SELECT name FROM sqlite_temp_master WHERE type = 'table' AND name <> 'sqlite_sequence'")
                 If Not temps.Any(Function(x) CStr(x(0)) = CStr(t(0))) Then Raw(Conn(), "DROP TABLE temp." & Q(CStr(t(0))))
             Next
         End Try
@@ -602,9 +613,10 @@ Public Class SqlSession
             Select Case t.Up
                 Case "SELECT"
                     cont = prev = "UNION" OrElse prev = "ALL" OrElse prev = "EXCEPT" OrElse prev = "INTERSECT" OrElse
-                        (first = "INSERT" AndAlso Not seenValues) OrElse (first = "WITH" AndAlso Not seenMain) OrElse
+                        (first = "INSERT" AndAlso Not seenValues AndAlso Not seenMain) OrElse (first = "WITH" AndAlso Not seenMain) OrElse
                         (first = "DECLARE" AndAlso prev = "FOR") OrElse (withInsert AndAlso Not seenValues)
-                    If first = "WITH" Then seenMain = True
+                    ' INSERT ... SELECT ...: a later SELECT (not of a UNION) is the next statement
+                    If first = "WITH" OrElse first = "INSERT" Then seenMain = True
                     withInsert = False
                 Case "INSERT", "UPDATE", "DELETE"
                     cont = prev = "ON" OrElse prev = "FOR" OrElse prev = "AFTER" OrElse prev = "," OrElse prev = "THEN" OrElse prev = "OF" OrElse
@@ -835,6 +847,12 @@ Public Class SqlSession
                 expr = e
             End If
             m_Vars(name) = Eval(expr)
+            If m_Types.ContainsKey(name) AndAlso Values.Column_From_Declared("", m_Types(name)).SqlType <> "" Then
+                Try
+                    m_Vars(name) = SqlFunctions.Convert_To(m_Types(name), m_Vars(name), DBNull.Value)
+                Catch
+                End Try
+            End If
             Program.Log(m_Spid, "  ran", "SET " & name & " = " & Values.To_Log(m_Vars(name)))
             Return
         End If
@@ -869,6 +887,7 @@ Public Class SqlSession
                 j += 1
             End While
             If st(i + 1).Kw("CURSOR") Then Throw New SqlFailure("Cursors are not supported by the stand-in.")
+            m_Types(name) = Lexer.Emit(st.GetRange(i + 1, If(eq > 0, eq, j) - i - 1).Where(Function(x) Not x.Kw("AS")))
             If st(i + 1).Kw("TABLE") Then
                 ' DECLARE @t TABLE (...): a temporary table named from the variable, for this scope
                 Dim tmp As New Tok(TK.Quoted, "#" & name & "_" & Threading.Interlocked.Increment(m_TvfCount))
@@ -995,6 +1014,8 @@ Public Class SqlSession
             If m_NotRun > notRunBefore Then Continue For
             res.RemoveRange(s, close - s + 1)
             res.Insert(s, New Tok(TK.Quoted, tmp))
+            ' the search goes on before the call, which is now one token
+            i = s
         Next
         Return res
     End Function

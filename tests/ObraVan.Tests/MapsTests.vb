@@ -200,7 +200,7 @@ Public Class MapsTests
     <Fact>
     Public Sub ShowSmartFind_LookupOffersTheSlotsOfTheTechniciansNearestTheCustomer()
         ' The application's database as 004 makes it, with JD's jobs at Adams and Evans and AB's at Baker and Dover
-        ' on one day, and Clark to fit in (a technician's slot is next to one of his jobs).
+        ' on one day (its date written as text), and Clark to fit in (a technician's slot is next to one of his jobs).
         Dim app As New SqlDatabase()
         Dim target As New UpgradeDatabase.Database With {.ServerName = SqlDatabase.Server, .UserName = "sa", .Password = "sa", .DatabaseName = app.Name}
         Assert.True(New UpgradeDatabase.Conversion With {.TargetDb = target}.Create_Blank_Database(False))
@@ -211,8 +211,8 @@ Public Class MapsTests
                        New Object() {Clark, "Clark", "200 Oak Ave", "Springfield", "62702", 0, 0, 39.8251, -89.6503}, New Object() {Guid.NewGuid(), "Dover", "300 Elm St", "Chatham", "62629", 3, 720, 39.6761, -89.7044},
                        New Object() {Guid.NewGuid(), "Evans", "400 Pine Rd", "Rochester", "62563", 2, 780, 39.7495, -89.5318}}
             app.Execute("INSERT INTO tblCustomer (CustomerId, CName, CSAddr2, CSCity, CSState, CSPostalCode, CIsActive, RecordType, CJobStatus, SchedUserId, SchedDate, SchedStart, SchedEnd) " &
-                "VALUES (@p0, @p1, @p2, @p3, 'IL', @p4, -1, 2, CASE WHEN @p5 = 0 THEN 0 ELSE 1 END, @p5, @p9, @p6, @p6 + 60); " &
-                "INSERT INTO tblCustomerGeoData (CustomerId, Latitude, Longitude) VALUES (@p0, @p7, @p8)", c.Concat({If(CInt(c(5)) = 0, DBNull.Value, CObj(#2026-12-16#))}).ToArray())
+                "VALUES (@p0, @p1, @p2, @p3, 'IL', @p4, -1, 2, CASE WHEN @p5 = 0 THEN 0 ELSE 1 END, @p5, " & If(CInt(c(5)) = 0, "NULL", "'2026-12-16'") & ", @p6, @p6 + 60); " &
+                "INSERT INTO tblCustomerGeoData (CustomerId, Latitude, Longitude) VALUES (@p0, @p7, @p8)", c)
         Next
         Dim slots As ListView = Nothing
         Dim messages As New List(Of String)

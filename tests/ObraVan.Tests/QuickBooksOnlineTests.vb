@@ -298,6 +298,52 @@ Public Class QuickBooksOnlineTests
     End Sub
 
     <Fact>
+    Public Sub ModifyInvoice_ReplacesTheLinesAndWritesTheirIdsToTheHistoryItems()
+        ' As 004_UpgradeDatabase defines them, in the columns the job reads.
+        mDb.Execute("CREATE TABLE tblHistory (HistoryId uniqueidentifier NOT NULL PRIMARY KEY, CompleteDate datetime NULL, ScheduledStart datetime NULL, GlobalTaxCalc tinyint NULL)")
+        mDb.Execute("CREATE TABLE tblHistoryItem (Id uniqueidentifier NOT NULL PRIMARY KEY DEFAULT newid(), HistoryId uniqueidentifier NOT NULL, JItemRef nvarchar(255) NULL, JItemDesc nvarchar(max) NULL, " &
+            "JItemQuantity float NULL, JItemRate decimal(18, 7) NULL, JItemAmount decimal(18, 2) NULL, JItemSalesTaxCode nvarchar(3) NULL, JItemClass nvarchar(255) NULL, JItemSite nvarchar(50) NULL, " &
+            "JItemBin nvarchar(50) NULL, JItemGroupType nvarchar(50) NULL, TxnLineId nvarchar(50) NULL, JItemSortOrder smallint NOT NULL)")
+        Dim history As Guid = Guid.NewGuid()
+        mDb.Execute("insert tblHistory (HistoryId, CompleteDate) values (@p0, '2026-11-20')", history)
+        mDb.Execute("insert tblHistoryItem (HistoryId, JItemRef, JItemDesc, JItemQuantity, JItemRate, JItemAmount, JItemSalesTaxCode, JItemSortOrder) values (@p0, 'Labor', 'Two hours', 2, 85, 170, 'Non', 1)", history)
+        mDb.Execute("insert tblHistoryItem (HistoryId, JItemRef, JItemDesc, JItemQuantity, JItemRate, JItemAmount, JItemSalesTaxCode, JItemSortOrder) values (@p0, 'Filter', 'Air filter', 1, 30, 30, 'Tax', 2)", history)
+        Dim iMod = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendInvoiceModRq()
+        iMod.TxnID.SetValue("50")
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim data(,) As String = Nothing
+
+        qbf.ModifyInvoice(history.ToString, "tblHistory", data, iMod, Nothing)
+
+        Dim lines = Stored("Invoice").Single()("Line").Where(Function(l) l("Description") IsNot Nothing).ToList()
+        Assert.Equal({"Two hours", "Air filter"}, lines.Select(Function(l) l("Description").ToString))
+        Assert.Equal(lines.Select(Function(l) l("Id").ToString), {1, 2}.Select(Function(o) CStr(mDb.Execute("select TxnLineId from tblHistoryItem where JItemSortOrder = @p0", o))))
+    End Sub
+
+    <Fact>
+    Public Sub GetAllCustomers_ImportsTheCustomersWithTheirLocationsAndJobs()
+        ' The application's database as 004 makes it with its setup (tblSetup.SQBOrganization 2: customers, their
+        ' locations and the locations' jobs), and a location of Acme with a job in the company.
+        Dim app As New SqlDatabase()
+        Dim target As New UpgradeDatabase.Database With {.ServerName = SqlDatabase.Server, .UserName = "sa", .Password = "sa", .DatabaseName = app.Name}
+        Assert.True(New UpgradeDatabase.Conversion With {.TargetDb = target}.Create_Blank_Database(True))
+        app.Execute("update USysInfo set qb_mode = 1; insert tblQboKeysEx (RealmId, AccessToken, RefreshToken, ATutcDate, RTutcDate) values (@p0, @p1, 'refresh', @p2, @p2)", Realm, "tok-" & Realm, Date.UtcNow.AddHours(1))
+        Dim file = IO.Path.Combine(mStore, Realm & ".json")
+        Dim company = JObject.Parse(IO.File.ReadAllText(file))
+        Dim customers = CType(company("Entities")("Customer"), JArray)
+        customers.Add(JObject.Parse("{ 'Id': '2', 'SyncToken': '0', 'DisplayName': 'Warehouse', 'FullyQualifiedName': 'Acme:Warehouse', 'Active': true, 'ActiveSpecified': true, 'ParentRef': { 'Value': '1' }, 'MetaData': {} }"))
+        customers.Add(JObject.Parse("{ 'Id': '3', 'SyncToken': '0', 'DisplayName': 'Roof', 'FullyQualifiedName': 'Acme:Warehouse:Roof', 'Active': true, 'ActiveSpecified': true, 'ParentRef': { 'Value': '2' }, 'MetaData': {} }"))
+        IO.File.WriteAllText(file, company.ToString)
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+
+        Using owner As New Windows.Forms.Form
+            qbf.GetAllCustomers(app.OdbcConnectionString, owner.Handle.ToInt32)
+        End Using
+
+        Assert.Equal({"Acme 0", "Roof 2", "Warehouse 1"}, {"1", "2", "3"}.Select(Function(id) CStr(app.Execute("select CName + ' ' + cast(RecordType as nvarchar(3)) from tblCustomer where CListID = @p0", id))).OrderBy(Function(x) x))
+    End Sub
+
+    <Fact>
     Public Sub Authorise_StoresTheKeysTheServiceIssuedAndConnects()
         ' The QBO web service stand-in (stubs/QboWeb, 127.0.0.1:18462) signs in to the companies of its store.
         Dim dir = New IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)

@@ -56,14 +56,28 @@ Public Class Jobs
         End Using
         Assert.Equal(1, db.Execute_Scalar_Integer("select count(*) from tblUser where UInitial = 'DEMO'"))
         Assert.Equal(7, db.Execute_Scalar_Integer("select count(*) from tblTimeStampEvents"))
+        ' The calendar's procedures answer on it: its employees by id and by initials, and a day's job whose date is written as text.
+        Dim demo = db.Execute_Scalar_Integer("select UserId from tblUser where UInitial = 'DEMO'")
+        Assert.Equal("DEMO", db.Execute_DataTable("exec uspSchedEmployee @Techs = '" & demo & "'").Rows(0)("UInitial").ToString)
+        Assert.Equal(demo, CInt(db.Execute_DataTable("exec uspSchedEmployee @EmployeeName = 'DEMO'").Rows(0)("UserId")))
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType, CJobStatus, SchedUserId, SchedDate, SchedStart, SchedEnd) values ('Adams', -1, 2, 1, " & demo & ", '2026-12-14', 540, 600)")
+        Using dt = db.Execute_DataTable("exec uspGetScheduler @StartDate = '12/14/2026', @EndDate = '12/14/2026', @TechString = '" & demo & "'")
+            Dim job = dt.Select("CName = 'Adams'").Single()
+            Assert.Equal(#2026-12-14 09:00#, CDate(job("SchedStart")))
+            Assert.Equal("Adams-", job("Subject").ToString)
+        End Using
     End Sub
 
     <Fact>
     Public Sub Check_If_Up_To_Date_runs_each_pending_step_from_an_older_stamp_and_stamps_the_current_version()
         Dim db = Blank_Database("ud_upgrade", False)
-        ' The database as step 127 left it: no timestamp tables and none of the 129-133 objects yet.
+        ' The database as step 127 left it: no Converted132, no timestamp tables and none of the 129-133 objects yet, a job's
+        ' times still in its Tm fields. (SQLite drops a column only when it can read every view: two report views go first.)
+        db.Execute_Sql("drop view vwReportScheduleAdditionalEmployees; drop view vwReportAudits; alter table USysInfo drop constraint DF_USysInfo_Converted132; alter table USysInfo drop column Converted132")
         db.Execute_Sql("drop view vwTimestampTotal; drop table tblTimeStamps; drop table tblTimeStampEvents; drop view vwCorrespondence; drop function fnTimeMinsToHrs")
         db.Execute_Sql("update USysInfo set db_version = '1.0.127'")
+        db.Execute_Sql("set identity_insert tblUser on; insert tblUser (UserId, UInitial, UIsActive, UFullName) values (2, 'JD', -1, 'John Doe'); set identity_insert tblUser off")
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType, SchedUserId, SchedDate, TmJobStart, TmJobEnd, TmJobDesc) values ('Adams', -1, 2, 2, '2026-12-14', '1899-12-30 09:00', '1899-12-30 11:15', 'Roof')")
         Using boxes As New MessageBoxAnswerer
             Assert.Equal(IDatabase.VERSION_CHECK_RESULT.Updated, db.Check_If_Up_To_Date(Odbc(db), 0))
             Assert.Equal(2, boxes.Count)
@@ -73,6 +87,12 @@ Public Class Jobs
         Assert.True(db.Field_Exists("tblTimeStamps", "RegularMins"))
         Assert.True(db.View_Exists("vwCorrespondence"))
         Assert.True(db.Function_Exists("fnTimeMinsToHrs"))
+        ' Step 134 (uspConvert132) moved the job's times to a stamp on its day.
+        Using dt = db.Execute_DataTable("select StartTime, EndTime from tblTimeStamps where TimeStampEventId = 4 and [Description] = 'Roof'")
+            Assert.Equal(#2026-12-14 09:00#, CDate(dt.Rows(0)("StartTime")))
+            Assert.Equal(#2026-12-14 11:15#, CDate(dt.Rows(0)("EndTime")))
+        End Using
+        Assert.Equal(1, db.Execute_Scalar_Integer("select Converted132 from USysInfo"))
     End Sub
 
     <Fact>
