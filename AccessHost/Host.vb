@@ -30,6 +30,10 @@ Public Module Host
             Console.WriteLine("usage: AccessHost ProgId [Prop=expr | $v=expr | expr | wait:ms | shot:file.png | dialog:ms:file.png | answer:Button | run] ...")
             Return 2
         End If
+        ' Under Mono, a synchronous WCF call (the route optimiser's) made on a thread that holds the WinForms
+        ' synchronization context at times waits for a callback queued to that same thread, and never returns:
+        ' this thread takes no such context.
+        WindowsFormsSynchronizationContext.AutoInstall = False
         Try
             Window = New Form With {.Text = args(0), .Width = 1024, .Height = 720}
             Dim obj As Object = Create(args(0), New Object() {})

@@ -277,6 +277,11 @@ Public Class MapsTests
             Next
         End Using
 
+        ' As in AccessHost: under Mono, the route optimiser's synchronous WCF call on a thread holding the WinForms
+        ' synchronization context at times never returns.
+        Dim context = Threading.SynchronizationContext.Current
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
         Using host As New Form With {.Width = 1000, .Height = 700}
             Dim control As Object = CreateObject("ObraVan.SmartRoutesComControl")
             DirectCast(control, Control).Dock = DockStyle.Fill
@@ -291,6 +296,8 @@ Public Class MapsTests
             Assert.Equal({"Depot", "Adams", "Clark", "Baker", "Depot"}, StopNames(DirectCast(control, Control)))
             control.CompleteData()
         End Using
+        WindowsFormsSynchronizationContext.AutoInstall = True
+        Threading.SynchronizationContext.SetSynchronizationContext(context)
 
         Using cn As New OdbcConnection(tmpOdbc.Substring(5))
             cn.Open()
