@@ -15,7 +15,7 @@ for s in stubs/*/serve.sh; do
   bash "$s" start || { echo "stand-in $s did not start"; exit 1; }
 done
 XUNIT="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-passed=0; failed=0
+passed=0; failed=0; failures=""
 for dll in tests/*.Tests/bin/*.Tests.dll; do
   log=$(mktemp)
   timeout 1500 xvfb-run -a mono "$XUNIT" "$dll" -noshadow -verbose >"$log" 2>&1 & pid=$!
@@ -30,13 +30,15 @@ for dll in tests/*.Tests/bin/*.Tests.dll; do
   wait $pid; rc=$?
   out=$(cat "$log"); rm -f "$log"
   echo "$out"
+  # the failing tests and their messages are repeated at the end, where a shortened log still shows them
+  failures+=$(echo "$out" | grep -A4 "\[FAIL\]")$'\n'
   line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" | tail -1)
   if [ -z "$line" ] && echo "$out" | grep -q "^  Finished: "; then
     # no summary after all tests finished: counted from the test lines
     line="Total: $(echo "$out" | grep -c "\[FINISHED\]"), Errors: 0, Failed: $(echo "$out" | grep -c "\[FAIL\]"), Skipped: 0"
     echo "$dll: the runner hung after its tests finished; $line"; rc=0
   fi
-  if [ -z "$line" ]; then echo "no summary from $dll"; failed=$((failed + 1)); continue; fi
+  if [ -z "$line" ]; then echo "no summary from $dll"; failures+="no summary from $dll"$'\n'; failed=$((failed + 1)); continue; fi
   total=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
   errors=$(echo "$line" | sed -E 's/.*Errors: ([0-9]+).*/\1/')
   fails=$(echo "$line" | sed -E 's/.*Failed: ([0-9]+).*/\1/')
@@ -44,5 +46,6 @@ for dll in tests/*.Tests/bin/*.Tests.dll; do
   passed=$((passed + total - fails - skipped)); failed=$((failed + fails + errors))
   [ $rc -ne 0 ] && [ $((fails + errors)) -eq 0 ] && failed=$((failed + 1))
 done
+[ -n "${failures//$'\n'/}" ] && echo "=== FAILURES ===" && echo "$failures" | grep -v "^$"
 echo "$passed passed, $failed failed"
 [ $failed -eq 0 ]

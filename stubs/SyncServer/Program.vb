@@ -92,18 +92,16 @@ Public Module Program
 
     ''' <summary>
     ''' The body of the "uploadedfile" part: after the part headers' blank line, up to the line
-    ''' break before the closing boundary (the client ends its lines with the platform's newline).
+    ''' break before the closing boundary. The client ends its lines with the platform's newline,
+    ''' which its first boundary line shows; the body's own last byte may be a CR.
     ''' </summary>
     Private Function Get_Part(pBody As Byte(), pContentType As String) As Byte()
         Dim boundary As String = "--" & pContentType.Substring(pContentType.IndexOf("boundary=") + 9).Trim(""""c)
         Dim text As String = Encoding.GetEncoding(28591).GetString(pBody) ' one char a byte
         Dim start As Integer = text.IndexOf(boundary)
-        Dim hdrEnd As Integer = text.IndexOf(vbLf & vbLf, start)
-        Dim crlf As Integer = text.IndexOf(vbCrLf & vbCrLf, start)
-        If crlf >= 0 AndAlso (hdrEnd < 0 OrElse crlf < hdrEnd) Then hdrEnd = crlf + 4 Else hdrEnd += 2
-        Dim partEnd As Integer = text.LastIndexOf(boundary & "--")
-        If partEnd > 0 AndAlso text(partEnd - 1) = vbLf Then partEnd -= 1
-        If partEnd > 0 AndAlso text(partEnd - 1) = vbCr Then partEnd -= 1
+        Dim eol As String = If(text(start + boundary.Length) = vbCr, vbCrLf, vbLf)
+        Dim hdrEnd As Integer = text.IndexOf(eol & eol, start) + 2 * eol.Length
+        Dim partEnd As Integer = text.LastIndexOf(eol & boundary & "--")
         Dim part(partEnd - hdrEnd - 1) As Byte
         Array.Copy(pBody, hdrEnd, part, 0, part.Length)
         Return part
