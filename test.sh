@@ -31,7 +31,7 @@ for dll in tests/*.Tests/bin/*.Tests.dll; do
   out=$(cat "$log"); rm -f "$log"
   echo "$out"
   # the failing tests and their messages are repeated at the end, where a shortened log still shows them
-  failures+=$(echo "$out" | grep -A4 "\[FAIL\]")$'\n'
+  fails_out=$(echo "$out" | grep -A4 "\[FAIL\]") && failures+="$fails_out"$'\n'
   line=$(echo "$out" | grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" | tail -1)
   if [ -z "$line" ] && echo "$out" | grep -q "^  Finished: "; then
     # no summary after all tests finished: counted from the test lines
@@ -46,6 +46,6 @@ for dll in tests/*.Tests/bin/*.Tests.dll; do
   passed=$((passed + total - fails - skipped)); failed=$((failed + fails + errors))
   [ $rc -ne 0 ] && [ $((fails + errors)) -eq 0 ] && failed=$((failed + 1))
 done
-[ -n "${failures//$'\n'/}" ] && echo "=== FAILURES ===" && echo "$failures" | grep -v "^$"
+[ -n "$failures" ] && printf '=== FAILURES ===\n%s' "$failures"
 echo "$passed passed, $failed failed"
 [ $failed -eq 0 ]
