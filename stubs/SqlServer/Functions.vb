@@ -223,6 +223,37 @@ Public Class F_Space
     End Function
 End Class
 
+''' <summary>a LIKE b (SQLite calls like(b, a)) with T-SQL's patterns: % and _, and [ ] sets ([abc], [a-f], [^...],
+''' [[] for a literal [), without regard to case as the default collation.</summary>
+<SqliteFunction(Name:="LIKE", Arguments:=2, FuncType:=FunctionType.Scalar)>
+Public Class F_Like
+    Inherits SqliteFunction
+    Public Overrides Function Invoke(args As Object()) As Object
+        If SqlFunctions.IsNull(args(0)) OrElse SqlFunctions.IsNull(args(1)) Then Return DBNull.Value
+        Dim p As String = Values.To_Text(args(0)), re As New StringBuilder("^")
+        Dim lit = Function(c As Char) "\u" & AscW(c).ToString("X4")
+        Dim i As Integer = 0
+        While i < p.Length
+            Dim close As Integer = If(p(i) = "["c, p.IndexOf("]"c, i + 1), -1)
+            If close > i + 1 Then
+                Dim body As String = p.Substring(i + 1, close - i - 1)
+                Dim negate As Boolean = body.StartsWith("^") AndAlso body.Length > 1
+                re.Append(If(negate, "[^", "["))
+                For Each c As Char In If(negate, body.Substring(1), body)
+                    re.Append(If(c = "-"c, "-", lit(c)))
+                Next
+                re.Append("]")
+                i = close
+            Else
+                re.Append(If(p(i) = "%"c, ".*", If(p(i) = "_"c, ".", lit(p(i)))))
+            End If
+            i += 1
+        End While
+        Return If(Text.RegularExpressions.Regex.IsMatch(Values.To_Text(args(1)), re.Append("$").ToString(),
+                  Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Singleline), 1L, 0L)
+    End Function
+End Class
+
 <SqliteFunction(Name:="ISNUMERIC", Arguments:=1, FuncType:=FunctionType.Scalar)>
 Public Class F_IsNumeric
     Inherits SqliteFunction

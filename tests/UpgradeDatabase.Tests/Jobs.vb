@@ -78,6 +78,7 @@ Public Class Jobs
         db.Execute_Sql("update USysInfo set db_version = '1.0.127'")
         db.Execute_Sql("set identity_insert tblUser on; insert tblUser (UserId, UInitial, UIsActive, UFullName) values (2, 'JD', -1, 'John Doe'); set identity_insert tblUser off")
         db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType, SchedUserId, SchedDate, TmJobStart, TmJobEnd, TmJobDesc) values ('Adams', -1, 2, 2, '2026-12-14', '1899-12-30 09:00', '1899-12-30 11:15', 'Roof')")
+        db.Execute_Sql("insert tblReportLayout (rptName, fld1, fltr1, fld2, fltr2) values ('Hours', 'Job Start', '([Job Start] > 1)', 'Job Status', '([Job Status] = ''Done'')')")
         Using boxes As New MessageBoxAnswerer
             Assert.Equal(IDatabase.VERSION_CHECK_RESULT.Updated, db.Check_If_Up_To_Date(Odbc(db), 0))
             Assert.Equal(2, boxes.Count)
@@ -91,6 +92,11 @@ Public Class Jobs
         Using dt = db.Execute_DataTable("select StartTime, EndTime from tblTimeStamps where TimeStampEventId = 4 and [Description] = 'Roof'")
             Assert.Equal(#2026-12-14 09:00#, CDate(dt.Rows(0)("StartTime")))
             Assert.Equal(#2026-12-14 11:15#, CDate(dt.Rows(0)("EndTime")))
+        End Using
+        ' ... and cleared the filter on the old field with its field, but not the other one.
+        Using dt = db.Execute_DataTable("select fld1, fltr1, fltr2 from tblReportLayout where rptName = 'Hours'")
+            Assert.True(dt.Rows(0).IsNull("fld1") AndAlso dt.Rows(0).IsNull("fltr1"))
+            Assert.Equal("([Job Status] = 'Done')", dt.Rows(0)("fltr2").ToString)
         End Using
         Assert.Equal(1, db.Execute_Scalar_Integer("select Converted132 from USysInfo"))
     End Sub
