@@ -1,5 +1,6 @@
 ' Part of the SQL Server stand-in (see Program.vb): T-SQL built-in functions that SQLite lacks,
 ' registered with Mono.Data.Sqlite so that rewritten statements (and column defaults) can call them.
+Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Public Module SqlFunctions
@@ -231,7 +232,6 @@ Public Class F_Like
     Public Overrides Function Invoke(args As Object()) As Object
         If SqlFunctions.IsNull(args(0)) OrElse SqlFunctions.IsNull(args(1)) Then Return DBNull.Value
         Dim p As String = Values.To_Text(args(0)), re As New StringBuilder("^")
-        Dim lit = Function(c As Char) "\u" & AscW(c).ToString("X4")
         Dim i As Integer = 0
         While i < p.Length
             Dim close As Integer = If(p(i) = "["c, p.IndexOf("]"c, i + 1), -1)
@@ -240,17 +240,16 @@ Public Class F_Like
                 Dim negate As Boolean = body.StartsWith("^") AndAlso body.Length > 1
                 re.Append(If(negate, "[^", "["))
                 For Each c As Char In If(negate, body.Substring(1), body)
-                    re.Append(If(c = "-"c, "-", lit(c)))
+                    re.Append(Regex.Escape(c))
                 Next
                 re.Append("]")
                 i = close
             Else
-                re.Append(If(p(i) = "%"c, ".*", If(p(i) = "_"c, ".", lit(p(i)))))
+                re.Append(If(p(i) = "%"c, ".*", If(p(i) = "_"c, ".", Regex.Escape(p(i)))))
             End If
             i += 1
         End While
-        Return If(Text.RegularExpressions.Regex.IsMatch(Values.To_Text(args(1)), re.Append("$").ToString(),
-                  Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Singleline), 1L, 0L)
+        Return If(Regex.IsMatch(Values.To_Text(args(1)), re.Append("$").ToString(), RegexOptions.IgnoreCase Or RegexOptions.Singleline), 1L, 0L)
     End Function
 End Class
 
