@@ -26,7 +26,8 @@ namespace GarnoLin.Tests
 
         static readonly string Run = Guid.NewGuid().ToString("N").Substring(0, 8);
         static readonly string AssetA = "Truck A " + Run, AssetB = "Truck B " + Run;
-        static readonly Guid AssetAId = Guid.NewGuid(), AssetBId = Guid.NewGuid();
+        static readonly string AssetC = "Truck C " + Run;
+        static readonly Guid AssetAId = Guid.NewGuid(), AssetBId = Guid.NewGuid(), AssetCId = Guid.NewGuid();
         static readonly DateTime Monday = new DateTime(2026, 12, 14);
         static bool seeded;
 
@@ -58,10 +59,27 @@ namespace GarnoLin.Tests
                 try { ExecIn("master", sql); } catch (SqlException) { }
             foreach (string sql in new[] { "create table dbo.tblAssets (AssetID uniqueidentifier not null, AName nvarchar(50) null)",
                 "create table dbo.tblSetupSchedulerColor (ColorType smallint not null, ColorKey nvarchar(255) not null, ColorValue int not null)",
-                "create table dbo.tblSetupScheduler (SqlCmdTimeoutSec int null)" })
+                "create table dbo.tblSetupScheduler (SqlCmdTimeoutSec int null)",
+                // The rows uspGetScheduler gives, in the columns EventData reads, for the assets asked for.
+                "create table dbo.tblSchedulerRows (CustomerID uniqueidentifier null, EventID uniqueidentifier null, SchedUser nvarchar(50) null, " +
+                    "SchedStart datetime null, SchedEnd datetime null, SchedUserId int null, SchedCallAhead bit null, SchedConfirmed bit null, " +
+                    "SchedColor int null, SchedColorCategory nvarchar(50) null, CListID nvarchar(50) null, RecordType smallint null, " +
+                    "CSPostalCode nvarchar(50) null, CFullName nvarchar(50) null, UFullName nvarchar(50) null, CName nvarchar(50) null, " +
+                    "CPhone nvarchar(50) null, CSCity nvarchar(50) null, SchedRecur smallint null, JobType int null, CClass nvarchar(50) null, " +
+                    "CTypeRef nvarchar(50) null, CJobTypeRef nvarchar(50) null, CLocation nvarchar(50) null, CSState nvarchar(50) null, " +
+                    "CMapCode nvarchar(50) null, Body nvarchar(50) null, Subject nvarchar(50) null, Location nvarchar(50) null, Locked bit null, " +
+                    "AssetID uniqueidentifier null, Countof int null, Total money null, NonTaxableAmount money null, TaxableAmount money null, " +
+                    "Linked bit null, TimeStampValue nvarchar(50) null)",
+                "create procedure dbo.uspGetScheduler @StartDate datetime, @EndDate datetime, @TechString nvarchar(4000) = null, " +
+                    "@AssetsString nvarchar(4000) = null, @ColorByTimestamp int = 0 as " +
+                    "select * from dbo.tblSchedulerRows where charindex(convert(nvarchar(36), AssetID), @AssetsString) > 0" })
                 try { Exec(sql); } catch (SqlException) { }
             Exec("insert into dbo.tblAssets (AssetID, AName) values (@p0, @p1)", AssetAId, AssetA);
             Exec("insert into dbo.tblAssets (AssetID, AName) values (@p0, @p1)", AssetBId, AssetB);
+            Exec("insert into dbo.tblAssets (AssetID, AName) values (@p0, @p1)", AssetCId, AssetC);
+            // A booking of the third asset from Monday 08:00 to Tuesday 09:30.
+            Exec("insert into dbo.tblSchedulerRows (CustomerID, EventID, SchedStart, SchedEnd, JobType, CListID, AssetID) values (@p0, @p1, @p2, @p3, 1, 'C25', @p4)",
+                Guid.NewGuid(), Guid.NewGuid(), Monday.AddHours(8), Monday.AddDays(1).AddHours(9.5), AssetCId);
             Exec("insert into dbo.tblSetupSchedulerColor (ColorType, ColorKey, ColorValue) values (1, @p0, 55295)", "Gold " + Run);
             seeded = true;
         }
@@ -96,7 +114,7 @@ namespace GarnoLin.Tests
         }
 
         /// <summary>Creates the driver by its ProgId, attaches a control, shows both assets for a week.</summary>
-        static Attached AttachWithWeek()
+        static Attached AttachWithWeek(string assets = null)
         {
             Seed();
             Type t = typeof(IDataProvider).Assembly.GetTypes().First(x => x.GetCustomAttributes(typeof(ProgIdAttribute), false)
@@ -119,7 +137,7 @@ namespace GarnoLin.Tests
             p.OdbcConnectionString = Odbc;
             p.LoginUser = "tester";
             p.SetCalendar(a.Cal);
-            p.Assets = AssetA + "," + AssetB;
+            p.Assets = assets ?? AssetA + "," + AssetB;
             var block = new DateBlock();
             block.AddDate(Monday, Monday.AddDays(6));
             p.ChangeDate(block);
@@ -176,6 +194,16 @@ namespace GarnoLin.Tests
             Assert.Equal(4, a.Cal.DayView.DaysCount);
             Assert.Equal(4, ((CalendarDataProviderClass)a.Cal.MultipleResources[0].DataProvider).Events.Count);
             Assert.Same(block, ((IDataProvider)a.Driver).CurrentDate());
+        }
+
+        [Fact]
+        public void ChangeDate_CountsEveryHourOfABookingLongerThanADay()
+        {
+            var a = AttachWithWeek(AssetC);
+            var events = ((CalendarDataProviderClass)a.Cal.MultipleResources[0].DataProvider).Events;
+            Assert.Contains(events, e => (string)e.CustomProperties["EventType"] == "Day" && ((EventData)e.CustomProperties["Data"]).CListID == "C25");
+            var total = events.Single(e => (string)e.CustomProperties["EventType"] == "Total" && e.StartTime == Monday);
+            Assert.StartsWith("Jobs: 1, 25.5 of ", total.Subject);
         }
 
         [Fact]

@@ -178,16 +178,15 @@ namespace GarnoLin.Data
         }
 
         /// <summary>
-        /// Only the Hours and Minutes parts are used and whole days are dropped. A 25h30m entry
-        /// gives 90, not 1530. Seconds are also dropped, and a negative span gives a negative
-        /// result.
+        /// Whole days, hours and minutes are counted, so a 25h30m entry gives 1530. Seconds are
+        /// dropped, and a negative span gives a negative result.
         /// </summary>
         public double Duration
         {
             get 
             {
                 TimeSpan Duration = _SchedEnd.Subtract(_SchedStart);
-                return (Duration.Hours * 60) + Duration.Minutes;
+                return ((Duration.Days * 24 + Duration.Hours) * 60) + Duration.Minutes;
             }
         }
 
