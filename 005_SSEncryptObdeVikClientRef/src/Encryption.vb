@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Text
 
-' The encryption library's own classes (the missing SSEncrypt library, issue 3): they stand in the
+' The encryption library's own classes (the missing SSEncrypt library): they stand in the
 ' namespace SSEncrypt that the callers import, beside the licensing web reference of this project.
 Namespace Global.SSEncrypt
 

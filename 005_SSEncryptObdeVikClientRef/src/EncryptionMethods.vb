@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography
 Imports System.Text
 
-' Helpers of the missing SSEncrypt library (issue 3) that the e-mail and OAuth code calls.
+' Helpers of the missing SSEncrypt library that the e-mail and OAuth code calls.
 Namespace Global.SSEncrypt.Enc
 
     Public Class EncryptionMethods

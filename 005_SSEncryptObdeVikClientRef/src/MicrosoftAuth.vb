@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Microsoft.Identity.Client
 
-' Part of the missing SSEncrypt library (issue 3): the MSAL token cache behind the Microsoft
+' Part of the missing SSEncrypt library: the MSAL token cache behind the Microsoft
 ' OAuth mail sign-in, kept encrypted in the user's application data folder.
 Namespace Global.SSEncrypt
 
