@@ -445,13 +445,13 @@ namespace GarnoLin
             // Enums.IconType added to events.
             if (theme.CustomIcons.Count == 0)
             {
-                theme.CustomIcons.AddIcon((int)Resource1.CallAhead.Handle, 1);
-                theme.CustomIcons.AddIcon((int)Resource1.Confirmed.Handle, 2);
-                theme.CustomIcons.AddIcon((int)Resource1.Link.Handle, 3);
-                theme.CustomIcons.AddIcon((int)Resource1.RedFlag.Handle, 4);
-                theme.CustomIcons.AddIcon((int)Resource1.Call.Handle, 5);
-                theme.CustomIcons.AddIcon((int)Resource1.Reminder.Handle, 6);
-                theme.CustomIcons.AddIcon((int)Resource1.History.Handle, 7);
+                theme.CustomIcons.AddIcon((int)Resource1.CallAhead.Handle, (int)Enums.IconType.CallAhead);
+                theme.CustomIcons.AddIcon((int)Resource1.Confirmed.Handle, (int)Enums.IconType.Confirmed);
+                theme.CustomIcons.AddIcon((int)Resource1.Link.Handle, (int)Enums.IconType.Linked);
+                theme.CustomIcons.AddIcon((int)Resource1.RedFlag.Handle, (int)Enums.IconType.Prospect);
+                theme.CustomIcons.AddIcon((int)Resource1.Call.Handle, (int)Enums.IconType.PhoneCall);
+                theme.CustomIcons.AddIcon((int)Resource1.Reminder.Handle, (int)Enums.IconType.Reminder);
+                theme.CustomIcons.AddIcon((int)Resource1.History.Handle, (int)Enums.IconType.History);
             }
         }
 
@@ -1126,9 +1126,9 @@ namespace GarnoLin
 
         private void _Calendar_GetItemText(CalendarGetItemTextParams ItemParams)
         {
-            // Only item 64 is handled. For Total events it replaces the displayed text with the
-            // resource display name.
-            if (ItemParams.Item == 64)
+            // Only the event tooltip text is handled. For Total events it replaces the displayed
+            // text with the resource display name.
+            if (ItemParams.Item == (int)XTPCalendarGetItemText.xtpCalendarItemText_EventToolTipText)
             {
                 if ((ItemParams.ViewEvent != null) && (ItemParams.ViewEvent.Event != null) && (ItemParams.ViewEvent.Event.CustomProperties != null) && (ItemParams.ViewEvent.Event.CustomProperties.Count > 0))
                 {
