@@ -185,7 +185,7 @@ namespace GarnoLin
                     {
                         var te = new TotalEvent(_sched.DayLength, _sched.ShowSummaryJobTotal);
 
-                        te = (TotalEvent)_eventTotals[e.SchedId.ToString() + e.SchDate.ToShortDateString()];
+                        te = _eventTotals[e.SchedId.ToString() + e.SchDate.ToShortDateString()];
 
                         if (te != null)
                         {
@@ -996,7 +996,7 @@ namespace GarnoLin
                         // counts are zero.
                         foreach (TotalEvent te in _eventTotals.Values)
                         {
-                            CalendarScheduleMap CSM = (CalendarScheduleMap)_ScheduleMap["emp" + te.ID];
+                            CalendarScheduleMap CSM = _ScheduleMap["emp" + te.ID];
                             CalendarEvent CalEvent = CSM.DataProvider.CreateEvent();
 
                             CalEvent.ScheduleID = CSM.ScheduleID;
