@@ -585,10 +585,9 @@ namespace GarnoLin
                         te.AssetID = data.AssetID;
                         te.EmpID = data.SchedUserId;
 
-                        string Id2 = "emp" + data.SchedId;
                         // Schedule maps are keyed "emp" plus the id for both employees and assets.
                         // A row for a schedule that is not mapped throws here.
-                        CalendarScheduleMap CSM = _ScheduleMap[Id2];
+                        CalendarScheduleMap CSM = _ScheduleMap["emp" + data.SchedId];
 
                         data.ScheduleID = CSM.ScheduleID;
                         CalendarEvent CalEvent = CSM.DataProvider.CreateEvent();
@@ -977,8 +976,7 @@ namespace GarnoLin
                                     int TotalSpan = dateBlock.EndDate(i).Subtract(BeginDate).Days + 1;
                                     for (int c = 0; c < TotalSpan; c++)
                                     {
-                                        var startTime = dateBlock.StartDate(i);
-                                        DateTime schdate = startTime.AddDays(c).Date;
+                                        DateTime schdate = dateBlock.StartDate(i).AddDays(c).Date;
                                         _Calendar.DayView.AddDay(schdate);
                                     }
 
