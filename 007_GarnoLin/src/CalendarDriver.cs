@@ -475,24 +475,24 @@ namespace GarnoLin
                         for (int c = 0; c < TotalSpan; c++)
                         {
                             {
-                                var withBlock = new TotalEvent();
-                                withBlock.SchDate = _dateBlock.StartDate(i).AddDays(c).Date;
-                                withBlock.ID = _Schedules.Split(',')[s];
+                                var total = new TotalEvent();
+                                total.SchDate = _dateBlock.StartDate(i).AddDays(c).Date;
+                                total.ID = _Schedules.Split(',')[s];
 
-                                if (IsGuid(withBlock.ID))
+                                if (IsGuid(total.ID))
                                 {
-                                    withBlock.AssetID = new Guid(withBlock.ID);
-                                    withBlock.EmpID = -1;
+                                    total.AssetID = new Guid(total.ID);
+                                    total.EmpID = -1;
                                 }
                                 else
                                 {
-                                    withBlock.EmpID = Int32.Parse(withBlock.ID);
+                                    total.EmpID = Int32.Parse(total.ID);
                                 }
                                 // The key is the schedule id followed by the short date, the same
                                 // form GetSchedule and DebugDumpData use for lookups. A schedule
                                 // id listed twice in _Schedules makes Add throw on the duplicate
                                 // key.
-                                _eventTotals.Add(withBlock.ID + withBlock.SchDate.ToShortDateString(), withBlock);
+                                _eventTotals.Add(total.ID + total.SchDate.ToShortDateString(), total);
                             }
                         }
                     }

@@ -82,11 +82,11 @@ namespace GarnoLin.Data
             try
             {
                 DataSet dataSet = null;
-                int intAsset = 0;
+                int intTechId = 0;
                 // The list decides which procedure runs. If the first comma-separated item is an
                 // integer, the list is read as technician ids; otherwise it is read as assets. An
                 // empty string fails the parse and goes down the asset branch.
-                if (int.TryParse(Techs.Split(',')[0], out intAsset))
+                if (int.TryParse(Techs.Split(',')[0], out intTechId))
                 {
                     dataSet = Connection.Execute_DataSet(string.Format(SELECT_SP, StartDate.ToShortDateString(), EndDate.ToShortDateString(), EscapeSqlLiteral(Techs), ColorByTimestamp));
                 }
