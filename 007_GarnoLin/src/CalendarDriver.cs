@@ -798,11 +798,11 @@ namespace GarnoLin
 
                 // Assets are appended to the schedules already present, with no RemoveSchedule
                 // call as in EmployeeSchedule.
-                foreach (AssetsDTO emp in list)
+                foreach (AssetsDTO asset in list)
                 {
-                    schedules.AddNewSchedule(emp.AName);
-                    schedules[schedules.Count - 1].CustomProperties["Id"] = emp.AssetID.ToString();
-                    _Schedules = _Schedules + Delimiter + emp.AssetID.ToString();
+                    schedules.AddNewSchedule(asset.AName);
+                    schedules[schedules.Count - 1].CustomProperties["Id"] = asset.AssetID.ToString();
+                    _Schedules = _Schedules + Delimiter + asset.AssetID.ToString();
                     Delimiter = ",";
                 }
 

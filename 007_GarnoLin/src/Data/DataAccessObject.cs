@@ -13,9 +13,9 @@ namespace GarnoLin.Data
         protected Database _connection;
         protected string _SQLConnectionString = string.Empty;
 
-        public DataAccessObject(string SQLConnectionName)
+        public DataAccessObject(string SQLConnectionString)
         {
-            _SQLConnectionString = SQLConnectionName;
+            _SQLConnectionString = SQLConnectionString;
         }
 
         /// <summary>
