@@ -210,7 +210,7 @@ Public Class PJDAL
     End Function
 
     Public Function IsProjectNameUnique(theName As String) As Boolean
-        Dim Id As Integer
+        Dim count As Integer
         Dim builderCommandText As String
         Dim command As SqlClient.SqlCommand
 
@@ -225,9 +225,9 @@ Public Class PJDAL
 
         command.Parameters.AddWithValue("@ILabel", theName.ToUpper)
 
-        Id = SSDB.Execute_Scalar_Integer(command)
+        count = SSDB.Execute_Scalar_Integer(command)
         ' True only when no top-level item already has this label.
-        Return Id = 0
+        Return count = 0
     End Function
     Public Sub LoadProjectList()
         Dim Command As New System.Data.SqlClient.SqlCommand("uspPJGetProjectList")

@@ -308,28 +308,28 @@ Public Class DataList
 			ElseIf Not Me(fieldName).IsDBNull() And value Is Nothing Then
 				bFieldHasChanged = True
 			ElseIf Not (Me(fieldName).IsDBNull() And value Is Nothing) Then
-				Dim bNotCompared As Boolean = False
+				Dim bCompared As Boolean = False
 				Try
 					If VarType(Me(fieldName).BaseValue) = VarType(value) Then
 						If IsDate(Me(fieldName).BaseValue) AndAlso IsDate(value) Then
 							If CDate(Me(fieldName).BaseValue).CompareTo(CDate(value)) <> 0 Then
 								bFieldHasChanged = True
 							End If
-							bNotCompared = True
+							bCompared = True
 						ElseIf IsNumeric(Me(fieldName).BaseValue) AndAlso IsNumeric(value) Then
 							' Val compares numbers, so "1.50" and "1.5" count as equal even
 							' though their strings differ.
 							If Val(Me(fieldName).BaseValue) <> Val(value) Then
 								bFieldHasChanged = True
 							End If
-							bNotCompared = True
+							bCompared = True
 						End If
 					End If
 				Catch
 				End Try
-				' bNotCompared is True once the date or number test has run. Otherwise the
+				' bCompared is True once the date or number test has run. Otherwise the
 				' values are compared as strings.
-				If Not bNotCompared Then
+				If Not bCompared Then
 					Dim oldValue As String = MyBase.Item(fieldName).ToString()
 					Dim sNewValue As String = value.ToString()
 					' The default comparison in DataList was Ordinal which is not what we
