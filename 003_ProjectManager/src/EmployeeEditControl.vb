@@ -67,9 +67,7 @@ Public Class EmployeeEditControl
     End Property
 
     Public Function GetEditingControlFormattedValue(context As DataGridViewDataErrorContexts) As Object Implements IDataGridViewEditingControl.GetEditingControlFormattedValue
-        Dim result As Object
-        result = lblEmployee.Text
-        Return result
+        Return lblEmployee.Text
     End Function
 
     Public Sub PrepareEditingControlForEdit(selectAll As Boolean) Implements IDataGridViewEditingControl.PrepareEditingControlForEdit

@@ -25,7 +25,6 @@ Public Class PJDAL
         Dim builderCommandText As String
         Dim okeydoke As Boolean
         Dim templateTable As DataTable
-        Dim templateRow As DataRow
 
         ' For a Guid, Nothing equals Guid.Empty, so an empty id returns Nothing without querying.
         If templateId = Nothing Then Return Nothing
@@ -43,9 +42,7 @@ Public Class PJDAL
 
         If Not okeydoke Then Return Nothing
 
-        templateRow = templateTable.Rows(0)
-
-        Return templateRow
+        Return templateTable.Rows(0)
     End Function
 
     Public Function GetEmailTemplates() As DataTable
@@ -60,7 +57,6 @@ Public Class PJDAL
         Dim builderCommandText As String
         Dim okeydoke As Boolean
         Dim customerTable As DataTable
-        Dim customerRow As DataRow
 
         ' Guid.Empty returns Nothing without a query, as in GetSingleEmailTemplate.
         If customerId = Nothing Then Return Nothing
@@ -78,9 +74,7 @@ Public Class PJDAL
 
         If Not okeydoke Then Return Nothing
 
-        customerRow = customerTable.Rows(0)
-
-        Return customerRow
+        Return customerTable.Rows(0)
     End Function
 
     Public Function GetEmployeeList() As List(Of KeyValuePair(Of Guid, PickListStruct))
@@ -192,7 +186,6 @@ Public Class PJDAL
     End Function
 
     Public Function JobStatus(ByVal customerId As Guid) As Integer
-        Dim Id As Integer
         Dim builderCommandText As String
         Dim command As SqlClient.SqlCommand
 
@@ -205,8 +198,7 @@ Public Class PJDAL
 
         command.Parameters.AddWithValue("@CustomerId", customerId)
 
-        Id = SSDB.Execute_Scalar_Integer(command)
-        Return Id
+        Return SSDB.Execute_Scalar_Integer(command)
     End Function
 
     Public Function IsProjectNameUnique(theName As String) As Boolean

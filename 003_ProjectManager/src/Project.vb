@@ -96,15 +96,13 @@ Public Class Project
             Return PreReqEvalResult.Indeterminate
 
         ElseIf TypeOf item Is PhaseItem Then
-            Dim result As PreReqEvalResult = PreReqsEvaluation(item)
-            Return result
+            Return PreReqsEvaluation(item)
         Else
             Dim p As PhaseItem = GetParentItem(item)
             If PreReqsEvaluation(p) = PreReqEvalResult.PRFalse Then
                 Return PreReqEvalResult.PRFalse
             End If
-            Dim result As PreReqEvalResult = PreReqsEvaluation(item)
-            Return result
+            Return PreReqsEvaluation(item)
         End If
     End Function
 

@@ -109,7 +109,6 @@ Public Class ProjectList
     End Sub
 
     Public Shared Function IsProjectNameUnique(theName As String, DL As PJDAL) As Boolean
-        Dim isUnique As Boolean = DL.IsProjectNameUnique(theName)
-        Return isUnique
+        Return DL.IsProjectNameUnique(theName)
     End Function
 End Class
