@@ -407,7 +407,7 @@ DoUpdate:
         ' loop; a numeric id is passed as its stored value.
         If pClass.IdIsGuid Then
             oSql.Append(" WHERE " & pClass.IdField & " = @parmIdValue;")
-            oParms.Add(New KeyValuePair(Of String, Object)("@parmIdValue", sID.ToString))
+            oParms.Add(New KeyValuePair(Of String, Object)("@parmIdValue", sID))
         Else
             oSql.Append(" WHERE " & pClass.IdField & " = @parmIdValue;")
             oParms.Add(New KeyValuePair(Of String, Object)("@parmIdValue", pClass.List(pClass.IdField).BaseValue))

@@ -128,7 +128,7 @@ Public Class DateTimeEx
                     Case value.GetType.Equals(New DateTime(0))
                         m_DateValue = Convert.ToDateTime(value)
                         m_IsNull = False
-                    Case Convert.IsDBNull(CType(value, Object))
+                    Case Convert.IsDBNull(value)
                         m_DateValue = DateTime.MinValue
                         m_IsNull = True
                     ' Only a zero-length string counts as empty; other text goes on to
