@@ -222,7 +222,7 @@ Public Class CustomerEditControl
                 ' inside quotes.
                 Dim RowFilter As String = "[CustomerId] = '" & Item.CustomerId.ToString & "'"
 
-                PMC.InteropUserControl_SendMsg(1, Guid.Empty, RowFilter)
+                PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.OpenCustomerLocationOrJob, Guid.Empty, RowFilter)
             End If
         End If
     End Sub

@@ -265,7 +265,7 @@ Public Class LocationEditControl
         ' The host receives a filter expression on the customer id, sent with message code 1.
         msg = "[CustomerId] = '" & id.ToString & "'"
 
-        PMC.InteropUserControl_SendMsg(1, Guid.Empty, msg)
+        PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.OpenCustomerLocationOrJob, Guid.Empty, msg)
 
     End Sub
 

@@ -1366,7 +1366,7 @@ Public Class MainProjectForm
             btnDelete.Enabled = (Proj IsNot Nothing AndAlso Not IsTemplate)
             'must re-enable the enter edit mode button for changing tabs after a change without save
             'but if the permission level is #1 (view only)
-            btnEditMode.Visible = (ParentControl.Permission = 2)
+            btnEditMode.Visible = (ParentControl.Permission = FormPermission.Design)
             btnEditMode.Text = "&Enter Project Design"
             btnEditMode.Image = My.Resources.ProjectEdit2
             btnItemDown.Visible = False

@@ -22,7 +22,7 @@ Public Class ClientRequest
     ''' login file use m_FieldDelim, while table files use UploadedFile.FieldDelimiter.
     ''' </summary>
     Private m_RecordDelim As String = New String(UploadedFile.RecordDelimiter)
-    Private m_FieldDelim As String = ChrW(&HFFFE)
+    Private m_FieldDelim As String = New String(UploadedFile.FieldDelimiter)
     ''' <summary>
     ''' Both the Content-Type header and create_Request use this value, so the two stay in step.
     ''' </summary>
