@@ -31,7 +31,6 @@ Public Class DownloadedFiles
         Try
             zipFs = New ICSharpCode.SharpZipLib.Zip.ZipInputStream(New MemoryStream(pDecryptedBytes))
             entry = zipFs.GetNextEntry()
-            Dim tempString As String = String.Empty
             While Not entry Is Nothing
                 outputStream = New MemoryStream()
                 Dim cnt As Integer = 2048

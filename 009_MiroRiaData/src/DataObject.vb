@@ -253,7 +253,6 @@ DoUpdate:
 
         Dim oSql As New System.Text.StringBuilder
         Dim oValues As New System.Text.StringBuilder
-        Dim sPosts As String = String.Empty
         Dim oParms As New List(Of KeyValuePair(Of String, Object))
 
         oSql.Append("INSERT INTO " & pClass.TableName & " (")
@@ -349,7 +348,6 @@ DoUpdate:
         Dim sDelim As String = String.Empty
 
         Dim oSql As New System.Text.StringBuilder
-        Dim sPosts As String = String.Empty
         Dim oParms As New List(Of KeyValuePair(Of String, Object))
 
         oSql.Append("UPDATE " & pClass.TableName & " SET ")
