@@ -1347,8 +1347,9 @@ namespace GarnoLin
                             RaiseNeedsRefreshed();
                         }
 
-                        // Runs for every event that carries data. When data.ID was nonzero, the
-                        // saved record's ID is overwritten with the calendar's new event id.
+                        // Runs for every event that carries data. data.ID holds the calendar's
+                        // event id (the record itself is keyed by EventID), so a re-created event
+                        // takes its new id.
                         data.ID = NewEventID;
                         pEvent.CustomProperties["Data"] = data;
                     }
