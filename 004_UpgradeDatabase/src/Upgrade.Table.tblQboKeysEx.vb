@@ -2,13 +2,14 @@ Imports SSSettings
 Imports ObraVan
 
 ''' <summary>
-''' One row per QboEMailId, which is the clustered primary key.
+''' One token row per RealmId. No schema is named, so the table goes into the connecting user's
+''' default schema.
 ''' </summary>
-Public Class tblQboKeys
+Public Class tblQboKeysEx
     Inherits TableBase
 
     Public Sub New(ByRef pSource As Database, ByRef pTarget As Database)
-        MyBase.New("tblQboKeys",
+        MyBase.New("tblQboKeysEx",
                    pSource, pTarget)
     End Sub
 
@@ -19,24 +20,20 @@ Public Class tblQboKeys
         '----------------------------------------------------------------------------------------
         bSql.AppendLine("SET ANSI_NULLS ON; ")
         bSql.AppendLine("SET QUOTED_IDENTIFIER ON; ")
-        ' No schema is named, so the table is created in the connecting user's default schema
-        ' rather than explicitly in dbo.
-        bSql.AppendLine("CREATE TABLE tblQboKeys(")
-        bSql.AppendLine("QboEMailId nvarchar(255) NOT NULL,")
-        bSql.AppendLine("AccessKey nvarchar(1024) NOT NULL,")
-        bSql.AppendLine("AccessKeySecret nvarchar(1024) NOT NULL,")
-        bSql.AppendLine("RealmId nvarchar(255) NOT NULL,")
-        bSql.AppendLine("CreateDate datetime NOT NULL,")
-        bSql.AppendLine("ReconnectId uniqueidentifier NULL,")
-        bSql.AppendLine("ReconnectStart datetime NULL,")
-        ' Upload is a nullable bit and so holds three states: null, 0 or 1.
-        bSql.AppendLine("Upload bit NULL,")
-        bSql.AppendLine("ResultDate datetime NULL,")
-        bSql.AppendLine("Result nvarchar(max) NULL,")
-        bSql.AppendLine(" CONSTRAINT PK_tblQboKeys PRIMARY KEY CLUSTERED ")
-        ' IGNORE_DUP_KEY = OFF makes an insert with an existing QboEMailId fail with an error
-        ' instead of being skipped.
-        bSql.AppendLine("(QboEMailId ASC) WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON) ON [PRIMARY]) ON [PRIMARY]")
+        bSql.AppendLine("CREATE TABLE tblQboKeysEx(")
+        ' 450 characters at two bytes each is 900 bytes, which keeps RealmId within the
+        ' 900-byte clustered index key limit.
+        bSql.AppendLine("[RealmId] [nvarchar](450) NOT NULL,")
+        bSql.AppendLine("[AccessToken] [nvarchar](4000) NOT NULL,")
+        bSql.AppendLine("[ATutcDate] [datetime] NOT NULL,")
+        bSql.AppendLine("[RefreshToken] [nvarchar](4000) NOT NULL,")
+        bSql.AppendLine("[RTutcDate] [datetime] NOT NULL,")
+        ' The TSheet columns may be null, while the other token columns are required.
+        bSql.AppendLine("TSheetExpires datetime null,")
+        bSql.AppendLine("TSheetAccessToken nvarchar(4000) null,")
+        bSql.AppendLine(" CONSTRAINT PK_tblQboKeysEx PRIMARY KEY CLUSTERED ")
+        ' IGNORE_DUP_KEY = OFF means a second insert for the same RealmId fails.
+        bSql.AppendLine("(RealmId ASC) WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON) ON [PRIMARY]) ON [PRIMARY]")
         '----------------------------------------------------------------------------------------
         Return bSql.ToString
     End Function
