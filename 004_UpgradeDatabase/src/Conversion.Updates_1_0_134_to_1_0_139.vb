@@ -373,7 +373,6 @@ Partial Public Class Conversion
         End If
     End Sub
 
-    ' 5890
     Public Sub do_Update_1_0_138()
         ' New Proc, filter for tools ready for re-invoice
         If Not do_Table(Nothing, New uspGetBatchInvoices(Nothing, m_Target), Nothing, Nothing) Then
@@ -396,7 +395,6 @@ Partial Public Class Conversion
 
     End Sub
 
-    ' 5886
     Private Sub DropTempViews()
         ' This returns 1 when TmpViewsDropped is null, because IsNull maps it to the cutoff, or
         ' when it is not later than the cutoff. Once the batch stamps getdate(), later runs read 0
@@ -419,7 +417,7 @@ Partial Public Class Conversion
             m_Target.Execute_Sql(sbDropTempViews.ToString())
         End If
     End Sub
-    Private Sub Bug5886()
+    Private Sub AddCustomerAndEquipmentLinks()
 
         If Not m_Target.Field_Exists("USysInfo", "TmpViewsDropped") Then
             m_Target.Execute_Sql("alter table dbo.USysInfo add TmpViewsDropped datetime null;")
