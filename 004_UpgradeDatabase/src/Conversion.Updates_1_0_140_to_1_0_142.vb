@@ -8,7 +8,7 @@ Partial Public Class Conversion
 	Public Sub do_Update_1_0_140()
 
 		update140FieldSizes
-		addCustomerAndEquipmentLinks
+		AddCustomerAndEquipmentLinks
 		'if index IX_tblCustomer_CFullName exists, drop it.
 		If m_Target.Index_Exists("tblCustomer", "IX_tblCustomer_CFullName") Then
 			m_Target.Execute_Sql("DROP INDEX IX_tblCustomer_CFullName ON dbo.tblCustomer;")
