@@ -46,7 +46,7 @@ Public Class qboSalesReceiptOperations
 
             Dim sl As String
             If iAdd.PaymentMethodRef IsNot Nothing AndAlso iAdd.PaymentMethodRef.FullName.IsSet AndAlso Not String.IsNullOrWhiteSpace(iAdd.PaymentMethodRef.FullName.GetValue) Then
-                sl = CShort(7).ToString
+                sl = CShort(QB_LIST_TYPE.Payment_Method).ToString
                 ' Single quotes are doubled so the name can sit inside the SQL literal. Top 1
                 ' takes the first row when names repeat. Unlike the class and item lookups, the
                 ' result is assigned without an empty check.
@@ -102,7 +102,7 @@ Public Class qboSalesReceiptOperations
             ' match, ClassRef stays unset.
             If MyQbo.MyQboModule.ClassTrackingPerTxn Then
                 If iAdd.ClassRef IsNot Nothing AndAlso iAdd.ClassRef.FullName.IsSet AndAlso Not String.IsNullOrWhiteSpace(iAdd.ClassRef.FullName.GetValue) Then
-                    sl = CShort(0).ToString
+                    sl = CShort(QB_LIST_TYPE.Cust_Class).ToString
                     Dim classListId As String = db.Execute_Scalar_String_Fast(String.Format("select top 1 QBListID from dbo.tblQBLists where ListType = {0} and QBName = '{1}'", sl, iAdd.ClassRef.FullName.GetValue.Replace("'", "''")))
                     If Not String.IsNullOrWhiteSpace(classListId) Then
                         qboRcpt.ClassRef.ObjectOrNew.Value = classListId

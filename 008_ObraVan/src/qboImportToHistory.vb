@@ -599,7 +599,7 @@ Public Class qboImportToHistory
 
 		If Not detail.ClassRef Is Nothing AndAlso Not String.IsNullOrWhiteSpace(detail.ClassRef.Value) Then
 			Dim qboType As String
-			qboType = CShort(0).ToString
+			qboType = CShort(QB_LIST_TYPE.Cust_Class).ToString
 			' The class id is spliced into the SQL text, so its quotes are doubled. The lookup
 			' uses ListType 0.
 			Dim tmpClass = db.Execute_Scalar_String(String.Format("select top 1 QBName from dbo.tblQBLists where ListType = {0} and QBListID = '{1}'", qboType, detail.ClassRef.Value.Replace("'", "''")))
@@ -788,7 +788,7 @@ Public Class qboImportToHistory
 
 		If Not detail.ClassRef Is Nothing AndAlso Not String.IsNullOrWhiteSpace(detail.ClassRef.Value) Then
 			Dim qboType As String
-			qboType = CShort(0).ToString
+			qboType = CShort(QB_LIST_TYPE.Cust_Class).ToString
 			Dim tmpClass = db.Execute_Scalar_String(String.Format("select top 1 QBName from dbo.tblQBLists where ListType = {0} and QBListID = '{1}'", qboType, detail.ClassRef.Value.Replace("'", "''")))
 
 			If Not String.IsNullOrWhiteSpace(tmpClass) Then
@@ -1001,7 +1001,7 @@ Public Class qboImportToHistory
 
 		If Not detail.ClassRef Is Nothing AndAlso Not String.IsNullOrWhiteSpace(detail.ClassRef.Value) Then
 			Dim qboType As String
-			qboType = CShort(0).ToString
+			qboType = CShort(QB_LIST_TYPE.Cust_Class).ToString
 			Dim tmpClass = db.Execute_Scalar_String(String.Format("select top 1 QBName from dbo.tblQBLists where ListType = {0} and QBListID = '{1}'", qboType, detail.ClassRef.Value.Replace("'", "''")))
 
 			If Not String.IsNullOrWhiteSpace(tmpClass) Then

@@ -150,7 +150,7 @@ Public Module QboLineOperations
             Dim strLevel As String = String.Empty
             Dim id As String
             If (dr.AssignStringIfNotWhiteSpace("JItemClass", strLevel)) Then
-                  Dim typeName As String = ((CShort(0)).ToString)
+                  Dim typeName As String = ((CShort(QB_LIST_TYPE.Cust_Class)).ToString)
                   ' The class name is matched against list rows of type 0, with single quotes
                   ' doubled to keep the name inside the SQL literal. If nothing matches, the class
                   ' is left unset.
@@ -238,7 +238,7 @@ Public Module QboLineOperations
 
             Dim strLevel As String = String.Empty
             If (dr.AssignStringIfNotWhiteSpace("JItemClass", strLevel)) Then
-                  Dim typeName As String = ((CShort(0)).ToString)
+                  Dim typeName As String = ((CShort(QB_LIST_TYPE.Cust_Class)).ToString)
                   Dim classListId As String = su.Db.Execute_Scalar_String_Fast($"select top 1 QBListID from dbo.tblQBLists where ListType = {typeName} and QBName = '{strLevel.Replace("'", "''")}'")
 
                   If (Not String.IsNullOrWhiteSpace(classListId)) Then
