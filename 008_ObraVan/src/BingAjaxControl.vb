@@ -529,7 +529,7 @@ Partial Public Class BingAjaxControl
         Dim startEndGeoCodeBCA As StartEndLocations = StartEndLocations.Factory(Db, UserId, SRControl.SessionKey)
 
         CurrentStops = New BingControlDataCodeList()
-        CurrentStops.Add(New BingControlDataCode(startEndGeoCodeBCA.geoStart, startEndGeoCodeBCA.startCompany, startEndGeoCodeBCA.bcaStart, True, True, False, New Guid("00000000-0000-0000-0000-000000000000")))
+        CurrentStops.Add(New BingControlDataCode(startEndGeoCodeBCA.geoStart, startEndGeoCodeBCA.startCompany, startEndGeoCodeBCA.bcaStart, True, True, False, New Guid(AdvancedRouting.StartName)))
 
         Dim cust As Customer = Nothing
         Dim ca As BingCustomerAddress = Nothing
@@ -549,7 +549,7 @@ Partial Public Class BingAjaxControl
             End If
         Next
 
-        CurrentStops.Add(New BingControlDataCode(startEndGeoCodeBCA.geoEnd, startEndGeoCodeBCA.endCompany, startEndGeoCodeBCA.bcaEnd, True, False, True, New Guid("10000000-0000-0000-0000-000000000001")))
+        CurrentStops.Add(New BingControlDataCode(startEndGeoCodeBCA.geoEnd, startEndGeoCodeBCA.endCompany, startEndGeoCodeBCA.bcaEnd, True, False, True, New Guid(AdvancedRouting.EndName)))
 
         If errMsgs.Length > 0 Then Ex = New SSException(errMsgs.ToString())
 

@@ -316,7 +316,7 @@ Public Class RSRealRoad
                         Me.SetAsideInputLocations.Add(New Generic.KeyValuePair(Of String, String)(loc.LocationName, kv.Key))
                         ' A set-aside stop with exactly this name changes the result from
                         ' FixedStartFixedEnd to RoundTrip.
-                        If loc.LocationName = "10000000-0000-0000-0000-000000000001" Then
+                        If loc.LocationName = AdvancedRouting.EndName Then
                             'Force a round trip
                             'NOTE: The currently built version of MIS will not know how to handle a route type enum higher than "FixedStartFixedEndFixedFrequency",
                             'so aviod a higher value for now.
