@@ -120,7 +120,7 @@ Public Class AdvancedRouting
                 ' capped at 23:59.
                 currEnd = Math.Min(currStart + driveTime + cStopJobDurationMinutes, 1439)
                 ' The saved start is the arrival time, so the drive sits before the visit.
-                Me.UpdateTmpDb(currDate, currStart + driveTime, CInt(currEnd), cStop.CustId)
+                Me.UpdateTmpDb(currDate, currStart + driveTime, currEnd, cStop.CustId)
 
                 If removeCurrentStop Then
                     currDate = Me.IncrementJobDate(currDate)
@@ -236,7 +236,7 @@ Public Class AdvancedRouting
 
                 ' Remember currEnd cannot exceed 23:59
                 currEnd = Math.Min(currStart + driveTime + Me.jobTimeMinutes, 1439)
-                UpdateTmpDb(currDate, currStart + driveTime, CInt(currEnd), cStop.CustId)
+                UpdateTmpDb(currDate, currStart + driveTime, currEnd, cStop.CustId)
 
                 If removeCurrentStop Then
                     currDate = Me.IncrementJobDate(currDate)

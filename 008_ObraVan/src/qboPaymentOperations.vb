@@ -237,7 +237,7 @@ Public Class qboPaymentOperations
                 If iAdd.ORApplyPayment IsNot Nothing Then
                     If iAdd.ORApplyPayment.IsAutoApply IsNot Nothing Then
                         If iAdd.ORApplyPayment.IsAutoApply.IsSet Then
-                            IsAutoApply = CBool(iAdd.ORApplyPayment.IsAutoApply.ToBoolean)
+                            IsAutoApply = iAdd.ORApplyPayment.IsAutoApply.ToBoolean
                         End If
                     End If
                 End If

@@ -274,7 +274,7 @@ Public Module QboLineOperations
 
       Private Function ContractAmount(contractRate As Decimal, contractQuantity As Decimal) As Decimal
             ' E.g. 3 × 41.6666667 = 125.0000001, giving 125.00.
-            Return CDec(contractQuantity * contractRate).RoundToNearest(0.01D, False)
+            Return (contractQuantity * contractRate).RoundToNearest(0.01D, False)
       End Function
 
       Private Function ContractAmount(contractAmt As Decimal, contractMonths As Integer, contractMonthsBetween As Integer) As Decimal
