@@ -516,8 +516,7 @@ Public Class AdvancedRouting
         ' Throws when the route service returns no route. Callers get no drive time to fall back
         ' on.
         If brRes Is Nothing OrElse brRes.Count < 1 Then Throw New Exception("Unexpected results from Bing Route.")
-        Dim tdm As Decimal = CDec(brRes(0).DrivingMinutes).RoundToNearest(5)
-        Return tdm
+        Return CDec(brRes(0).DrivingMinutes).RoundToNearest(5)
     End Function
 
     ''' <summary>

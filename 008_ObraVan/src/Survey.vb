@@ -71,8 +71,7 @@ Public Class Survey
         builder.Query = $"ac=1&dbid={Dbid.ToString()}"
         Dim response As HttpResponseMessage = Await client.GetAsync(builder.Uri)
         ' The status code is not checked, so the caller gets any response body as text.
-        Dim rslt As String = Await response.Content.ReadAsStringAsync
-        Return rslt
+        Return Await response.Content.ReadAsStringAsync
     End Function
 
     'Post the survey results.
@@ -88,8 +87,7 @@ Public Class Survey
         formData.Add(byteArrayContent, "jstr")
         Dim response As HttpResponseMessage = Await client.PostAsync(builder.Uri, formData)
 
-        Dim rslt As String = Await response.Content.ReadAsStringAsync
-        Return rslt
+        Return Await response.Content.ReadAsStringAsync
     End Function
 
 End Class

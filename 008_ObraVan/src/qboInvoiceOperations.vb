@@ -142,8 +142,7 @@ Public Class qboInvoiceOperations
         Dim dataService As DataService = QboDataService("75")
         Dim invoice As New Invoice()
         invoice.Id = invoiceId
-        Dim retInvoice As Invoice = dataService.FindById(invoice)
-        Return retInvoice
+        Return dataService.FindById(invoice)
 
     End Function
 

@@ -306,8 +306,7 @@ Public Class CYLEREXEmail
                 .HttpClientInitializer = cred,
                 .ApplicationName = "Smart Service Desktop"
             }
-        Dim service As GmailService = New GmailService(serv)
-        Return service
+        Return New GmailService(serv)
     End Function
     Private Function BuildClient() As SmtpClient
         Try
