@@ -48,7 +48,7 @@ Public Class Database
                 frm = New QuickBooks.frmQBSync
                 frm.Text = "Cleaning up obsolete raldaVia data.  This may take 30 - 60 minutes or longer.  Start time: " & Date.Now.ToLongTimeString
                 frm.StartPosition = FormStartPosition.CenterScreen
-                Dim accessHwnd = New Utilities.HWndToIWin23Window(pAccessHWnd)
+                Dim accessHwnd = New Utilities.HWndToIWin32Window(pAccessHWnd)
                 Try
                     ' The form is shown owned by the host window. If that fails it is shown
                     ' unowned, and a failure there is ignored so the cleanup still runs.

@@ -4,7 +4,7 @@ Imports Microsoft.Identity.Client
 Imports Newtonsoft.Json
 Imports SSEncrypt
 Imports ObraVan.ObraVan.Utilities
-Imports ObraVan.ObraVan.Utilities.HWndToIWin23Window
+Imports ObraVan.ObraVan.Utilities.HWndToIWin32Window
 Imports SSSettings
 Imports System.Collections.Generic
 Imports System.IO
@@ -31,7 +31,7 @@ Public Class GoogleAuth
 	Private Const GmailScope As String = "https://www.googleapis.com/auth/gmail.send"
 
 
-	Public Sub AuthorizeOAuth(acc As HWndToIWin23Window, smtpHost As String)
+	Public Sub AuthorizeOAuth(acc As HWndToIWin32Window, smtpHost As String)
 		ServicePointManager.SecurityProtocol = My.TLSVersion
 
 		Try

@@ -506,7 +506,7 @@ retry:
             frm.StartPosition = FormStartPosition.CenterScreen
             ' Parents the progress form to the caller's window handle so it stays with that
             ' window.
-            Dim owner As New ObraVan.Utilities.HWndToIWin23Window(New IntPtr(pAccessHWnd))
+            Dim owner As New ObraVan.Utilities.HWndToIWin32Window(New IntPtr(pAccessHWnd))
             frm.Show(owner)
             frm.Set_Status("Initializing . . .")
             frm.TopMost = True

@@ -61,7 +61,7 @@ Public Class CYLEREXGoogle
     Public Sub AuthorizeOAuth(accessHWnd As Integer, smtpHost As String) Implements ISSXGoogle.AuthorizeOAuth
         ' The integer handle from the COM caller is wrapped so the sign-in window can be owned by
         ' the caller's window.
-        Dim winhwnd = New HWndToIWin23Window(accessHWnd)
+        Dim winhwnd = New HWndToIWin32Window(accessHWnd)
         Dim auth As New GoogleAuth
         AddHandler auth.AuthorizeOAuthError, AddressOf AuthorizeOAuthError
         AddHandler auth.AuthorizeOAuthToken, AddressOf AuthorizeOAuthToken
@@ -91,7 +91,7 @@ Public Class CYLEREXGoogle
     ''' </summary>
     Public Function Authorize(accessHWnd As Integer) As Boolean Implements ISSXGoogle.Authorize
         Try
-            Dim winhwnd = New HWndToIWin23Window(accessHWnd)
+            Dim winhwnd = New HWndToIWin32Window(accessHWnd)
             Dim frmGAuth As New frmGoogleAuth
             frmGAuth.ShowDialog(winhwnd)
             If frmGAuth.DialogResult <> DialogResult.OK _

@@ -7,7 +7,7 @@ Namespace ObraVan
         ''' </summary>
         Private Sub ShowQboAuthorization(ByVal pAccessHWnd As Integer)
             Using frm As New frmQBOAuthEx(Me)
-                frm.ShowDialog(New Utilities.HWndToIWin23Window(pAccessHWnd))
+                frm.ShowDialog(New Utilities.HWndToIWin32Window(pAccessHWnd))
             End Using
         End Sub
 

@@ -71,7 +71,7 @@ Public Class SmartFind
         Try
             ' The caller's window handle is wrapped and passed as the owner, so the map stays
             ' modal over that window.
-            Dim HWndWrapper As New Utilities.HWndToIWin23Window(New IntPtr(pAccessHWnd))
+            Dim HWndWrapper As New Utilities.HWndToIWin32Window(New IntPtr(pAccessHWnd))
             Using dialog As New frmRouteMap(userId, pCustomerIds)
                 ReturnVal = dialog.ShowDialog(HWndWrapper)
             End Using
@@ -86,7 +86,7 @@ Public Class SmartFind
         Dim ReturnVal As Integer
 
         Try
-            Dim HWndWrapper As New Utilities.HWndToIWin23Window(New IntPtr(pAccessHWnd))
+            Dim HWndWrapper As New Utilities.HWndToIWin32Window(New IntPtr(pAccessHWnd))
             Using dialog As New frmRouteMap(mapData)
                 ReturnVal = dialog.ShowDialog(HWndWrapper)
             End Using
@@ -101,7 +101,7 @@ Public Class SmartFind
         Dim ReturnVal As Integer
 
         Try
-            Dim HWndWrapper As New Utilities.HWndToIWin23Window(New IntPtr(pAccessHWnd))
+            Dim HWndWrapper As New Utilities.HWndToIWin32Window(New IntPtr(pAccessHWnd))
             ' The raw handle goes to the form itself as well as being used as the owner.
             Using dialog As New frmJobStaticBing(pAccessHWnd, userId, pCustomerGuid)
                 ReturnVal = dialog.ShowDialog(HWndWrapper)

@@ -31,7 +31,7 @@ Public Class QBCustomerCollection
                 frm.StartPosition = FormStartPosition.CenterScreen
                 ' Show is modeless and the window from pAccessHWnd is its owner, so the loop below
                 ' runs while the window is visible.
-                frm.Show(New ObraVan.Utilities.HWndToIWin23Window(pAccessHWnd))
+                frm.Show(New ObraVan.Utilities.HWndToIWin32Window(pAccessHWnd))
                 frm.Set_Status("Initializing . . .")
                 frm.TopMost = True
                 For i As Integer = startIndex To List.Count - 1

@@ -334,7 +334,7 @@ Public Class QBListConstructor
                 Using frm As New frmQBSync
                     Try
                         frm.StartPosition = FormStartPosition.CenterScreen
-                        Dim window As New ObraVan.Utilities.HWndToIWin23Window(pAccessHWnd)
+                        Dim window As New ObraVan.Utilities.HWndToIWin32Window(pAccessHWnd)
 
                         Dim iteratorRemainingCount As Integer = 0
 

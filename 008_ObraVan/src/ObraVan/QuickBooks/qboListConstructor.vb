@@ -877,7 +877,7 @@ Public Class qboListConstructor
         Using cn As New SqlClient.SqlConnection(ConnectionString), frmSync As New frmQBSync
             Try
                 frmSync.StartPosition = FormStartPosition.CenterScreen
-                frmSync.Show(New HWndToIWin23Window(CType(pAccessHWnd, IntPtr)))
+                frmSync.Show(New HWndToIWin32Window(CType(pAccessHWnd, IntPtr)))
                 frmSync.Set_Status("Initializing . . .")
                 frmSync.TopMost = True
 
@@ -1592,7 +1592,7 @@ Public Class qboListConstructor
         Using cn As New SqlClient.SqlConnection(ConnectionString), frmSync As New frmQBSync, db As Database = Get_Database()
             Try
                 frmSync.StartPosition = FormStartPosition.CenterScreen
-                frmSync.Show(New HWndToIWin23Window(CType(pAccessHWnd, IntPtr)))
+                frmSync.Show(New HWndToIWin32Window(CType(pAccessHWnd, IntPtr)))
                 frmSync.Set_Status("Initializing . . .")
                 frmSync.TopMost = True
                 IsCA = db.Execute_Scalar_String("select top 1 IsNull(SQBUSorCA, '') from dbo.tblSetup").ToUpper = "CA"
@@ -1784,7 +1784,7 @@ Public Class qboListConstructor
         Using cn As New SqlClient.SqlConnection(ConnectionString), frmSync As New frmQBSync
             Try
                 frmSync.StartPosition = FormStartPosition.CenterScreen
-                frmSync.Show(New HWndToIWin23Window(CType(pAccessHWnd, IntPtr)))
+                frmSync.Show(New HWndToIWin32Window(CType(pAccessHWnd, IntPtr)))
                 frmSync.Set_Status("Initializing . . .")
                 frmSync.TopMost = True
 

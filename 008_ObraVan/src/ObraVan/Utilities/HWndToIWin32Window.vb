@@ -4,7 +4,7 @@ Namespace ObraVan.Utilities
     ''' <summary>
     ''' Wraps a raw window handle so it can be passed where Windows Forms expects an IWin32Window.
     ''' </summary>
-    Public Class HWndToIWin23Window
+    Public Class HWndToIWin32Window
         Implements IWin32Window
 
         Private m_hwnd As IntPtr    'window handle
