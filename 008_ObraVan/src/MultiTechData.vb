@@ -134,11 +134,11 @@ Public Class UserDate
     End Sub
     Public Sub New()
     End Sub
-    Public Sub AddCustId(ByVal idx As Integer, ByVal squid As Guid)
+    Public Sub AddCustId(ByVal idx As Integer, ByVal custId As Guid)
         ' The array grows by one on every add, so idx must be the next position (0, 1, 2…) or
         ' stops are lost or left as empty Guids.
         ReDim Preserve CustomerIds(idx)
-        CustomerIds(idx) = squid
+        CustomerIds(idx) = custId
     End Sub
 End Class
 
