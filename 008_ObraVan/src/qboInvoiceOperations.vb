@@ -1101,7 +1101,7 @@ Public Class qboInvoiceOperations
             ' Grouping within job history is still sortedby completedate and job ref.
             ' Sorting is byjobref but that appears to still be an issue.
 
-            If su.JobBillType = 1 OrElse su.JobBillType = 4 Then
+            If su.JobBillType = JobBillTypes.BatchForParent OrElse su.JobBillType = JobBillTypes.BatchForCustomer Then
                 cmd = New SqlClient.SqlCommand(
                                 "SELECT hi.JItemRef, hi.JItemDesc, h.CJobDesc, h.CName, hi.JItemQuantity, hi.JItemRate, hi.JItemAmount, " &
                                 "hi.JItemSalesTaxCode, hi.JItemClass, " &
