@@ -178,11 +178,11 @@ Public Module QboLineOperations
             Dim listType As Integer = dr.GetInt16orIntMin("ListType")
             ' Int32.MinValue means the ListType column was empty. Such rows and type 7 rows carry
             ' no quantity.
-            If (listType <> Int32.MinValue AndAlso listType <> 7) Then
+            If (listType <> Int32.MinValue AndAlso listType <> QB_ITEM_TYPE.Payment_Type) Then
                   saleItemLine.QtySpecified = dr.AssignFloatIfNotNull("JItemQuantity", saleItemLine.Qty)
                   ' Credit memos negate the quantity only for type 1 items. Rate and amount below
                   ' are negated outside contract mode.
-                  If su.IsCreditMemo AndAlso listType = 1 AndAlso saleItemLine.QtySpecified Then
+                  If su.IsCreditMemo AndAlso listType = QB_ITEM_TYPE.Inventory_Part AndAlso saleItemLine.QtySpecified Then
                         saleItemLine.Qty *= -1D
                   End If
             End If
