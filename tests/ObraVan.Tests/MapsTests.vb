@@ -201,6 +201,8 @@ Public Class MapsTests
     Public Sub ShowSmartFind_LookupOffersTheSlotsOfTheTechniciansNearestTheCustomer()
         ' The application's database as 004 makes it, with JD's jobs at Adams and Evans and AB's at Baker and Dover
         ' on one day (its date written as text), and Clark to fit in (a technician's slot is next to one of his jobs).
+        ' The day is ahead of today: the form offers no slots in the past.
+        Dim day As Date = Date.Today.AddDays(7)
         Dim app As New SqlDatabase()
         Dim target As New UpgradeDatabase.Database With {.ServerName = SqlDatabase.Server, .UserName = "sa", .Password = "sa", .DatabaseName = app.Name}
         Assert.True(New UpgradeDatabase.Conversion With {.TargetDb = target}.Create_Blank_Database(False))
@@ -211,7 +213,7 @@ Public Class MapsTests
                        New Object() {Clark, "Clark", "200 Oak Ave", "Springfield", "62702", 0, 0, 39.8251, -89.6503}, New Object() {Guid.NewGuid(), "Dover", "300 Elm St", "Chatham", "62629", 3, 720, 39.6761, -89.7044},
                        New Object() {Guid.NewGuid(), "Evans", "400 Pine Rd", "Rochester", "62563", 2, 780, 39.7495, -89.5318}}
             app.Execute("INSERT INTO tblCustomer (CustomerId, CName, CSAddr2, CSCity, CSState, CSPostalCode, CIsActive, RecordType, CJobStatus, SchedUserId, SchedDate, SchedStart, SchedEnd) " &
-                "VALUES (@p0, @p1, @p2, @p3, 'IL', @p4, -1, 2, CASE WHEN @p5 = 0 THEN 0 ELSE 1 END, @p5, " & If(CInt(c(5)) = 0, "NULL", "'2026-12-16'") & ", @p6, @p6 + 60); " &
+                "VALUES (@p0, @p1, @p2, @p3, 'IL', @p4, -1, 2, CASE WHEN @p5 = 0 THEN 0 ELSE 1 END, @p5, " & If(CInt(c(5)) = 0, "NULL", "'" & day.ToString("yyyy-MM-dd") & "'") & ", @p6, @p6 + 60); " &
                 "INSERT INTO tblCustomerGeoData (CustomerId, Latitude, Longitude) VALUES (@p0, @p7, @p8)", c)
         Next
         Dim slots As ListView = Nothing
@@ -221,7 +223,7 @@ Public Class MapsTests
             Function(f)
                 If slots Is Nothing Then
                     slots = DirectCast(FormField(f, "m_lvTimeSlots"), ListView)
-                    DirectCast(FormField(f, "m_txtStartDate"), TextBox).Text = #2026-12-16#.ToShortDateString()
+                    DirectCast(FormField(f, "m_txtStartDate"), TextBox).Text = day.ToShortDateString()
                     DirectCast(FormField(f, "m_btnLookupSlots"), Button).PerformClick()
                 End If
                 If slots.Items.Count = 0 Then Return False
@@ -238,7 +240,7 @@ Public Class MapsTests
         Assert.Equal("JD", offered.OrderBy(Function(d) d("AvailMilesToTarget").ToDecimal()).First()("UInitial").ToString())
         Assert.All(slots.Items.Cast(Of ListViewItem)(), Sub(i) Assert.Equal(9, i.SubItems.Count))
         Assert.Equal(2, CInt(app.Execute("SELECT SchedUserId FROM tblCustomer WHERE CustomerId = @p0", Clark)))
-        Assert.Equal(#2026-12-16#, CDate(app.Execute("SELECT SchedDate FROM tblCustomer WHERE CustomerId = @p0", Clark)))
+        Assert.Equal(day, CDate(app.Execute("SELECT SchedDate FROM tblCustomer WHERE CustomerId = @p0", Clark)))
     End Sub
 
     Private Shared Function FormField(f As Form, name As String) As Object
