@@ -63,7 +63,7 @@ Public Class AssetCell
     ''' The hosted control belongs to this cell and is disposed with it.
     ''' </summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If EditControl IsNot Nothing Then
+        If disposing AndAlso EditControl IsNot Nothing Then
             EditControl.Dispose()
         End If
         MyBase.Dispose(disposing)
