@@ -144,7 +144,7 @@ Partial Public Class AssetEditControl
 
     Private Sub btnSelect_Click(sender As Object, e As EventArgs) Handles btnSelect.Click
         If SyncCellWithGrid() Then
-            Dim dlg As New PickListDialog
+            Using dlg As New PickListDialog
             dlg.UnfilteredPickList = My.SimpleLists.GetAssetList(PMC.DL)
             dlg.Text = "Select Asset"
             dlg.ActiveFilterVisible = False
@@ -153,6 +153,7 @@ Partial Public Class AssetEditControl
                     UpdateSaveAsset(dlg.SelectedItem.Key, dlg.SelectedItem.Value.Name)
                 End If
             End If
+            End Using
         End If
     End Sub
 
@@ -188,6 +189,7 @@ Partial Public Class AssetEditControl
     Private Sub AssetEditControl_Load(sender As Object, e As EventArgs) Handles Me.Load
         Dim tip As New ToolTip
         tip.SetToolTip(btnSelect, "Select Asset")
+        AddHandler Me.Disposed, Sub(s As Object, a As EventArgs) tip.Dispose()
         ItemToControls()
     End Sub
 
