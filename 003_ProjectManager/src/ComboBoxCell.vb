@@ -30,7 +30,8 @@ Public Class ComboBoxCell
         If Not String.IsNullOrEmpty(ci.IValue) Then
             ' A stored value that is not among the current choices is cleared from both the item
             ' and the cell.
-            If Not ci.Choices.Contains(ci.IValue) Then
+            Dim currentChoices() As String = ChoicesStringToStringArray(ci.Choices)
+            If currentChoices Is Nothing OrElse Array.IndexOf(currentChoices, ci.IValue) < 0 Then
                 ci.IValue = Nothing
                 Me.Value = Nothing
             End If
@@ -73,9 +74,11 @@ Public Class ComboBoxCell
         If stringArray Is Nothing Then Return Nothing
         Dim rtn As String = String.Empty
         Dim s As String
+        Dim first As Boolean = True
         For Each s In stringArray
-            If rtn.Length > 0 Then rtn &= NameValuePairs.SAFE_DELIMITER
+            If Not first Then rtn &= NameValuePairs.SAFE_DELIMITER
             rtn &= s
+            first = False
         Next
         Return rtn
     End Function
