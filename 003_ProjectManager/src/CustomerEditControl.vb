@@ -165,7 +165,7 @@ Public Class CustomerEditControl
         'Raised when the select button is clicked
         If SyncCellWithGrid() = False Then Exit Sub
 
-        Dim dlg As New PickListDialog
+        Using dlg As New PickListDialog
         ' The customer list is reloaded each time the dialog opens.
         dlg.UnfilteredPickList = My.SimpleLists.GetCustomerList(PMC.DL)
         dlg.ActiveFilterVisible = True
@@ -177,6 +177,7 @@ Public Class CustomerEditControl
                 UpdateSaveCustomer(dlg.SelectedItem.Key, dlg.SelectedItem.Value.Name)
             End If
         End If
+        End Using
     End Sub
 
     Private Sub OnItemEnabledChanged(ByVal enabled As PreReqEvalResult) Handles MyItem.EnabledChanged
