@@ -27,8 +27,8 @@ Public Class EditEmailDialog
                 If Item IsNot Nothing AndAlso Item.DL IsNot Nothing AndAlso Item.ParentProject IsNot Nothing _
                 AndAlso Item.ParentProject.ProjItem.CustomerId <> Guid.Empty Then
                     Dim row As DataRow = Item.DL.GetSingleCustomerRecord(Item.ParentProject.ProjItem.CustomerId)
-                    If row IsNot Nothing AndAlso Not String.IsNullOrEmpty(row("CEMail")) Then
-                        mCustomerEmail = row("CEMail")
+                    If row IsNot Nothing AndAlso Not String.IsNullOrEmpty(row("CEMail").ToString) Then
+                        mCustomerEmail = row("CEMail").ToString
                     End If
                 End If
             End If
@@ -213,8 +213,8 @@ Public Class EditEmailDialog
         Else
             ' The combo index is used as a row index. This only holds while the table's default
             ' view is neither sorted nor filtered.
-            txtFrom.Text = Templates.Rows(cmbEmailTemplates.SelectedIndex)("MsgFrom")
-            txtSubject.Text = Templates.Rows(cmbEmailTemplates.SelectedIndex)("MsgSubject")
+            txtFrom.Text = Templates.Rows(cmbEmailTemplates.SelectedIndex)("MsgFrom").ToString
+            txtSubject.Text = Templates.Rows(cmbEmailTemplates.SelectedIndex)("MsgSubject").ToString
             If webTemplatePreview.Document IsNot Nothing Then
                 Dim html As HtmlDocument = webTemplatePreview.Document.OpenNew(True)
                 If html IsNot Nothing Then html.Write(Templates.Rows(cmbEmailTemplates.SelectedIndex)("MsgBody").ToString)
@@ -296,7 +296,7 @@ Public Class EditEmailDialog
     Private Sub RemoveCustomerEmail(ByVal txt As TextBox)
         IgnoreTextChanged = True
         If ContainsCustomerEmail(txt.Text) Then
-            txt.Text = txt.Text.Replace(CustomerEmail, String.Empty)
+            txt.Text = Regex.Replace(txt.Text, Regex.Escape(CustomerEmail), String.Empty, RegexOptions.IgnoreCase)
         End If
         txt.Text = CleanupAddress(txt.Text)
         txt.Focus()
