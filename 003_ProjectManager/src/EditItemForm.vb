@@ -114,7 +114,7 @@ Public Class EditItemForm
                     chkEmailWasTriggered.Checked = False
                     chkEmailConfirmation.Checked = False
                     RadioButtonEmailItemEnable.Enabled = False
-                    RadioButtonEmailItemEnable.Enabled = False
+                    RadioButtonEmailItemTrigger.Enabled = False
                     chkEmailWasTriggered.Enabled = False
                     chkEmailConfirmation.Enabled = False
                     ' The flag is cleared before throwing, so later user changes are not silently
