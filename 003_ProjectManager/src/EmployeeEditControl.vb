@@ -164,7 +164,7 @@ Public Class EmployeeEditControl
     Private Sub btnSelect_Click(sender As Object, e As EventArgs) Handles btnSelect.Click
         ' The picker opens only when the cell could be made current.
         If SyncCellWithGrid() Then
-            Dim Picker As New PickListDialog
+            Using Picker As New PickListDialog
             Picker.UnfilteredPickList = My.SimpleLists.GetEmployeeList(ParentControl.DL)
             Picker.ActiveFilterVisible = True
             Picker.Text = "Select Employee"
@@ -175,6 +175,7 @@ Public Class EmployeeEditControl
                     UpdateSaveEmployee(My.Globals.GuidToInt32(Picker.SelectedItem.Key), Picker.SelectedItem.Value.Name)
                 End If
             End If
+            End Using
         End If
     End Sub
 
