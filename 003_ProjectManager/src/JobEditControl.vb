@@ -300,7 +300,7 @@ Public Class JobEditControl
                     Me.MyMsgId = Guid.NewGuid()
                     Me.PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.CreateNewJob, Me.MyMsgId, String.Empty)
                 Else    'The picklist selected an item, if any.
-                    If Not plDialog.SelectedItem.Equals(Nothing) Then
+                    If plDialog.SelectedItem.Key <> Guid.Empty Then
                         Me.UpdateSaveJob(plDialog.SelectedItem.Key, plDialog.SelectedItem.Value.Name)
                     End If
                 End If
