@@ -136,7 +136,7 @@ Public Class LinkCell
             Me.DataGridView IsNot Nothing AndAlso Me.DataGridView.Rows IsNot Nothing AndAlso
                 Me.DataGridView.Rows.Count > 0 Then
             Dim dlg As New EditLinkForm
-            dlg.LinkText = Me.GetValue(Me.RowIndex).ToString()
+            dlg.LinkText = Convert.ToString(Me.GetValue(Me.RowIndex))
             If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
                 'Update the itembase tag property
                 Dim rowItem As ItemBase = TryCast(Me.DataGridView.Rows(Me.RowIndex).Tag, ItemBase)
