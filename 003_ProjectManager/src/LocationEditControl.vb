@@ -175,7 +175,7 @@ Public Class LocationEditControl
             Exit Sub
         End If
 
-        Dim pickListdialog As New PickListDialog
+        Using pickListdialog As New PickListDialog
         ' A Guid compared with Nothing tests against Guid.Empty. The site list is limited only
         ' when a customer is linked.
         If PMC.LinkedCustomerId <> Nothing Then
@@ -196,6 +196,7 @@ Public Class LocationEditControl
             UpdateSaveLocation(pickListdialog.SelectedItem.Key, pickListdialog.SelectedItem.Value.Name)
 
         End If
+        End Using
     End Sub
 
     Private Sub OnItemEnabledChanged(enabled As PreReqEvalResult) Handles MyItem.EnabledChanged
