@@ -80,7 +80,7 @@ Public Class PJDAL
     Public Function GetEmployeeList() As List(Of KeyValuePair(Of Guid, PickListStruct))
         Dim Command As String = "SELECT UserId, UFullName, UIsActive FROM tblUser"
 
-        Dim Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
+        Using Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
 
         Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
 
@@ -100,12 +100,13 @@ Public Class PJDAL
 
         Loop
         Return retItemList
+        End Using
     End Function
 
     Public Function GetAssetList() As List(Of KeyValuePair(Of Guid, PickListStruct))
         Dim Command As String = "SELECT AssetId, AName FROM tblAssets"
 
-        Dim Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
+        Using Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
 
         Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
 
@@ -121,6 +122,7 @@ Public Class PJDAL
 
         Loop
         Return retItemList
+        End Using
     End Function
     ''' <summary>
     ''' Unlike the other list calls, this filter has no RecordType or Deleted condition. The row is
@@ -164,7 +166,7 @@ Public Class PJDAL
     Private Function GetJobListBase(ByVal where As String) As List(Of KeyValuePair(Of Guid, PickListStruct))
         Dim Command As String = "SELECT CustomerId, CName, CIsActive, CJobStatus FROM tblCustomer " & where
 
-        Dim Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
+        Using Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
 
         Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
 
@@ -183,6 +185,7 @@ Public Class PJDAL
 
         Loop
         Return retItemList
+        End Using
     End Function
 
     Public Function JobStatus(ByVal customerId As Guid) As Integer
