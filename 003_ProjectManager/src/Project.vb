@@ -588,13 +588,14 @@ Public Class Project
                 Throw ex
             End Try
         End Try
-        ' Failures while restoring the label or deleting the old project are swallowed. The
-        ' Finally swaps in the new dictionaries either way.
+        ' Failures while restoring the label or deleting the old project are passed on to the
+        ' caller. The Finally swaps in the new dictionaries either way.
         Try
             NewPJi.ILabel = NewLabel
             NewPJi.Save()
             DL.DeleteItem(ProjItem.Id)
         Catch
+            Throw
         Finally
             PJItems = NewPJItems
             ProjectPreReqs = NewPreReqs
