@@ -246,8 +246,8 @@ Public Class vwReportProspectJobItems
             b.AppendLine("WHERE     (i.JItemPrintOnWO = - 1) AND (p.RecordType = 12) AND (p.Deleted = 0) AND (c.Deleted = 0) AND ")
             ' JItemGroupType <> 'Group' is unknown, not true, when the column is NULL. Items with
             ' no group type are therefore kept only by the separate IS NULL test.
-            b.AppendLine("                      (i.JItemGroupType IS NULL) AND (s.ColorType = 0 OR s.ColorType IS NULL) OR ")
-            b.AppendLine("                      (i.JItemGroupType <> 'Group') AND (s.ColorType = 0 OR s.ColorType IS NULL)")
+            b.AppendLine("                      ((i.JItemGroupType IS NULL) AND (s.ColorType = 0 OR s.ColorType IS NULL) OR ")
+            b.AppendLine("                      (i.JItemGroupType <> 'Group') AND (s.ColorType = 0 OR s.ColorType IS NULL))")
         End If
         Return b.ToString
     End Function
