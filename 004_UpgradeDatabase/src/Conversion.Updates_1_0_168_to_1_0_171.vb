@@ -94,11 +94,11 @@ Partial Public Class Conversion
             SB.AppendLine("    ;enable trigger all on dbo.tblCustomer;")
             SB.AppendLine("    ;enable trigger all on dbo.tblUser;")
             SB.AppendLine("end try begin catch")
-            SB.AppendLine("    ;enable trigger all on dbo.tblCustomer;")
-            SB.AppendLine("    ;enable trigger all on dbo.tblUser;")
             ' A failure while disabling triggers happens before begin transaction, so @@TRANCOUNT
             ' is 0 and there is nothing to roll back.
             SB.AppendLine("    if @@TRANCOUNT > 0 rollback transaction;")
+            SB.AppendLine("    ;enable trigger all on dbo.tblCustomer;")
+            SB.AppendLine("    ;enable trigger all on dbo.tblUser;")
             SB.AppendLine("    declare @ErrorMessage nvarchar(max), @ErrorSeverity int, @ErrorState int;")
             SB.AppendLine("    select @ErrorMessage = ERROR_MESSAGE(), @ErrorSeverity = ERROR_SEVERITY(), @ErrorState = ERROR_STATE();")
             ' Re-raises the original message, severity and state, so the batch ends in an error
