@@ -101,11 +101,11 @@ Partial Public Class Conversion
             End If
         End If
 
-        ' The column is NOT NULL with no default, so SQL Server accepts this ALTER only while
-        ' tblGCalEvents holds no rows.
+        ' The column is NOT NULL with a default, so existing tblGCalEvents rows get an empty
+        ' string and the ALTER succeeds on a populated table.
         If Not m_Target.Field_Exists("tblGCalEvents", "CalendarId") Then
 
-            Dim l_string As String = "alter table tblGCalEvents add CalendarId nvarchar(512) NOT NULL;"
+            Dim l_string As String = "alter table tblGCalEvents add CalendarId nvarchar(512) NOT NULL CONSTRAINT [DF_tblGCalEvents_CalendarId] DEFAULT (N'');"
             m_Target.Execute_Sql(l_string)
         End If
         ' This runs on every pass, for a new or an existing tblGCalEvents, and only after
