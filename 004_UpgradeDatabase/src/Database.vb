@@ -159,12 +159,18 @@ Public Class Database
 
     Public Sub New(ByVal pServerName As String, ByVal pDatabaseName As String)
         IsSqlServer = True
+        m_ServerName = pServerName
+        m_DatabaseName = pDatabaseName
         m_ConnectionString = MiroRia.Data.Database.Get_Sql_ConnectionString(pServerName, pDatabaseName, String.Empty, String.Empty)
     End Sub
 
 
     Public Sub New(ByVal pServerName As String, ByVal pDatabaseName As String, ByVal pUserName As String, ByVal pPassword As String)
         IsSqlServer = True
+        m_ServerName = pServerName
+        m_DatabaseName = pDatabaseName
+        m_UserName = pUserName
+        m_Password = pPassword
         m_ConnectionString = MiroRia.Data.Database.Get_Sql_ConnectionString(pServerName, pDatabaseName, pUserName, pPassword)
     End Sub
 
