@@ -138,7 +138,7 @@ Public Class OleObjectExtraction
             zStartIndex += 4
             'Sanity check
             'Make sure there are enough bytes in the picture to copy
-            If UBound(xPicture) < xNativeDataLen Then GoTo SkipTheRestOfTheWildWonderfulWorldOfWin98UnfriendlyOleData
+            If xPicture.Length - zStartIndex < xNativeDataLen Then GoTo SkipTheRestOfTheWildWonderfulWorldOfWin98UnfriendlyOleData
             ' The type name is tried first, then the stored XFileName, then XCounter.
             xFile = get_File_Name(xTypeName, xRow.Item("XFileName").ToString,
                                   xRow.Item("XCounter").ToString, xRow.Item("CListId").ToString, String.Empty)
@@ -205,12 +205,14 @@ Public Class OleObjectExtraction
             xIdx2 = CopyInt32(xPicture, 2)
             ReDim Preserve xPicture(xIdx2 - 1)
             If xPicture.Length > 0 Then
-              Dim oBmpStream As New MemoryStream(xPicture)
-              Dim oBmp As New Bitmap(oBmpStream)
-              xFile = get_File_Name(xOleName & " " & xRow.Item("XCounter").ToString, String.Empty, String.Empty,
-                                    xRow.Item("CListId").ToString, ".bmp")
-              ' The image is decoded and re-encoded as BMP rather than written as raw bytes.
-              oBmp.Save(xFile.FullName, Imaging.ImageFormat.Bmp)
+              Using oBmpStream As New MemoryStream(xPicture)
+                Using oBmp As New Bitmap(oBmpStream)
+                  xFile = get_File_Name(xOleName & " " & xRow.Item("XCounter").ToString, String.Empty, String.Empty,
+                                        xRow.Item("CListId").ToString, ".bmp")
+                  ' The image is decoded and re-encoded as BMP rather than written as raw bytes.
+                  oBmp.Save(xFile.FullName, Imaging.ImageFormat.Bmp)
+                End Using
+              End Using
             End If
 ' Reached by the GoTo after the Package size check. xFile stays Nothing, so that row is not
 ' updated.
@@ -275,12 +277,14 @@ SkipTheRestOfTheWildWonderfulWorldOfWin98UnfriendlyOleData:
     End Try
   End Function
   Private Sub save_Bytes(pBytes() As Byte, pStartIndex As Integer, pLen As Integer, pFileName As String)
-    Dim xFileStream As New FileStream(pFileName, FileMode.Create, FileAccess.Write)
-    Dim xWriter As New BinaryWriter(xFileStream)
-    xWriter.Write(pBytes, pStartIndex, pLen)
-    xWriter.Flush()
-    xWriter.Close()
-    xFileStream.Close()
+    Using xFileStream As New FileStream(pFileName, FileMode.Create, FileAccess.Write)
+      Using xWriter As New BinaryWriter(xFileStream)
+        xWriter.Write(pBytes, pStartIndex, pLen)
+        xWriter.Flush()
+        xWriter.Close()
+      End Using
+      xFileStream.Close()
+    End Using
   End Sub
   'Remove ole garbage from beginning of file.
   'Handle thumbnail and bitmap info header.
@@ -296,7 +300,7 @@ SkipTheRestOfTheWildWonderfulWorldOfWin98UnfriendlyOleData:
       ' Bytes 5 and 6 finish the zip end-of-central-directory signature. Adding 20 reaches the end
       ' of its 22-byte fixed record. Example: "PK" at 300 and the signature bytes at 9000 write
       ' 8720 bytes, from 300 to 9019.
-      Dim xEndOfFileOffset As Integer = pSourceString.IndexOf(Chr(5) & Chr(6)) + 20
+      Dim xEndOfFileOffset As Integer = pSourceString.IndexOf(Chr(5) & Chr(6), StringComparison.Ordinal) + 20
       ReDim Preserve pSource(xEndOfFileOffset)
       If pSource.Length > 0 Then
         save_Bytes(pSource, xStartOffsetPk, xEndOfFileOffset - xStartOffsetPk, pFileName)
