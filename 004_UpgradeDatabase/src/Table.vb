@@ -118,11 +118,11 @@ Public Class fnTimeOnly
         Sql.AppendLine("    select @hourVar = Convert(int,DatePart(hh,@Date))")
         Sql.AppendLine("    ")
         ' Hours become 1-12 with a leading zero by adding 100 and keeping the last two digits:
-        ' 15 gives 103 and then "03", 9 gives "09", and 0 gives "00".
+        ' 15 gives 103 and then "03", 9 gives "09", and 0 gives "12".
         Sql.AppendLine("    if @hourVar> 12")
         Sql.AppendLine("         Select @hourVar = @hourVar-12 + 100")
         Sql.AppendLine("    else")
-        Sql.AppendLine("         Select @hourVar = @hourVar + 100")
+        Sql.AppendLine("         Select @hourVar = case when @hourVar = 0 then 12 else @hourVar end + 100")
         ' Style 108 is hh:mi:ss, so characters 3-5 are ":mi". Style 100 ends in AM or PM. For
         ' example, 15:07 becomes "03:07 PM".
         Sql.AppendLine("    Select @ResultVar = right(convert(varchar(25),@hourVar),2) + SubString(convert(varchar(25),@Date,108),3,3) + ' ' + Right(convert(varchar(25),@Date,100),2)")
