@@ -142,7 +142,7 @@ Public MustInherit Class TableBase
 
   Public Sub Copy_Table(pProgSetup As frmMain.Initialize_Progress, pProgIncrement As frmMain.Increment_Progress) Implements ITable.Copy_Table
 
-    If m_IsView OrElse m_IsProc OrElse m_IsFunc OrElse m_IsTrigger Then
+    If m_IsView OrElse m_IsProc OrElse m_IsFunc OrElse m_IsTrigger OrElse m_IsTableType Then
       Return
     End If
 
@@ -240,7 +240,7 @@ Public MustInherit Class TableBase
   Public Function Verify_Table() As Boolean Implements ITable.Verify_Table
     ' Views, routines, new tables and tables not created always pass. Other tables pass only if
     ' the target holds exactly the rows this instance inserted.
-    If m_IsNewTable OrElse m_IsView OrElse m_IsProc OrElse m_IsFunc OrElse m_IsTrigger OrElse Not m_CreateTable Then Return True
+    If m_IsNewTable OrElse m_IsView OrElse m_IsProc OrElse m_IsFunc OrElse m_IsTrigger OrElse m_IsTableType OrElse Not m_CreateTable Then Return True
     Dim bln As Boolean = False
     Dim strSql As String = "select count(*) from [" & m_TableName & "];"
     Using dt As DataTable = m_Target.Execute_DataTable(strSql, 600)
