@@ -175,9 +175,9 @@ Public Class vwReportHistoryAssigns
             sbSQL.AppendLine("  , h.CBAddr2 AS [Bill Address 2]")
             sbSQL.AppendLine("  , h.CBAddr3 AS [Bill Address 3]")
             sbSQL.AppendLine("  , h.CBAddr4 AS [Bill Address 4]")
-            ' Plain concatenation is used here rather than fnFormatCityStateZip, so a null
-            ' city, state or postal code makes the whole value null.
-            sbSQL.AppendLine("  , h.CBCity + ' ' + h.CBState + ' ' + h.CBPostalCode AS [Bill Address City State Zip]")
+            ' fnFormatCityStateZip is used here as in the first branch, so both branches
+            ' format city, state and postal code the same way.
+            sbSQL.AppendLine("  , dbo.fnFormatCityStateZip(h.CBCity, h.CBState, h.CBPostalCode) AS [Bill Address City State Zip]")
             sbSQL.AppendLine("  , h.CBCity AS [Bill City]")
             sbSQL.AppendLine("  , h.CBState AS [Bill State]")
             sbSQL.AppendLine("  , h.CBPostalCode AS [Bill Zip Code]")
@@ -186,7 +186,7 @@ Public Class vwReportHistoryAssigns
             sbSQL.AppendLine("  , h.CSAddr2 AS [Service Address 2]")
             sbSQL.AppendLine("  , h.CSAddr3 AS [Service Address 3]")
             sbSQL.AppendLine("  , h.CSAddr4 AS [Service Address 4]")
-            sbSQL.AppendLine("  , h.CSCity + ' ' + h.CSState + ' ' + h.CSPostalCode AS [Service Address City State Zip]")
+            sbSQL.AppendLine("  , dbo.fnFormatCityStateZip(h.CSCity, h.CSState, h.CSPostalCode) AS [Service Address City State Zip]")
             sbSQL.AppendLine("  , h.CSCity AS [Service City]")
             sbSQL.AppendLine("  , h.CSState AS [Service State]")
             sbSQL.AppendLine("  , h.CSPostalCode AS [Service Zip Code]")
