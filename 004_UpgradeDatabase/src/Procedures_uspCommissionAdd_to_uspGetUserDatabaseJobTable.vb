@@ -234,8 +234,8 @@ Public Class uspCustomerLevels
         returnSql.AppendLine("")
         returnSql.AppendLine("        set @levels = @levels + 1")
         returnSql.AppendLine("")
-        returnSql.AppendLine("        select @guid = ParentId from tblCustomer")
-        returnSql.AppendLine("        where CustomerId = @guid")
+        returnSql.AppendLine("        set @guid = (select ParentId from tblCustomer")
+        returnSql.AppendLine("        where CustomerId = @guid)")
         returnSql.AppendLine("")
         returnSql.AppendLine("    end")
         returnSql.AppendLine("")
@@ -627,7 +627,7 @@ Public Class uspGetUserDatabaseJobTable
         ' Rows qualify only through offline_tblCustomer, so any table passed here needs a
         ' CustomerId column, a RowVer column, and an offline_ twin holding OfflineUserId, the
         ' id field and RowVer. The customer tracking rows must be filled before this runs.
-        returnSql.AppendLine("    from ' + @tbl + ' as x inner join offline_tblCustomer as y on x.CustomerId = y.CustomerId")
+        returnSql.AppendLine("    from ' + @tbl + ' as x inner join offline_tblCustomer as y on x.CustomerId = y.CustomerId and y.OfflineUserId = @id")
         returnSql.AppendLine("    where x.' + @idfld + ' not in (select ' + @idfld + ' from ' + @oltbl + ' where OfflineUserId = @id);'")
         returnSql.AppendLine("")
         returnSql.AppendLine("    -- get the new and updated records to send to user")
