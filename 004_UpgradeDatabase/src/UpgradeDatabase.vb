@@ -216,8 +216,8 @@ Public Class usptmpPostBatchWorkOrdersGetRecord
             lRetStr.AppendLine("	+ N'  (CustomerID, BatchInvoiceId, CFullName, CPreferredSendMethod, FirstJob, LastJob, CJobBillType, TotalWithTax, Total, CountOf, TaxableAmount, NonTaxableAmount, SalesTaxPercent, SalesTaxAmount, TaxableDiscountPortion, NonTaxableDiscountPortion, TaxableGross, NonTaxableGross, CJobTypeRef, Recurrence, PaymentTotal, TxnNumber, TxnDate, CEMail) ' + @crlf")
             lRetStr.AppendLine("set @script = @script + ")
             ' String arguments are embedded as literals with single quotes doubled. A null
-            ' argument makes the whole @script null.
-            lRetStr.AppendLine("	  N'EXEC dbo.uspGetBatchInvoices ''' + replace(@CJobTypeRef, N'''', N'''''') + ''', ''' + replace(@Recurrence, N'''', N'''''') + ''', ' + @crlf")
+            ' string argument is passed as NULL.
+            lRetStr.AppendLine("	  N'EXEC dbo.uspGetBatchInvoices ' + isnull(N'''' + replace(@CJobTypeRef, N'''', N'''''') + N'''', N'NULL') + N', ' + isnull(N'''' + replace(@Recurrence, N'''', N'''''') + N'''', N'NULL') + N', ' + @crlf")
             lRetStr.AppendLine("if @FirstJob IS NULL ")
             lRetStr.AppendLine("	  set @script = @script + N'NULL, ' + @crlf")
             lRetStr.AppendLine("else")
@@ -228,7 +228,7 @@ Public Class usptmpPostBatchWorkOrdersGetRecord
             lRetStr.AppendLine("	  set @script = @script + N'NULL, ' + @crlf")
             lRetStr.AppendLine("else")
             lRetStr.AppendLine("	  set @script = @script + N'''' + convert(varchar, @LastJob, 1) + ''', ' + @crlf")
-            lRetStr.AppendLine("set @script = @script + N'''' + replace(@SearchFor, N'''', N'''''') + ''', ' + @crlf")
+            lRetStr.AppendLine("set @script = @script + isnull(N'''' + replace(@SearchFor, N'''', N'''''') + N'''', N'NULL') + N', ' + @crlf")
             ' The style argument has no effect for an int, so the value is written as plain
             ' digits.
             lRetStr.AppendLine("set @script = @script + convert(varchar, @ViewPosted, 1) + @crlf")
