@@ -36,7 +36,7 @@ Public Class fnAccessGuidStr
 
                 ssql.AppendLine("CREATE FUNCTION dbo.fnAccessGuidStr(@guid as uniqueidentifier) returns nvarchar(38) with schemabinding as")
                 ssql.AppendLine("BEGIN")
-                ssql.AppendLine("    return (select case @guid when null then N'' else N'{' + cast(@guid as nvarchar(36)) + N'}' end)")
+                ssql.AppendLine("    return (select case when @guid is null then N'' else N'{' + cast(@guid as nvarchar(36)) + N'}' end)")
                 ssql.AppendLine("END")
             End If
         End If
