@@ -24,7 +24,7 @@ Public Class fnDateOnlyForConversion
             ' the string becomes 'yyyy/mm/dd'. Converting it back to datetime drops the time
             ' of day.
             sb.AppendLine("    Select @ResultVar = SubString(convert(varchar(25),@Date,101),7,4) +'/' + SubString(convert(varchar(25),@Date,101),1,5) ")
-            sb.AppendLine("    return Convert(Datetime,@ResultVar)")
+            sb.AppendLine("    return Convert(Datetime,@ResultVar,111)")
             sb.AppendLine("end")
         End If
 
