@@ -26,7 +26,7 @@ Public Class fnFormatDate
     ' Adding 100 keeps two digits: hour 15 becomes 103, which gives "03".
     sbSql.AppendLine("         Select @hourVar = @hourVar-12 + 100")
     sbSql.AppendLine("    else")
-    sbSql.AppendLine("         Select @hourVar = @hourVar + 100")
+    sbSql.AppendLine("         Select @hourVar = case when @hourVar = 0 then 12 else @hourVar end + 100")
     ' Only the statement above belongs to the else, so this line runs for every hour. It appends
     ' :mi:ss from style 108 and AM/PM from style 100.
     sbSql.AppendLine("         Select @ResultVar = @ResultVar + right(convert(varchar(25),@hourVar),2) + right(convert(varchar(25),@Date,108),6) + ' ' + Right(convert(varchar(25),@Date,100),2)")
