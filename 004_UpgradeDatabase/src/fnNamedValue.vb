@@ -47,16 +47,16 @@ Public Class fnNamedValue
             sb.AppendLine("   set @startPos = 0; set @endPos = 0; set @valuePos = 0")
             sb.AppendLine("")
 
-            sb.AppendLine("   set @startPos = CHARINDEX(@nameStr, @sourceStr COLLATE Latin1_General_BIN) --Collation for extended unicode characters.")
+            sb.AppendLine("   set @startPos = CHARINDEX(@nameStr + @fieldDelimiter, @sourceStr COLLATE Latin1_General_BIN) --Collation for extended unicode characters.")
             sb.AppendLine("   if @startPos = 0 return @defaultValueStr --not found")
             sb.AppendLine("")
 
             ' Example with ';' as the record delimiter and '=' as the field delimiter. In
-            ' "XB=1;B=2", the name B is first found at 2. Searching ";B" finds 5, so startPos
+            ' "XB=1;B=2", "B=" is first found at 2. Searching ";B=" finds 5, so startPos
             ' becomes 6. endPos is 9 (LEN 8 + 1) and valuePos is 7, so the result is "2".
             sb.AppendLine("   if @startPos > 1 --Need to ensure not searching for a name that is a substring of another name.")
             sb.AppendLine("   begin")
-            sb.AppendLine("      set @startPos = CHARINDEX(@recordDelimter + @nameStr, @sourceStr COLLATE Latin1_General_BIN)")
+            sb.AppendLine("      set @startPos = CHARINDEX(@recordDelimter + @nameStr + @fieldDelimiter, @sourceStr COLLATE Latin1_General_BIN)")
             sb.AppendLine("      if @startPos = 0 return @defaultValueStr")
             sb.AppendLine("      set @startPos = @startPos + 1")
             sb.AppendLine("   end")
