@@ -43,7 +43,7 @@ Public Class fnParseText2Table
         ' DATALENGTH counts bytes, two per nvarchar character. It is only used as a SUBSTRING
         ' length, and SUBSTRING stops at the end of the text.
         lRet.AppendLine("  SET @w_Length   = DATALENGTH( RTRIM( LTRIM( @p_SourceText)))")
-        lRet.AppendLine("  SET @w_Delimeter_Len = len(@p_Delimeter)")
+        lRet.AppendLine("  SET @w_Delimeter_Len = DATALENGTH(@p_Delimeter) / 2")
         lRet.AppendLine(" end")
         lRet.AppendLine(" WHILE @w_Continue = 1")
         lRet.AppendLine(" BEGIN")
@@ -71,12 +71,6 @@ Public Class fnParseText2Table
         ' A trailing delimiter leaves an empty last value, so 'a,' returns 'a' and ''.
         lRet.AppendLine("   SET @w_tmp_txt = LTRIM(RTRIM( SUBSTRING( @p_SourceText, @w_StartPos ")
         lRet.AppendLine("      ,((@w_Length - @w_StartPos) + @w_Delimeter_Len)) ))")
-        lRet.AppendLine("   if isnumeric(@w_tmp_txt) = 1")
-        lRet.AppendLine("   begin")
-        lRet.AppendLine("    set @w_tmp_int = cast( cast(@w_tmp_txt as numeric) as int)")
-        lRet.AppendLine("    set @w_tmp_num = cast( @w_tmp_txt as numeric(18,3))")
-        lRet.AppendLine("   end")
-        lRet.AppendLine("   else")
         lRet.AppendLine("   begin")
         lRet.AppendLine("    set @w_tmp_int =  null")
         lRet.AppendLine("    set @w_tmp_num =  null")
