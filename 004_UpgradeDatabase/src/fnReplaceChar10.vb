@@ -32,7 +32,7 @@ Public Class fnReplaceChar10
             strSql.AppendLine("    set @ret = substring(@s, 1, 1)")
             strSql.AppendLine("")
             strSql.AppendLine("set @pos = 2;")
-            strSql.AppendLine("while @pos <= len(@s)")
+            strSql.AppendLine("while @pos <= datalength(@s)")
             strSql.AppendLine("begin")
             strSql.AppendLine("    if substring(@s, @pos, 1) = char(10)")
             ' A char(10) that already has char(13) before it is left alone, so a second run
