@@ -27,7 +27,7 @@ Public Class fnSMSNumSegments
             ssql.AppendLine("Here is a clear listing of characters that need escaped: https://www.developershome.com/sms/gsmAlphabet.asp")
             ssql.AppendLine("")
             ssql.AppendLine("My implementation will be this:")
-            ssql.AppendLine("The length of the message will have the number of escape characters needed added to it prior to determining the number of segments.")
+            ssql.AppendLine("For GSM-7, the length of the message will have the number of escape characters needed added to it prior to determining the number of segments.")
             ssql.AppendLine("If the message is GSM-7 and message length > 160, the number of segments = the integer ceiling of message length / 153.0 ")
             ssql.AppendLine("If the message is not GSM-7 (UCS-2) and message length > 70, the number of segments = the integer ceiling of message length / 67.0. ")
             ssql.AppendLine("")
@@ -61,7 +61,7 @@ Public Class fnSMSNumSegments
             ssql.AppendLine("    else")
             ' UCS-2 segments hold 70 characters alone and 67 when split. For example, 140
             ' characters give ceiling(140 / 67.0) = 3.
-            ssql.AppendLine("        if @len > 70 return ceiling(@len / 67.0); else return 1;")
+            ssql.AppendLine("        if len(@msg) > 70 return ceiling(len(@msg) / 67.0); else return 1;")
             ssql.AppendLine("")
             ssql.AppendLine("    return 1;")
             ssql.AppendLine("end")
