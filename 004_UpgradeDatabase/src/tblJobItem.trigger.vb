@@ -22,9 +22,13 @@ Public Class trgJobItemsDelete
             Sql.AppendLine(" SET NOCOUNT ON;")
             Sql.AppendLine(" Declare @Total decimal(18,4)")
             Sql.AppendLine(" Declare @CustomerId uniqueidentifier")
-            ' Only one CustomerId is read from deleted, and that customer's totals are
-            ' recomputed.
-            Sql.AppendLine(" Select @CustomerId = Customerid from deleted")
+            ' Every CustomerId in deleted is read, and each customer's totals are
+            ' recomputed in turn.
+            Sql.AppendLine(" Declare @Ids table (CustomerId uniqueidentifier primary key)")
+            Sql.AppendLine(" insert into @Ids select distinct CustomerId from deleted where CustomerId is not null")
+            Sql.AppendLine(" while exists (select 1 from @Ids) begin")
+            Sql.AppendLine(" Select top 1 @CustomerId = CustomerId from @Ids")
+            Sql.AppendLine(" delete from @Ids where CustomerId = @CustomerId")
             ' The inner join on tblItemList.FullName leaves out items with no list entry. Rows
             ' with JItemPrintOnWO = 0 or ListType 7 are also left out. isnull makes an empty
             ' set total 0.
@@ -41,6 +45,7 @@ Public Class trgJobItemsDelete
             Sql.AppendLine("	update dbo.tblJobCommission set CTotal = @Total * CComm where [CustomerId] = @CustomerId and CActive=-1")
             Sql.AppendLine("else")
             Sql.AppendLine("	update dbo.tblJobCommission set CTotal = 0 where [CustomerId] = @CustomerId and CActive=-1")
+            Sql.AppendLine(" end")
 
             Sql.AppendLine("END;")
         End If
@@ -67,9 +72,13 @@ Public Class trgJobItemsChange
             Sql.AppendLine("SET NOCOUNT ON;")
             Sql.AppendLine("Declare @Total decimal(18,4)")
             Sql.AppendLine("Declare @CustomerId uniqueidentifier")
-            ' Reads inserted, so the customer recomputed is one the new or updated rows belong
-            ' to.
-            Sql.AppendLine("Select @CustomerId = Customerid from inserted ")
+            ' Reads inserted and deleted, so every customer the new, updated or previous rows
+            ' belong to is recomputed.
+            Sql.AppendLine("Declare @Ids table (CustomerId uniqueidentifier primary key)")
+            Sql.AppendLine("insert into @Ids select CustomerId from inserted where CustomerId is not null union select CustomerId from deleted where CustomerId is not null")
+            Sql.AppendLine("while exists (select 1 from @Ids) begin")
+            Sql.AppendLine("Select top 1 @CustomerId = CustomerId from @Ids")
+            Sql.AppendLine("delete from @Ids where CustomerId = @CustomerId")
 
             Sql.AppendLine("Select @Total = isnull(sum(JItemAmount),0) from dbo.tblJobItem as j join dbo.tblItemList as i on j.JItemRef = i.FullName ")
             Sql.AppendLine("where CustomerId = @CustomerId and JItemPrintOnWO <> 0 and (JItemGroupType = 'GroupSub' Or JItemGroupType Is Null) and i.ListType <> 7")
@@ -79,6 +88,7 @@ Public Class trgJobItemsChange
             Sql.AppendLine("end")
             Sql.AppendLine("if @Total IS NOT NULL begin")
             Sql.AppendLine("update dbo.tblJobCommission set CTotal = @Total * CComm where [CustomerId] = @CustomerId and CActive=-1")
+            Sql.AppendLine("end")
             Sql.AppendLine("end")
             Sql.AppendLine("END;")
         End If
