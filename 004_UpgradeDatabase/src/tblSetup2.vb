@@ -26,7 +26,7 @@ Public Class tblSetup2
 		Me.DependentProcs.Add("uspGetUserDatabase")
 		Me.DependentProcs.Add("uspProspectAdd")
 
-		' The LEFT JOIN in Select_Data_Sql returns a null UserId when no user matches, while the
+		' The subquery in Select_Data_Sql returns a null UserId when no user matches, while the
 		' target QACallAssign is NOT NULL with a default of 0. This flag is set on the base for
 		' that null.
 		UseDefaultIfNull = True
@@ -357,10 +357,9 @@ Public Class tblSetup2
 								Case "PUDF", "CUDF", "JUDF", "EUDF", "AUUD", "JIte", "PJIt"
 									vResults.Add(vCol.ColumnName, New TxField(vCol.ColumnName, String.Empty))
 								' This prefix also catches TimesheetPostType, which exists in the
-								' new table. Its source value gets an empty target and the column
-								' takes its default of 0.
+								' new table, so that one column keeps its target of the same name.
 								Case "Time"
-									vResults.Add(vCol.ColumnName, New TxField(vCol.ColumnName, String.Empty))
+									vResults.Add(vCol.ColumnName, New TxField(vCol.ColumnName, If(String.Equals(vCol.ColumnName, "TimesheetPostType", StringComparison.OrdinalIgnoreCase), vCol.ColumnName, String.Empty)))
 								Case Else
 									' Any column not matched above is mapped to the target column
 									' of the same name.
@@ -375,11 +374,10 @@ Public Class tblSetup2
 
 	Protected Overrides Function Select_Data_Sql() As String
 		Dim vSB As New System.Text.StringBuilder
-		' Initials are joined to tblUser.UInitial. If two users share the same initials, the setup
-		' row comes back once per match with the same SCounter, which the primary key does not
-		' allow.
-		vSB.AppendLine("SELECT s.*, u.UCounter as UserId ")
-		vSB.AppendLine("FROM tblSetup2 AS s LEFT JOIN tblUser AS u ON s.QACallAssign = u.UInitial")
+		' Initials are matched to tblUser.UInitial. If two users share the same initials, the
+		' lowest UCounter is taken, so the setup row comes back once.
+		vSB.AppendLine("SELECT s.*, (SELECT MIN(u.UCounter) FROM tblUser AS u WHERE u.UInitial = s.QACallAssign) as UserId ")
+		vSB.AppendLine("FROM tblSetup2 AS s")
 
 		Return vSB.ToString
 	End Function
