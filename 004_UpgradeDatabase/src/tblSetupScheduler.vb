@@ -52,15 +52,17 @@ Inherits TableBase
 		'Fill in the data
 		If m_Source IsNot Nothing Then
 			sb = New StringBuilder
-			sb.AppendLine("insert into tblSetupScheduler (DSchedBegin, DSchedEnd, DSchedPrimeBegin, DSchedPrimeEnd)")
+			sb.AppendLine("insert into tblSetupScheduler (DSchedBegin, DSchedEnd, DSchedPrimeBegin, DSchedPrimeEnd, DSchedRefreshRate)")
 			Dim i As Integer = m_Target.Execute_Scalar_Integer("select count(*) from tblSetup")
 			' When tblSetup is empty, the literal values match the column defaults, so
 			' tblSetupScheduler still gets one row.
 			If i = 0 Then
-				sb.AppendLine("values (480, 1080, 480, 1020)")
+				sb.AppendLine("values (480, 1080, 480, 1020, 60)")
 			Else
 				' top 1 keeps this to a single row even if tblSetup holds several.
-				sb.AppendLine("select top 1 DSchedBegin, DSchedEnd, DSchedPrimeBegin, DSchedPrimeEnd")
+				' tblSetup's default of 0 becomes this table's default of 60, as the calendar refreshes
+				' every DSchedRefreshRate seconds.
+				sb.AppendLine("select top 1 DSchedBegin, DSchedEnd, DSchedPrimeBegin, DSchedPrimeEnd, case DSchedRefreshRate when 0 then 60 else DSchedRefreshRate end")
 				sb.AppendLine("from tblSetup")
 			End If
 			m_Target.Execute_Sql(sb.ToString)
