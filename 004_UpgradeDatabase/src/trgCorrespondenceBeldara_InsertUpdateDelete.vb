@@ -114,12 +114,12 @@ Public Class trgCorrespondenceBeldara_InsertUpdateDelete
             pSB.AppendLine("            if @recordType = 12 set @corrType = 'estimate correspondence' else set @corrType = 'contact correspondence'")
             pSB.AppendLine("")
             ' Moving into or out of the listed types queues add or remove. Otherwise an update is
-            ' queued only when one of the columns below differs.
+            ' queued only for a listed type when one of the columns below differs.
             pSB.AppendLine("            if @oldType in (1,2,3,5,8,10) and @newType not in (1,2,3,5,8,10)")
             pSB.AppendLine("                insert dbo.tblRtzSync(ItemId, RefId, ItemType, ChangeType) values (@id, @custid, @corrType, 'remove')")
             pSB.AppendLine("            else if @oldType not in (1,2,3,5,8,10) and @newType in (1,2,3,5,8,10)")
             pSB.AppendLine("                insert dbo.tblRtzSync(ItemId, RefId, ItemType, ChangeType) values (@id, @custid, @corrType, 'add')")
-            pSB.AppendLine("            else if exists(select 1 from deleted d join inserted i on d.Id = i.Id and d.Id = @id where")
+            pSB.AppendLine("            else if @newType in (1,2,3,5,8,10) and exists(select 1 from deleted d join inserted i on d.Id = i.Id and d.Id = @id where")
             pSB.AppendLine("                        d.XType <> i.XType")
             ' IsNull makes a change between NULL and text count as a difference.
             pSB.AppendLine("                        or IsNull(d.XDescription, '') <> IsNull(i.XDescription, '')")
