@@ -70,6 +70,7 @@ Public Class trgCustomerSchedule_Update
             sb.AppendLine("    begin")
             sb.AppendLine("        select top 1 @customerid = customerid from @T")
             sb.AppendLine("        delete @T where customerid = @customerid")
+            sb.AppendLine("        set @resetReminder = 0")
             sb.AppendLine("")
             sb.AppendLine("        select @recordType = RecordType, @oldNTEditSeqA = NTEditSeqA from deleted where CustomerId = @customerid")
             sb.AppendLine("        select @newNTEditSeqA = NTEditSeqA from inserted where CustomerId = @customerid")
