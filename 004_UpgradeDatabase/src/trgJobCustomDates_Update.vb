@@ -59,6 +59,7 @@ Public Class trgJobCustomDates_Update
             sb.AppendLine("")
             sb.AppendLine("select top 1 @id = id from @t")
             sb.AppendLine("delete @t where id = @id ")
+            sb.AppendLine("set @resetReminder = 0")
             sb.AppendLine("")
             sb.AppendLine("--GCal jobs are considered modified when job user, job date, job start, or job end are changed.")
             ' A difference in date, start, end or user counts as a change. A NULL on either side
