@@ -74,8 +74,8 @@ Public Class trgRtzDeviceAssign_InsertUpdate
             sb1.AppendLine("                if exists(select 1 from dbo.tblRtzDSArchive where HandsetNumber = @hn)")
             sb1.AppendLine("                begin")
             ' On update, an existing archive row is rewritten only when SalesRep or UserId differ
-            ' from the old row.
-            sb1.AppendLine("                    if exists(select * from deleted where Id = @id and (SalesRep <> @salesRep or UserId <> @userId))")
+            ' from the values already stored in the archive row.
+            sb1.AppendLine("                    if exists(select * from dbo.tblRtzDSArchive where HandsetNumber = @hn and (SalesRep is null or SalesRep <> @salesRep or UserId <> @userId or (UserId is null and @userId is not null) or (UserId is not null and @userId is null)))")
             sb1.AppendLine("                        update dbo.tblRtzDSArchive set SalesRep = @salesRep, UserId = @userId where HandsetNumber = @hn")
             sb1.AppendLine("                end")
             sb1.AppendLine("                else")
