@@ -110,7 +110,7 @@ Public Class uspAppendHistory
             createSQL.AppendLine("    update tblHistoryItem ")
             createSQL.AppendLine("	   set tblHistoryItem.JItemGroup = tblHistoryItem_1.Id")
             createSQL.AppendLine("	   from tblHistoryItem inner join tblHistoryItem as tblHistoryItem_1 on tblHistoryItem.JItemGroup = tblHistoryItem_1.JItemGroup ")
-            createSQL.AppendLine("	   where tblHistoryItem.JItemGroupType='GroupSub' and tblHistoryItem.HistoryId=@histid and tblHistoryItem_1.JItemGroupType='Group';")
+            createSQL.AppendLine("	   where tblHistoryItem.JItemGroupType='GroupSub' and tblHistoryItem.HistoryId=@histid and tblHistoryItem_1.JItemGroupType='Group' and tblHistoryItem_1.HistoryId=@histid;")
             createSQL.AppendLine("")
             createSQL.AppendLine("    -- update JItemGroup for Group")
             ' Each Group row then points at its own Id, so a group and its subitems share one
