@@ -52,9 +52,9 @@ Public Class uspCustomDatesAdd
             sb.AppendLine("    select @jobSchedDate = SchedDate, @jobSchedStart = SchedStart  from tblCustomer where CustomerId = @CustomerId")
             sb.AppendLine("")
             sb.AppendLine("    -- make sure the date is valid, if not, return an error")
-            ' Severity 15 reports the error but does not end the procedure. With a null date every
-            ' comparison below is unknown, so no dates are generated.
-            sb.AppendLine("    if (@jobSchedDate is null) raiserror(N'The job has no Schedule Date', 15, 1)")
+            ' Severity 15 reports the error but does not end the procedure, so a return follows it
+            ' and existing dates are left in place.
+            sb.AppendLine("    if (@jobSchedDate is null) begin raiserror(N'The job has no Schedule Date', 15, 1); return; end")
             sb.AppendLine("")
             sb.AppendLine("    -- set the month")
             sb.AppendLine("    if (@Month > 0) set @jobSchedDate = dbo.fnDateSerial(year(@jobSchedDate), @Month, day(@jobSchedDate))")
@@ -309,9 +309,9 @@ Public Class uspCustomDatesAdd
             sb.AppendLine("")
             sb.AppendLine("    -- make changes to the real data tables")
             sb.AppendLine("    -- remove old dates")
-            ' Every existing custom date for the customer is removed on each call, even when no
-            ' new dates survive.
-            sb.AppendLine("    delete from tblJobCustomDates where CustomerId = @CustomerId")
+            ' Unless @RemoveOld is 0, every existing custom date for the customer is removed, even
+            ' when no new dates survive.
+            sb.AppendLine("    if (isnull(@RemoveOld, 1) <> 0) delete from tblJobCustomDates where CustomerId = @CustomerId")
             ' A NULL result from fnIsAdditionalDateValid makes the comparison unknown, so that row
             ' is kept. Only non-NULL results other than 1 remove a date.
             sb.AppendLine("    delete @dates where dbo.fnIsAdditionalDateValid(@CustomerId, SchedDate) <> 1")
