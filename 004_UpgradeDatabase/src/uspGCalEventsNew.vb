@@ -152,7 +152,7 @@ Public Class uspGCalEventsNew
             ' Status 4 marks the row completed; any other status marks it deleted.
             sb.AppendLine("update g set EventCompleted = case when c.CJobStatus = 4 then 1 else g.EventCompleted end")
             sb.AppendLine("    , EventDeleted = case when c.CJobStatus <> 4 then 1 else g.EventDeleted end")
-            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblCustomer c on g.SSRefId = c.CustomerId ")
+            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblCustomer c on g.SSRefId = c.CustomerId and g.SSEventType = 1 ")
             ' The where clause skips rows already in their final state. With status 4 and
             ' EventCompleted already 1, both tests are false. With any other status, the first
             ' test compares EventCompleted with itself and is never true, so only the second test
@@ -164,7 +164,7 @@ Public Class uspGCalEventsNew
             sb.AppendLine("--For SSEventType = 2, note the SSRefId2 is null requirement else would also pick up event type 4 whose actual date is in tblJobCustomDates")
             sb.AppendLine("update g set EventCompleted = case when c.CJobStatus = 4 then 1 else g.EventCompleted end")
             sb.AppendLine("    , EventDeleted = case when c.CJobStatus <> 4 then 1 else g.EventDeleted end")
-            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblJobAssigns ja on g.SSRefId = ja.Id and SSRefId2 is null join dbo.tblCustomer c on ja.CustomerId = c.CustomerId")
+            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblJobAssigns ja on g.SSRefId = ja.Id and SSRefId2 is null and g.SSEventType = 2 join dbo.tblCustomer c on ja.CustomerId = c.CustomerId")
             sb.AppendLine("where c.SchedDate < @startDate and g.EventDeleted = 0 and (")
             sb.AppendLine("    g.EventCompleted <> case when c.CJobStatus = 4 then 1 else g.EventCompleted end")
             sb.AppendLine("    or c.CJobStatus <> 4)")
@@ -173,7 +173,7 @@ Public Class uspGCalEventsNew
             ' Expiry follows CustomDate, not the base job's SchedDate, and EventCompleted is never
             ' set.
             sb.AppendLine("update g set EventDeleted = 1")
-            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblJobCustomDates cd on g.SSRefId = cd.Id")
+            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblJobCustomDates cd on g.SSRefId = cd.Id and g.SSEventType = 3")
             sb.AppendLine("where cd.CustomDate < @startDate and g.EventDeleted = 0")
             sb.AppendLine("")
             sb.AppendLine("--For SSEventType = 4, virtual jobs existing via custom dates should not be complete by definition.")
@@ -187,7 +187,7 @@ Public Class uspGCalEventsNew
             ' Same pattern as type 1, with XComplete in place of status 4.
             sb.AppendLine("update g set EventCompleted = case when r.XComplete <> 0 then 1 else g.EventCompleted end")
             sb.AppendLine("    , EventDeleted = case when r.XComplete = 0 then 1 else g.EventDeleted end")
-            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblCorrespondence r on g.SSRefId = r.Id")
+            sb.AppendLine("from dbo.tblGCalEvents g join dbo.tblCorrespondence r on g.SSRefId = r.Id and g.SSEventType = 5")
             sb.AppendLine("where r.XDueDate < @startDate and g.EventDeleted = 0 and (")
             sb.AppendLine("    g.EventCompleted <> case when r.XComplete <> 0 then 1 else g.EventCompleted end")
             sb.AppendLine("    or r.XComplete = 0)")
