@@ -21,7 +21,7 @@ Public Class uspGetCorrespondences
             strSql.AppendLine("SET NOCOUNT ON")
             strSql.AppendLine("")
             strSql.AppendLine("DECLARE @script nvarchar(max), @sqlwhere nvarchar(255), @sqlorderby nvarchar(50), @crlf nvarchar(2)")
-            strSql.AppendLine("SELECT @crlf = CHAR(13) + CHAR(10)")
+            strSql.AppendLine("SELECT @crlf = CHAR(13) + CHAR(10), @sqlorderby = 'XDueDate Desc'")
             strSql.AppendLine("")
             strSql.AppendLine("SELECT @sqlwhere = 'CustomerId = ''' + dbo.fnAccessGuidStr(@customerid) + ''''")
             strSql.AppendLine("")
