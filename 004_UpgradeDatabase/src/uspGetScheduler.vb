@@ -123,7 +123,7 @@ Public Class uspGetScheduler
             S.AppendLine("        , dateadd(n, j.CustomStart, j.CustomDate) SchedStart")
             S.AppendLine("        , dateadd(n, j.CustomEnd, j.CustomDate) SchedEnd")
             S.AppendLine("        , 0 Total, 0 Countof, 0 TaxableAmount, 0 NonTaxableAmount  ")
-            S.AppendLine("        , (c.SchedEnd - c.SchedStart) Duration")
+            S.AppendLine("        , (j.CustomEnd - j.CustomStart) Duration")
             ' Custom date rows take the custom date's own user and color rather than the
             ' customer's.
             S.AppendLine("        , j.CustomUserId SchedUserId, c.SchedCallAhead, c.SchedConfirmed, j.SchedColor, null, c.CListID, c.RecordType, c.CSPostalCode, c.CFullName, c.CName")
@@ -194,7 +194,7 @@ Public Class uspGetScheduler
             S.AppendLine("        , dateadd(n, j.CustomStart, j.CustomDate) SchedStart")
             S.AppendLine("        , dateadd(n, j.CustomEnd, j.CustomDate) SchedEnd")
             S.AppendLine("        , 0 Total, 0 Countof, 0 TaxableAmount, 0 NonTaxableAmount ")
-            S.AppendLine("        , (c.SchedEnd - c.SchedStart) Duration")
+            S.AppendLine("        , (j.CustomEnd - j.CustomStart) Duration")
             S.AppendLine("        , j.CustomUserId SchedUserId, c.SchedCallAhead, c.SchedConfirmed, j.SchedColor, null, c.CListID, c.RecordType, c.CSPostalCode, c.CFullName, c.CName")
             S.AppendLine("        , c.CPhone, c.CSCity, c.SchedRecur, 3 JobType, c.CClass, c.CTypeRef, c.CJobTypeRef, c.CLocation, c.CSState, c.CMapCode")
             S.AppendLine("        , Null [Subject], Null Location, Null Body")
@@ -371,7 +371,7 @@ Public Class uspGetScheduler
             S.AppendLine("        , dateadd(n, j.CustomStart, j.CustomDate) SchedStart")
             S.AppendLine("        , dateadd(n, j.CustomEnd, j.CustomDate) SchedEnd")
             S.AppendLine("        , 0 Total, 0 Countof, 0 TaxableAmount, 0 NonTaxableAmount ")
-            S.AppendLine("        , (c.SchedEnd - c.SchedStart) Duration")
+            S.AppendLine("        , (j.CustomEnd - j.CustomStart) Duration")
             S.AppendLine("        , a.UserId SchedUserId, c.SchedCallAhead, c.SchedConfirmed, j.SchedColor, null, c.CListID, c.RecordType, c.CSPostalCode, c.CFullName, c.CName")
             S.AppendLine("        , c.CPhone, c.CSCity, c.SchedRecur, 4 JobType, c.CClass, c.CTypeRef, c.CJobTypeRef, c.CLocation, c.CSState, c.CMapCode")
             S.AppendLine("        , Null [Subject], Null Location, Null Body")
