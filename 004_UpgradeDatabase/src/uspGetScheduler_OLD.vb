@@ -121,7 +121,7 @@ Public Class uspGetScheduler_OLD
 
             b.AppendLine("--CustomDate")
             b.AppendLine("	insert into @temp ")
-            b.AppendLine("		Select c.CustomerID, j.ID as EventID,u.UFullName,u.UInitial as SchedUser,DateAdd(n,j.CustomStart  ,j.CustomDate) as SchedStart,DateAdd(n,j.CustomEnd  ,j.CustomDate) as SchedEnd,jt.Total,jt.Countof,jt.TaxableAmount,jt.NonTaxableAmount ,(c.SchedEnd-c.SchedStart) as Duration,j.CustomUserId as SchedUserId,c.SchedCallAhead,c.SchedConfirmed ,j.SchedColor,c.CListID ,c.RecordType   ")
+            b.AppendLine("		Select c.CustomerID, j.ID as EventID,u.UFullName,u.UInitial as SchedUser,DateAdd(n,j.CustomStart  ,j.CustomDate) as SchedStart,DateAdd(n,j.CustomEnd  ,j.CustomDate) as SchedEnd,jt.Total,jt.Countof,jt.TaxableAmount,jt.NonTaxableAmount ,(j.CustomEnd-j.CustomStart) as Duration,j.CustomUserId as SchedUserId,c.SchedCallAhead,c.SchedConfirmed ,j.SchedColor,c.CListID ,c.RecordType   ")
             b.AppendLine("		,c.CSPostalCode,c.CFullName,c.CName,c.CPhone,c.CSCity ,c.SchedRecur, 3 as JobType,c.CClass,c.CTypeRef,c.CJobTypeRef,c.CLocation,c.CSState,c.CMapCode, v.Subject,v.Location,v.Body,0 as Locked,null,0,[dbo].[fnTimeColor](j.ID)")
             b.AppendLine("		from tblCustomer c  join dbo.tblJobCustomDates j on c.CustomerId = j.CustomerId join tblUser u on u.UserId = j.CustomUserId join vwSchedBody v on c.CustomerId = v.Customerid left join dbo.vwJobTotals jt on c.CustomerId = jt.Customerid")
             b.AppendLine("		Where Deleted = 0 and CIsActive=-1  and j.CustomDate >= @StartDate and j.CustomDate <= @EndDate")
