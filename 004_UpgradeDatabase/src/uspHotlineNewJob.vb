@@ -32,6 +32,7 @@ Public Class uspHotlineNewJob
             sb.AppendLine(", @SchedUserId int, @SchedDate datetime, @SchedStart smallint, @SchedEnd smallint, @GlobalTaxCalc tinyint, @isEstimate bit = 0, @CJobInstructions nvarchar(max), @raldaViaNote nvarchar(max)")
             sb.AppendLine(") as")
             sb.AppendLine("set nocount on;")
+            sb.AppendLine("set xact_abort on;")
             sb.AppendLine("")
             sb.AppendLine("declare @isqbo bit, @wogen smallint, @nrule nvarchar(255), @max integer, @pName nvarchar(4000), @origpName nvarchar(4000), @added nvarchar(50), @CFullName nvarchar(4000);")
             sb.AppendLine("set @isqbo = (select top 1 case qb_mode when 1 then 1 else 0 end from dbo.USysInfo);")
@@ -46,10 +47,9 @@ Public Class uspHotlineNewJob
             sb.AppendLine("select top 1 @pName = CName, @origpName = CName from dbo.tblCustomer where CustomerId = @ParentId;")
             sb.AppendLine("")
             sb.AppendLine("if @nrule like N'%Job Number%' begin")
-            ' The counter is incremented before it is read, so the job takes the new number. This
+            ' The counter is incremented and read in one statement, so the job takes the new number. This
             ' runs outside the transaction opened below.
-            sb.AppendLine("    update dbo.tblSetup set NextJobNum = NextJobNum + 1;")
-            sb.AppendLine("    select @added = cast(NextJobNum as nvarchar(50)) from dbo.tblSetup;")
+            sb.AppendLine("    update dbo.tblSetup set @added = cast(NextJobNum + 1 as nvarchar(50)), NextJobNum = NextJobNum + 1;")
             sb.AppendLine("end else if @nrule like N'%Date' ")
             ' Style 101 yields mm/dd/yyyy, which is 10 characters.
             sb.AppendLine("    select @added = convert(nvarchar(50), getdate(), 101);")
