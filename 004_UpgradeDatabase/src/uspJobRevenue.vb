@@ -190,8 +190,9 @@ Public Class uspJobRevenue
             sReturn.AppendLine("    --If SchedEnd is earlier than now, it is considered past due.")
             sReturn.AppendLine("    select count(*) Count1, sum(item.Sum1) Sum1, sum(late.Late1) Late1")
             sReturn.AppendLine("        , (select case when len(isnull(UFullName, '')) = 0 then @blankName else UFullName end from dbo.tblUser where UserId = u.UserId) UFullName")
-            ' The left join lets a job with no timestamp row through, since EndTime is then null.
-            sReturn.AppendLine("    from dbo.tblCustomer c join dbo.tblUser u on c.SchedUserId = u.UserId left join dbo.tblTimestamps t on c.CustomerId = t.CustomerId")
+            ' The outer apply looks for one finished timestamp, so a job with none comes through
+            ' once with EndTime null.
+            sReturn.AppendLine("    from dbo.tblCustomer c join dbo.tblUser u on c.SchedUserId = u.UserId outer apply (select top 1 EndTime from dbo.tblTimestamps where CustomerId = c.CustomerId and EndTime is not null) t")
             sReturn.AppendLine("    outer apply (")
             sReturn.AppendLine("        select sum(item.JItemAmount) Sum1 from dbo.tblJobItem item left join dbo.tblItemList list on item.JItemRef = list.FullName")
             sReturn.AppendLine("        where item.CustomerId = c.CustomerId and item.JItemPrintOnWO = -1 and isnull(item.JItemGroupType, 'GroupSub') = 'GroupSub' and isnull(list.ListType, 0) <> 7")
@@ -219,7 +220,7 @@ Public Class uspJobRevenue
             sReturn.AppendLine("    --If CustomEnd is earlier than now, it is considered past due.")
             sReturn.AppendLine("    select count(*) Count1, sum(item.Sum1) Sum1, sum(late.Late1) Late1")
             sReturn.AppendLine("        , (select case when len(isnull(UFullName, '')) = 0 then @blankName else UFullName end from dbo.tblUser where UserId = u.UserId) UFullName")
-            sReturn.AppendLine("    from dbo.tblCustomer c join dbo.tblJobCustomDates cu on c.CustomerId = cu.CustomerId join dbo.tblUser u on cu.CustomUserId = u.UserId left join dbo.tblTimestamps t on cu.Id = t.CustomDateId")
+            sReturn.AppendLine("    from dbo.tblCustomer c join dbo.tblJobCustomDates cu on c.CustomerId = cu.CustomerId join dbo.tblUser u on cu.CustomUserId = u.UserId outer apply (select top 1 EndTime from dbo.tblTimestamps where CustomDateId = cu.Id and EndTime is not null) t")
             sReturn.AppendLine("    outer apply (")
             sReturn.AppendLine("        select sum(item.JItemAmount) Sum1 from dbo.tblJobItem item left join dbo.tblItemList list on item.JItemRef = list.FullName")
             sReturn.AppendLine("        where item.CustomerId = c.CustomerId and item.JItemPrintOnWO = -1 and isnull(item.JItemGroupType, 'GroupSub') = 'GroupSub' and isnull(list.ListType, 0) <> 7")
