@@ -176,6 +176,7 @@ Public Class uspRtzContacts
             _Sql.AppendLine("--return correspondences that need removed from contacts that have been uploaded")
             _Sql.AppendLine("select distinct r.ItemId Id, u.HandsetNumber")
             _Sql.AppendLine("from @removeIds r join dbo.tblRtzUpContact u on r.CustomerId = u.CustomerId")
+            _Sql.AppendLine("where u.UploadCompleteDate is not null and u.ToBeRemoved = 0 and u.RemoveCompleteDate is null")
             _Sql.AppendLine("")
 
             ' @removeIds is not read after the correspondence-removal select.
