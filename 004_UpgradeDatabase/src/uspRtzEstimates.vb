@@ -110,7 +110,7 @@ Public Class uspRtzEstimates
             sb.AppendLine("select u.Id, j.Id")
             sb.AppendLine("from dbo.tblRtzUpEstimate u join dbo.tblJobItem j on u.CustomerId = j.CustomerId")
             sb.AppendLine("where u.ToBeRemoved = 0 and u.RemoveCompleteDate is null")
-            sb.AppendLine("and not exists(select * from dbo.tblRtzUpEstimateItem where JobItemId = j.Id and ToBeRemoved = 0 and RemoveCompleteDate is null)")
+            sb.AppendLine("and not exists(select * from dbo.tblRtzUpEstimateItem where UpId = u.Id and JobItemId = j.Id and ToBeRemoved = 0 and RemoveCompleteDate is null)")
             sb.AppendLine("")
             ' From here on @eids is empty, so no later step may read it.
             sb.AppendLine("delete @eids --done with it, free memory")
@@ -213,6 +213,7 @@ Public Class uspRtzEstimates
             ' example one per handset.
             sb.AppendLine("select distinct r.ItemId Id, u.HandsetNumber")
             sb.AppendLine("from @removeIds r join dbo.tblRtzUpEstimate u on r.CustomerId = u.CustomerId")
+            sb.AppendLine("where u.UploadCompleteDate is not null and u.ToBeRemoved = 0 and u.RemoveCompleteDate is null")
             sb.AppendLine("")
             sb.AppendLine("delete @removeIds")
             sb.AppendLine("")
