@@ -239,7 +239,7 @@ Public Class uspSmartFindAvailableSlots
       SQL.AppendLine("	-- update the next job CustomerId field")
       ' For After Stop rows only jobs starting after the anchor job are considered. It is NULL
       ' when there is none.
-      SQL.AppendLine("	UPDATE @tmp SET NextCustomerId = (SELECT TOP 1 j.CustomerId FROM @tmpJobsList as j WHERE (t.AvailSchedEmployeeId = j.SchedEmployeeId) AND (t.AvailSchedDate = j.SchedDate) AND (t.JobStartTime < j.SchedStart) Order by j.SchedDate desc, j.SchedStart desc)")
+      SQL.AppendLine("	UPDATE @tmp SET NextCustomerId = (SELECT TOP 1 j.CustomerId FROM @tmpJobsList as j WHERE (t.AvailSchedEmployeeId = j.SchedEmployeeId) AND (t.AvailSchedDate = j.SchedDate) AND (t.JobStartTime < j.SchedStart) Order by j.SchedDate asc, j.SchedStart asc)")
       SQL.AppendLine("	FROM @tmp as t ")
       SQL.AppendLine("    WHERE t.SlotType = 'After Stop'")
       SQL.AppendLine("")
