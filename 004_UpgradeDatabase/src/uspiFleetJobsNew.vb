@@ -319,8 +319,8 @@ Public Class uspiFleetJobsNew
             sb.AppendLine("")
             ' The first set holds the price breaks of the batch's parents. The second holds the
             ' absolute rates under those same breaks.
-            sb.AppendLine("    select p.PriceBreakId, p.CustomerId, p.ItemRef, p.PBType, p.Quantity, p.BaseRate, p.AdditionalRate from #temCustomer t JOIN dbo.tblPriceBreak p on t.ParentId = p.CustomerId")
-            sb.AppendLine("    select a.PriceBreakId, p.CustomerId, a.Quantity, a.AbsoluteRate from #temCustomer t JOIN dbo.tblPriceBreak p on t.ParentId = p.CustomerId JOIN dbo.tblPriceBreakAbsolute a on p.PriceBreakId = a.PriceBreakId")
+            sb.AppendLine("    select p.PriceBreakId, p.CustomerId, p.ItemRef, p.PBType, p.Quantity, p.BaseRate, p.AdditionalRate from (select distinct ParentId from #temCustomer) t JOIN dbo.tblPriceBreak p on t.ParentId = p.CustomerId")
+            sb.AppendLine("    select a.PriceBreakId, p.CustomerId, a.Quantity, a.AbsoluteRate from (select distinct ParentId from #temCustomer) t JOIN dbo.tblPriceBreak p on t.ParentId = p.CustomerId JOIN dbo.tblPriceBreakAbsolute a on p.PriceBreakId = a.PriceBreakId")
             sb.AppendLine("")
             ' IsAssignedEmployee is 1 for the scheduled user of a tblCustomer job or the user of a
             ' custom date, and 0 for any job assign. Union removes exact duplicates, but the same
