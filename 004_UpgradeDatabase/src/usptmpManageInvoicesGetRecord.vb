@@ -58,7 +58,8 @@ Public Class usptmpManageInvoicesGetRecord
             sb.AppendLine("	--transaction date filter")
             sb.AppendLine("	if @txndatestart is not null begin")
             ' @txndateend is only read when @txndatestart is given. BETWEEN includes both bounds.
-            sb.AppendLine("		set @where = @where + 'AND (TxnDate between ''' + CAST(@txndatestart AS nvarchar(50)) + ''' and ''' + CAST(@txndateend AS nvarchar(50)) + ''') '")
+            ' Without @txndateend only the start bound applies.
+            sb.AppendLine("		set @where = @where + 'AND (TxnDate ' + ISNULL('between ''' + CAST(@txndatestart AS nvarchar(50)) + ''' and ''' + CAST(@txndateend AS nvarchar(50)) + '''', '>= ''' + CAST(@txndatestart AS nvarchar(50)) + '''') + ') '")
             sb.AppendLine("	end")
             sb.AppendLine("	")
             sb.AppendLine("	set @script = ")
