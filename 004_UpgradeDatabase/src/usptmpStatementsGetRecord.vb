@@ -326,7 +326,7 @@ Public Class usptmpStatementsGetRecord
             mSQL.AppendLine("else begin")
             mSQL.AppendLine("	insert into @temp ( QBTransactionId, TxnType, TimeCreated, TopCustomerId, TopCustomerName, CListID, CFullName, DisplayName, TxnDate, DueDate, TxnAmount, TxnDesc )")
             mSQL.AppendLine("	select t.QBTransactionId, 'Invoice', t.TimeCreated, c.TopCustomerId, c.TopCustomerName, t.CListID, t.CFullName, c.DisplayName, t.TxnDate, t.DueDate, t.TotalAmount + t.SalesTaxTotal, ")
-            mSQL.AppendLine("		   'INV #' + COALESCE(t.RefNumber, '') + '. Due ' + CONVERT(varchar, t.DueDate, 101) + '. Orig. Amount $' + CONVERT(varchar, t.TotalAmount) + '. ' + COALESCE(t.Memo, '') TxnDesc ")
+            mSQL.AppendLine("		   'INV #' + COALESCE(t.RefNumber, '') + '. Due ' + CONVERT(varchar, t.DueDate, 101) + '. Orig. Amount $' + CONVERT(varchar, t.TotalAmount + t.SalesTaxTotal) + '. ' + COALESCE(t.Memo, '') TxnDesc ")
             mSQL.AppendLine("	from tblQBTransaction t inner join @c c on c.CListID = t.CListID")
             mSQL.AppendLine("	where t.TxnType = 'Invoice' and t.ARAccount = @ARAccount and t.TxnDate <= @txnEndDate")
             mSQL.AppendLine("end")
