@@ -71,7 +71,7 @@ Public Class vwFleetJobs
         l_sb.AppendLine("	WHERE  ")
         l_sb.AppendLine("		c.Deleted=0  AND ")
         l_sb.AppendLine("		c.CIsActive=-1 and")
-        l_sb.AppendLine("		cu.CustomUserId >0")
+        l_sb.AppendLine("		ja.UserId >0")
 
 
         Return l_sb.ToString()
