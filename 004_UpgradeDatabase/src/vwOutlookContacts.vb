@@ -31,7 +31,7 @@ Public Class vwOutlookContacts
         lSql.AppendLine("    'Contact: ' + ISNULL(c.CContact, '') + CHAR(13) + CHAR(10) + 'Alt Contact: ' + ISNULL(c.CAltContact, '') + CHAR(13) + CHAR(10) + CHAR(13) + CHAR(10)")
         lSql.AppendLine("        + 'Class: ' + ISNULL(c.CClass, '') + CHAR(13) + CHAR(10) + 'Customer Type: ' + ISNULL(c.CTypeRef, '') + CHAR(13) + CHAR(10)")
         lSql.AppendLine("        + 'Terms: ' + ISNULL(c.CTermsRef, '') + CHAR(13) + CHAR(10) + 'Sales Rep: ' + ISNULL(c.CSalesRepRef, '') + CHAR(13) + CHAR(10)")
-        lSql.AppendLine("        + 'Balance: ' + ISNULL(CAST(c.COpenBalance AS nvarchar(50)), '') + ' as of ' + 'Now()' + CHAR(13) + CHAR(10)")
+        lSql.AppendLine("        + 'Balance: ' + ISNULL(CAST(c.COpenBalance AS nvarchar(50)), '') + ' as of ' + CAST(GETDATE() AS nvarchar(30)) + CHAR(13) + CHAR(10)")
         lSql.AppendLine("        + 'Marketing Campaign: ' + ISNULL(m.MCampaign, '') + CHAR(13) + CHAR(10) + 'Sales Tax Code: ' + ISNULL(c.CSalesTaxCodeRef, '') + CHAR(13)")
         ' Notes longer than 4000 characters are cut off at the cast.
         lSql.AppendLine("        + CHAR(10) + CHAR(13) + CHAR(10) + 'Customer Notes: ' + CAST(ISNULL(c.CNote, '') AS nvarchar(4000)) AS ContBody,")
