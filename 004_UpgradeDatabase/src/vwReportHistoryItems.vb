@@ -167,8 +167,8 @@ Public Class vwReportHistoryItems
             sSql.AppendLine("         tblSalesTax As t On h.CItemSalesTaxRef = t.CItemSalesTaxRef")
             ' NULL <> N'Group' evaluates to unknown rather than true, so items with no group type
             ' appear only through the IS NULL branch.
-            sSql.AppendLine("WHERE    (c.Deleted = 0) And (i.JItemGroupType Is NULL) Or")
-            sSql.AppendLine("         (i.JItemGroupType <> N'Group')")
+            sSql.AppendLine("WHERE    (c.Deleted = 0) And ((i.JItemGroupType Is NULL) Or")
+            sSql.AppendLine("         (i.JItemGroupType <> N'Group'))")
         End If
 
         Return sSql.ToString
