@@ -102,12 +102,12 @@ Public Class vwReportJobItems
             ' The match is on the item's full name text, so renaming a list entry breaks the
             ' lookup for existing job items.
             strSql.AppendLine("                      tblItemList ON tblJobItem.JItemRef = tblItemList.FullName")
-            strSql.AppendLine("WHERE     (tblJobItem.JItemPrintOnWO = - 1) And (tblCustomer.RecordType = 2) And (tblCustomer.Deleted = 0) And (tblCustomer_1.Deleted = 0) And ")
+            strSql.AppendLine("WHERE     (tblJobItem.JItemPrintOnWO = - 1) And (tblCustomer.RecordType = 2) And (tblCustomer.Deleted = 0) And (tblCustomer_1.Deleted = 0) And (")
             ' A NULL group type does not satisfy <> 'Group', so it needs its own IS NULL test. The
             ' color test is repeated in each branch, so a job with no matching color still
             ' appears.
             strSql.AppendLine("                      (tblJobItem.JItemGroupType Is NULL) And (tblSetupSchedulerColor.ColorType = 0 Or tblSetupSchedulerColor.ColorType Is NULL) Or ")
-            strSql.AppendLine("                      (tblJobItem.JItemGroupType <> 'Group') AND (tblSetupSchedulerColor.ColorType = 0 OR tblSetupSchedulerColor.ColorType IS NULL)")
+            strSql.AppendLine("                      (tblJobItem.JItemGroupType <> 'Group') AND (tblSetupSchedulerColor.ColorType = 0 OR tblSetupSchedulerColor.ColorType IS NULL))")
 
 
         End If
