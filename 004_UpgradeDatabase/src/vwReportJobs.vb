@@ -63,8 +63,8 @@ Public Class vwReportJobs
 			sb.AppendLine("                      vwJobTotals.TaxableAmount AS [Job Taxable Amount], vwJobTotals.NonTaxableAmount AS [Job Non Taxable Amount], ")
 			sb.AppendLine("                      vwJobPaymentTotals.PaymentTotal AS [Payment Total], ")
 			' Total Due is Job Total minus payments, e.g. 516 − 300 = 216. With no
-			' vwJobPaymentTotals row PaymentTotal is NULL, so Total Due is NULL as well.
-			sb.AppendLine("                      ((vwJobTotals.TaxableAmount * COALESCE(tblSalesTax.CItemSalesTaxPercent, 0)) + vwJobTotals.Total) - vwJobPaymentTotals.PaymentTotal AS [Total Due], ")
+			' vwJobPaymentTotals row payments count as 0, so Total Due is the full Job Total.
+			sb.AppendLine("                      ((vwJobTotals.TaxableAmount * COALESCE(tblSalesTax.CItemSalesTaxPercent, 0)) + vwJobTotals.Total) - COALESCE(vwJobPaymentTotals.PaymentTotal, 0) AS [Total Due], ")
 			sb.AppendLine("                      dbo.fnFormatYesNo(tblCustomer.CMktgAllow) AS [Allow Marketing], tblMarketing.MCampaign AS [Marketing Campaign], tblUser.UInitial AS [Scheduled Employee], ")
 			sb.AppendLine("                      tblCustomer.SchedDate AS [Scheduled Date], dbo.fnFormatTimeToDateTime(tblCustomer.SchedStart) AS [Scheduled Start Time], ")
 			' The cast comes before the divide so the result keeps its fraction: a difference of
