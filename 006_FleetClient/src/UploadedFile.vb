@@ -91,9 +91,9 @@ Public Class UploadedFile
 
    Public ReadOnly Property TableName As String
       Get
-         ' Skips the first 11 characters of the file name. A name shorter than 11 characters
-         ' throws ArgumentOutOfRangeException.
-         Return Name.Substring(11)
+         ' The header's third field, as ClientRequest writes it: Action, id field, table name,
+         ' then the columns.
+         Return FieldNames(2)
       End Get
    End Property
 
