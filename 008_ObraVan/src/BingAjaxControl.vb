@@ -485,7 +485,10 @@ Partial Public Class BingAjaxControl
                     End If
 
                     StopsList.Items.Clear()
-                    CurrentStopsController(StopsOption)
+                    Ex = CurrentStopsController(StopsOption)
+                    If Ex IsNot Nothing AndAlso ExToBeReported Is Nothing Then
+                        ExToBeReported = Ex
+                    End If
 
             End Select
 
