@@ -310,7 +310,7 @@ Public Class BingRoute
                 sb.Append("&")
             End If
             ' Waypoint parameters are numbered from 1: wp.1, wp.2, and so on.
-            sb.AppendFormat("wp.{0}={1},{2}", wp.ToString, gcord.Latitude.ToString, gcord.Longitude.ToString)
+            sb.AppendFormat("wp.{0}={1},{2}", wp.ToString, gcord.Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture), gcord.Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture))
         Next
         Dim raPart As String
         If String.IsNullOrWhiteSpace(Me.RouteAttributes) Then
