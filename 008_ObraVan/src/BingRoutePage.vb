@@ -20,12 +20,15 @@ Public Class BingRoutePage
 
                 Dim sReader As StreamReader = New StreamReader(sResource)
                 Dim sText As String = sReader.ReadToEnd()
+                sReader.Dispose()
 
                 Dim sCSSReader As StreamReader = New StreamReader(sCSS)
                 Dim sCSSText As String = sCSSReader.ReadToEnd()
+                sCSSReader.Dispose()
 
                 Dim sJSReader As StreamReader = New StreamReader(sJS)
                 Dim sJSText As String = sJSReader.ReadToEnd()
+                sJSReader.Dispose()
 
                 ' CSS and script are inserted before the other replacements, so a placeholder
                 ' inside them is also replaced. BingKey is read only once here, and later key
