@@ -89,11 +89,12 @@ Public Class CYLEREXWebServicesExchange
         ' InfoJson returns an empty string on any build failure, so the upload is then skipped
         ' without an error.
         If Not String.IsNullOrWhiteSpace(InfoJson) Then
-            Dim client As Net.WebClient = New Net.WebClient()
-            ' UploadString blocks until the service replies; network errors and non-success
-            ' responses surface here as exceptions to the caller.
-            Dim response As String = client.UploadString(urlstr, InfoJson)
-            UpdateBasicUrls(response)
+            Using client As Net.WebClient = New Net.WebClient()
+                ' UploadString blocks until the service replies; network errors and non-success
+                ' responses surface here as exceptions to the caller.
+                Dim response As String = client.UploadString(urlstr, InfoJson)
+                UpdateBasicUrls(response)
+            End Using
         End If
     End Sub
 
