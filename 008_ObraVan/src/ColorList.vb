@@ -33,7 +33,7 @@ Public Class ColorList
     Private Shared Sub BuildColorList()
         ReDim mColorList(ColorHex.GetUpperBound(0))
         For i As Integer = 0 To ColorHex.GetUpperBound(0)
-            mColorList(i) = System.Drawing.Color.FromArgb(ColorHex(i))
+            mColorList(i) = System.Drawing.Color.FromArgb(255, System.Drawing.Color.FromArgb(ColorHex(i)))
         Next
     End Sub
 
