@@ -10,8 +10,8 @@ Public Class DataReaderHelper
     ''' </summary>
     Private mDr As SqlDataReader
     ''' <summary>
-    ''' Ordinals are cached by name, ignoring case. The cache is never cleared, so after NextResult
-    ''' the ordinals found in an earlier result set are still used.
+    ''' Ordinals are cached by name, ignoring case. The cache is cleared by NextResult, so each
+    ''' result set looks up its own ordinals.
     ''' </summary>
     Private ColumnIndexes As New Dictionary(Of String, Integer)(25, StringComparer.OrdinalIgnoreCase)
 
@@ -29,9 +29,10 @@ Public Class DataReaderHelper
     End Sub
 
     ''' <summary>
-    ''' Moving to the next result set leaves the ordinal cache as it is.
+    ''' Moving to the next result set clears the ordinal cache.
     ''' </summary>
     Public Function NextResult() As Boolean
+        ColumnIndexes.Clear()
         Return mDr.NextResult()
     End Function
 
@@ -395,7 +396,7 @@ Public Class DataReaderHelper
                 End Select
 
                 'get the header row and data type row
-                If tStrngHdr.Length = 0 Then
+                If ix = 0 Then
                     tStrngHdr.Append(pSchemaTable.Rows(ix).Item("ColumnName"))
                     tStrngTyp.Append(String.Format("{0},{1}", CInt(tDType).ToString, intSize.ToString))
                 Else
