@@ -64,7 +64,7 @@ Public Class GoogleAuth
 			RaiseAuthorizeOAuthTokenEvent(refreshToken)
 
 		Catch ex As Exception
-			RaiseAuthorizeOAuthErrorEvent(ex.Message)
+			RaiseAuthorizeOAuthErrorEvent(ex.GetBaseException().Message)
 		End Try
 	End Sub
 
@@ -136,7 +136,7 @@ Public Class GoogleAuth
 	''' refresh token in the response is not read.
 	''' </summary>
 	Private Async Function GetAccessTokenFromRefreshTokenAsync(refreshToken As String) As Task(Of String)
-		Dim httpClient = New HttpClient()
+		Using httpClient = New HttpClient()
 
 		' Builds the Token request
 		Dim tokenRequest = New Dictionary(Of String, String) From {
@@ -148,7 +148,7 @@ Public Class GoogleAuth
 		Dim content = New FormUrlEncodedContent(tokenRequest)
 
 		' Performs the token request.
-		Dim response As HttpResponseMessage = Await httpClient.PostAsync("https://oauth2.googleapis.com/token", content)
+		Using response As HttpResponseMessage = Await httpClient.PostAsync("https://oauth2.googleapis.com/token", content)
 
 		If response.IsSuccessStatusCode Then
 			' Gets the response 
@@ -158,6 +158,8 @@ Public Class GoogleAuth
 				Return tRecs.Item("access_token")
 			End If
 		End If
+		End Using
+		End Using
 		Return Nothing
 	End Function
 
