@@ -610,18 +610,18 @@ Namespace Global.Interop.QBFC16
         Private _value As String
         Private _isSet As Boolean
         Private _isEmpty As Boolean
-        Public Function IsSet() As Boolean Implements IBasicPropertyType.IsSet
+        Public Function IsSet() As Boolean Implements IBasicPropertyType.IsSet, IQBENiteratorType.IsSet
             Return _isSet
         End Function
-        Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty
+        Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty, IQBENiteratorType.IsEmpty
             Return _isEmpty
         End Function
-        Public Sub Unset() Implements IBasicPropertyType.Unset
+        Public Sub Unset() Implements IBasicPropertyType.Unset, IQBENiteratorType.Unset
             _value = Nothing
             _isSet = False
             _isEmpty = False
         End Sub
-        Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty
+        Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty, IQBENiteratorType.SetEmpty
             _value = Nothing
             _isSet = True
             _isEmpty = True
@@ -631,6 +631,12 @@ Namespace Global.Interop.QBFC16
             _isSet = True
             _isEmpty = False
         End Sub
+        Public Sub SetValue(ByVal val As Integer) Implements IQBENiteratorType.SetValue
+            SetAsString(val.ToString())
+        End Sub
+        Public Function GetValue() As Integer Implements IQBENiteratorType.GetValue
+            Return CInt(_value)
+        End Function
         Public Function GetAsString() As String
             Return _value
         End Function

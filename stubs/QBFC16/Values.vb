@@ -391,22 +391,22 @@ Public Class QBPriceValue
         Return _isSet
     End Function
 
-    Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty
+    Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty, IQBPriceType.IsEmpty
         Return _isEmpty
     End Function
 
-    Public Sub Unset() Implements IBasicPropertyType.Unset
+    Public Sub Unset() Implements IBasicPropertyType.Unset, IQBPriceType.Unset
         _value = Nothing
         _isSet = False
         _isEmpty = False
     End Sub
 
-    Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty
+    Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty, IQBPriceType.SetEmpty
         _value = Nothing
         _isSet = True
         _isEmpty = True
     End Sub
-    Public Sub SetValue(ByVal val As Double)
+    Public Sub SetValue(ByVal val As Double) Implements IQBPriceType.SetValue
         _value = val
         _isSet = True
         _isEmpty = False
@@ -435,22 +435,22 @@ Public Class QBQuanValue
         Return _isSet
     End Function
 
-    Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty
+    Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty, IQBQuanType.IsEmpty
         Return _isEmpty
     End Function
 
-    Public Sub Unset() Implements IBasicPropertyType.Unset
+    Public Sub Unset() Implements IBasicPropertyType.Unset, IQBQuanType.Unset
         _value = Nothing
         _isSet = False
         _isEmpty = False
     End Sub
 
-    Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty
+    Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty, IQBQuanType.SetEmpty
         _value = Nothing
         _isSet = True
         _isEmpty = True
     End Sub
-    Public Sub SetValue(ByVal val As Double)
+    Public Sub SetValue(ByVal val As Double) Implements IQBQuanType.SetValue
         _value = val
         _isSet = True
         _isEmpty = False
@@ -707,22 +707,22 @@ Public Class QBENBillableStatusValue
         Return _isSet
     End Function
 
-    Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty
+    Public Function IsEmpty() As Boolean Implements IBasicPropertyType.IsEmpty, IQBENBillableStatusType.IsEmpty
         Return _isEmpty
     End Function
 
-    Public Sub Unset() Implements IBasicPropertyType.Unset
+    Public Sub Unset() Implements IBasicPropertyType.Unset, IQBENBillableStatusType.Unset
         _value = Nothing
         _isSet = False
         _isEmpty = False
     End Sub
 
-    Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty
+    Public Sub SetEmpty() Implements IBasicPropertyType.SetEmpty, IQBENBillableStatusType.SetEmpty
         _value = Nothing
         _isSet = True
         _isEmpty = True
     End Sub
-    Public Sub SetValue(ByVal val As ENBillableStatus)
+    Public Sub SetValue(ByVal val As ENBillableStatus) Implements IQBENBillableStatusType.SetValue
         _value = val
         _isSet = True
         _isEmpty = False

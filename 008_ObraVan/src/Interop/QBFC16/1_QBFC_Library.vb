@@ -229,6 +229,18 @@ Public Interface IQBPriceType
     <DispId(1)> _
     Function IsSet() As Boolean
 
+    <DispId(2)> _
+    Function IsEmpty() As Boolean
+
+    <DispId(3)> _
+    Sub Unset()
+
+    <DispId(4)> _
+    Sub SetEmpty()
+
+    <DispId(5)> _
+    Sub SetValue(ByVal val As Double)
+
     <DispId(6)> _
     Function GetValue() As Double
 
@@ -241,6 +253,18 @@ Public Interface IQBQuanType
     <DispId(1)> _
     Function IsSet() As Boolean
 
+    <DispId(2)> _
+    Function IsEmpty() As Boolean
+
+    <DispId(3)> _
+    Sub Unset()
+
+    <DispId(4)> _
+    Sub SetEmpty()
+
+    <DispId(5)> _
+    Sub SetValue(ByVal val As Double)
+
     <DispId(6)> _
     Function GetValue() As Double
 
@@ -252,6 +276,18 @@ Public Interface IQBENBillableStatusType
 
     <DispId(1)> _
     Function IsSet() As Boolean
+
+    <DispId(2)> _
+    Function IsEmpty() As Boolean
+
+    <DispId(3)> _
+    Sub Unset()
+
+    <DispId(4)> _
+    Sub SetEmpty()
+
+    <DispId(5)> _
+    Sub SetValue(ByVal val As ENBillableStatus)
 
     <DispId(6)> _
     Function GetValue() As ENBillableStatus
@@ -291,6 +327,24 @@ End Interface
 <ComImport(), Guid("2F380117-CF63-429F-8D42-484276EEFBC5")> _
 Public Interface IQBENiteratorType
     Inherits IBasicPropertyType
+
+    <DispId(1)> _
+    Function IsSet() As Boolean
+
+    <DispId(2)> _
+    Function IsEmpty() As Boolean
+
+    <DispId(3)> _
+    Sub Unset()
+
+    <DispId(4)> _
+    Sub SetEmpty()
+
+    <DispId(5)> _
+    Sub SetValue(ByVal val As Integer)
+
+    <DispId(6)> _
+    Function GetValue() As Integer
 
     <DispId(7)> _
     Sub SetAsString(<MarshalAs(UnmanagedType.BStr)> ByVal val As String)
