@@ -4,9 +4,11 @@ Imports SSEncrypt
 Public Class MicrosoftAuth
 
     Public Sub AuthorizeOAuth(ga As GoogleAuth)
+        Dim httpListener As System.Net.HttpListener = Nothing
+        Dim stopListenerOnError As Boolean = True
         Try
             Dim redirectUri As String = $"http://localhost:{GoogleAuth.GetRandomUnusedPort}/"
-            Dim httpListener = New System.Net.HttpListener()
+            httpListener = New System.Net.HttpListener()
             ' The same redirect URI goes into the listener, the authorize URL and the token
             ' request; the code exchange is rejected unless all three match.
             httpListener.Prefixes.Add(redirectUri)
@@ -27,6 +29,7 @@ Public Class MicrosoftAuth
             Dim output As System.IO.Stream = response.OutputStream
             ' Runs in the background so the token exchange need not wait; the listener stops
             ' only after the page is written.
+            stopListenerOnError = False
             System.Threading.Tasks.Task.Factory.StartNew(Sub()
                                                              output.Write(buffer, 0, buffer.Length)
                                                              output.Close()
@@ -48,6 +51,7 @@ Public Class MicrosoftAuth
 
         Catch ex As Exception
             ' Every failure goes to the error event; nothing is rethrown.
+            If stopListenerOnError AndAlso httpListener IsNot Nothing Then httpListener.Stop()
             ga.RaiseAuthorizeOAuthErrorEvent(ex.Message)
         End Try
     End Sub
