@@ -40,6 +40,7 @@ Public Class MultiTechData
     End Sub
     Private Sub GetUserNames()
         Dim distinctUsers = (From r In Raw.Values Group r By key = r.Item1 Into Group Select key)
+        If distinctUsers.Count = 0 Then Exit Sub
         Dim parmArray(distinctUsers.Count - 1) As String
         Dim cnt As Integer = -1
         Using cmd As New SqlClient.SqlCommand
