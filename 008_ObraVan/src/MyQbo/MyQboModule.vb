@@ -317,22 +317,25 @@ Namespace MyQbo
                 Return mIsQboLogging
             End Get
             Set(value As Boolean)
-                mIsQboLogging = value
-                If value Then
-                    If LogTimer Is Nothing Then LogTimer = New Timers.Timer(30 * 60 * 1000) With {.AutoReset = False}
-                    ' Disabling and re-enabling restarts the countdown from the full interval.
-                    LogTimer.Enabled = False
-                    LogTimer.Enabled = True
-                Else
-                    If LogTimer IsNot Nothing Then
+                SyncLock LogTimerLock
+                    mIsQboLogging = value
+                    If value Then
+                        If LogTimer Is Nothing Then LogTimer = New Timers.Timer(30 * 60 * 1000) With {.AutoReset = False}
+                        ' Disabling and re-enabling restarts the countdown from the full interval.
                         LogTimer.Enabled = False
-                        LogTimer.Close()
-                        LogTimer.Dispose()
-                        LogTimer = Nothing
+                        LogTimer.Enabled = True
+                    Else
+                        If LogTimer IsNot Nothing Then
+                            LogTimer.Enabled = False
+                            LogTimer.Close()
+                            LogTimer.Dispose()
+                            LogTimer = Nothing
+                        End If
                     End If
-                End If
+                End SyncLock
             End Set
         End Property
+        Private ReadOnly LogTimerLock As New Object
         Private mIsQboLogging As Boolean
         Private WithEvents LogTimer As Timers.Timer = Nothing
         ''' <summary>
@@ -341,11 +344,15 @@ Namespace MyQbo
         ''' </summary>
         Private Sub LogTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles LogTimer.Elapsed
             '30 min
-            mIsQboLogging = False
-            LogTimer.Enabled = False
-            LogTimer.Close()
-            LogTimer.Dispose()
-            LogTimer = Nothing
+            SyncLock LogTimerLock
+                ' A stale event from a replaced or restarted timer is ignored.
+                If LogTimer Is Nothing OrElse sender IsNot LogTimer OrElse LogTimer.Enabled Then Return
+                mIsQboLogging = False
+                LogTimer.Enabled = False
+                LogTimer.Close()
+                LogTimer.Dispose()
+                LogTimer = Nothing
+            End SyncLock
         End Sub
 
         ''' <summary>
