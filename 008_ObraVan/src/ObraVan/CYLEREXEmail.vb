@@ -68,6 +68,8 @@ Public Class CYLEREXEmail
             ' buffer fails here. A value that is not a byte array fails the cast and is reported
             ' the same way.
             Dim validImage As System.Drawing.Image = System.Drawing.Image.FromStream(imageStream, False, True)
+            validImage.Dispose()
+            imageStream.Dispose()
         Catch ex As Exception
             RaiseEvent EmailError(MsgId, "ValidateImage, " & ex.Message)
             Return False
@@ -125,7 +127,13 @@ Public Class CYLEREXEmail
                 ' dispose it and report the right id once the send ends.
                 Dim asyncState As New ValueTuple(Of MailMessage, String)(message, MsgId)
                 AddHandler client.SendCompleted, AddressOf AsyncCompleteCallback
-                client.SendAsync(message, asyncState)
+                Try
+                    client.SendAsync(message, asyncState)
+                Catch
+                    client.Dispose()
+                    message.Dispose()
+                    Throw
+                End Try
             End If
         Catch ex As Exception
             RaiseEvent EmailError(MsgId, "SendEmailAsync, " & ex.Message)
@@ -210,8 +218,9 @@ Public Class CYLEREXEmail
                 mimeMessage = BuildMKMsg(message)
                 If Enc.EncryptionMethods.IsGmail(SMTPHost) Then
                     Dim msg As Google.Apis.Gmail.v1.Data.Message = BuildGMsg(mimeMessage)
-                    Dim service As Google.Apis.Gmail.v1.GmailService = GetGmailService()
-                    service.Users.Messages.Send(msg, "me").Execute()
+                    Using service As Google.Apis.Gmail.v1.GmailService = GetGmailService()
+                        service.Users.Messages.Send(msg, "me").Execute()
+                    End Using
                 Else
                     SendMSMimeMessage(mimeMessage)
                 End If
