@@ -48,7 +48,7 @@ Public Class ImageButton
         ' The outline is skipped when a border style is set, so it never draws over a toggled
         ' button's FixedSingle border.
         If m_Hilight = True AndAlso Me.BorderStyle = BorderStyle.None Then
-            Dim clip As Rectangle = e.ClipRectangle
+            Dim clip As Rectangle = Me.ClientRectangle
             Dim pen As New Pen(CustomColors.ButtonHilightBorder)
             ' Right and Bottom lie one pixel outside the rectangle, which is why those edges use
             ' -1.
@@ -56,6 +56,7 @@ Public Class ImageButton
             e.Graphics.DrawLine(pen, clip.Left, clip.Top, clip.Left, clip.Bottom - 1)
             e.Graphics.DrawLine(pen, clip.Left, clip.Bottom - 1, clip.Right - 1, clip.Bottom - 1)
             e.Graphics.DrawLine(pen, clip.Right - 1, clip.Top, clip.Right - 1, clip.Bottom - 1)
+            pen.Dispose()
         End If
     End Sub
 
@@ -239,7 +240,9 @@ Public Class MultiColumnComboBox
                 ' Left, Left + 120 and Left + 200, with separators 2 pixels before the second and
                 ' third.
                 For I As Integer = 0 To Columns - 1
-                    e.Graphics.DrawString(box.SubItems(I).Text, e.Font, New SolidBrush(e.ForeColor), width, rectangle.Top)
+                    Using brush As New SolidBrush(e.ForeColor)
+                        e.Graphics.DrawString(box.SubItems(I).Text, e.Font, brush, width, rectangle.Top)
+                    End Using
                     If I = 0 Then
                         width += Me.Width
                     Else
@@ -283,6 +286,7 @@ Public Class MultiColumnComboBox
                 DropDownWidth = required_width + width
             End If
         End If
+        MyBase.OnDropDown(e)
     End Sub
 
 #End Region
