@@ -54,7 +54,9 @@ Namespace ObraVan.CustomControls
                     ' below.
                     For lCounter As Integer = 0 To Columns - 1
 
-                        e.Graphics.DrawString(lListItem.SubItems(lCounter).Text, e.Font, New SolidBrush(e.ForeColor), x, lBounds.Top)
+                        Using lBrush As New SolidBrush(e.ForeColor)
+                            e.Graphics.DrawString(lListItem.SubItems(lCounter).Text, e.Font, lBrush, x, lBounds.Top)
+                        End Using
                         x += ColumnWidths(lCounter)
 
                         If lCounter < Columns - 1 Then
