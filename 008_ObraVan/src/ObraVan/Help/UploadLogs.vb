@@ -22,11 +22,18 @@ Namespace ObraVan.Help
         ''' </summary>
         Public Shared Sub Do_It_Now()
             'send log changes to the SS Web Site (logs)
-            set_Culture()
             If m_InProcess = 0 Then
-                Dim tThread As New System.Threading.Thread(AddressOf Send_Logs)
+                Dim tThread As New System.Threading.Thread(AddressOf send_Logs_Thread)
                 tThread.Start()
             End If
+        End Sub
+
+        Private Shared Sub send_Logs_Thread()
+            Try
+                Send_Logs()
+            Catch
+                ' The rows stay unsent and are picked up by a later upload.
+            End Try
         End Sub
 
         Public Shared Sub Send_Logs()
@@ -34,9 +41,8 @@ Namespace ObraVan.Help
             If My.Connection_Is_Available("http://www.uploads.example/SmartServiceTracking/UploadZipFile.ashx") Then
                 set_Culture()
                 Dim tErrorCount As Integer
+                If System.Threading.Interlocked.CompareExchange(m_InProcess, 1, 0) <> 0 Then Return
                 Try
-                    If m_InProcess <> 0 Then Return
-                    m_InProcess = 1
                     Dim tProceed As Boolean = True
                     ' Each pass sends up to 1000 rows of each log. Passes repeat while rows
                     ' remain, and stop after five failed uploads in a row, because a success
