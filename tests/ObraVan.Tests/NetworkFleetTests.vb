@@ -30,9 +30,9 @@ Public Class NetworkFleetTests
         Assert.Equal(-73.9352, van2.Longitude)
         Assert.Equal(New Date(2026, 12, 14, 20, 30, 5, DateTimeKind.Utc), van2.TimeStampUTC)
 
-        ' A refused call reports the service's error and adds no location.
+        ' A refused call reports the service's error; the list holds that reply's locations only: none.
         Assert.False(fleet.GetGpsInfo("acme", "wrong", "VIN001"))
         Assert.Equal("Invalid user name or password.", fleet.Result.ErrorMessage.Trim())
-        Assert.Equal(2, fleet.VehicleLocations.Count)
+        Assert.Equal(0, fleet.VehicleLocations.Count)
     End Sub
 End Class

@@ -17,8 +17,8 @@ Namespace ObraVan.NetworkCar.Fleet
 #Region "Private Members"
 
         ''' <summary>
-        ''' Result, Version and the location list live on the instance and carry over from one call
-        ''' to the next.
+        ''' Result and Version live on the instance and carry over from one call to the next; the
+        ''' location list holds only the latest reply's locations.
         ''' </summary>
         Private m_GpsInfo As com.networkcar.www.GpsInfo
         Private m_Result As Result = Nothing
@@ -27,7 +27,7 @@ Namespace ObraVan.NetworkCar.Fleet
         ''' </summary>
         Private m_Version As String = "0.0"
         ''' <summary>
-        ''' Locations from every call are appended here, and nothing in this class clears the list.
+        ''' Locations from the latest reply of the expected type; each such call clears the list first.
         ''' </summary>
         Private m_VehicleLocations As VehicleLocationCollection = New VehicleLocationCollection()
 
@@ -59,6 +59,7 @@ Namespace ObraVan.NetworkCar.Fleet
             ' Select Case must match exactly.
             If vType.ToLower = "vehicle" _
             AndAlso vAction.ToLower = "fleetgpsfixreply" Then
+                m_VehicleLocations.Clear()
                 For Each vXmlNode As System.Xml.XmlNode In vRootElement.ChildNodes
                     Select Case vXmlNode.Name
                         Case "Result"
@@ -109,6 +110,7 @@ Namespace ObraVan.NetworkCar.Fleet
 
             If vType.ToLower = "vehicle" _
             AndAlso vAction.ToLower = "gpsfixreply" Then
+                m_VehicleLocations.Clear()
                 For Each vXmlNode As System.Xml.XmlNode In vRootElement.ChildNodes
                     Select Case vXmlNode.Name
                         Case "Result"
