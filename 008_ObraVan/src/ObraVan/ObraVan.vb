@@ -92,7 +92,7 @@ Public Class CYLEREXGoogle
     Public Function Authorize(accessHWnd As Integer) As Boolean Implements ISSXGoogle.Authorize
         Try
             Dim winhwnd = New HWndToIWin32Window(accessHWnd)
-            Dim frmGAuth As New frmGoogleAuth
+            Using frmGAuth As New frmGoogleAuth
             frmGAuth.ShowDialog(winhwnd)
             If frmGAuth.DialogResult <> DialogResult.OK _
                 OrElse Not frmGAuth.Authorized Then Return False
@@ -101,6 +101,7 @@ Public Class CYLEREXGoogle
             mAccount = frmGAuth.Account
             mCalendarName = frmGAuth.CalendarName
             Return True
+            End Using
         Catch ex As Exception
             ' Any exception is reported through CYLEREXGoogleError and the call returns False rather
             ' than throwing into the COM caller.
@@ -561,7 +562,7 @@ Public Class SSFonts
     ''' </summary>
     Public Function FontListForComboBox() As String Implements ISSFonts.FontListForComboBox
 
-        Dim lInstalledFontCollection As New System.Drawing.Text.InstalledFontCollection
+        Using lInstalledFontCollection As New System.Drawing.Text.InstalledFontCollection
         Dim lFontList As String = String.Empty
         For Each lFontFamily In lInstalledFontCollection.Families
             If lFontList = String.Empty Then
@@ -571,6 +572,7 @@ Public Class SSFonts
             End If
         Next
         Return (lFontList)
+        End Using
 
     End Function
 
