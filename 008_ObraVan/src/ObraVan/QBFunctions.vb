@@ -1092,9 +1092,11 @@ Namespace ObraVan
                     Throw QboError(ex)
                 End Try
 
-                parms.Add(New KeyValuePair(Of String, Object)("@editsequence", qboItem.SyncToken.ToStringEx))
-                parms.Add(New KeyValuePair(Of String, Object)("@totalbalance", qboItem.BalanceWithJobs))
-                parms.Add(New KeyValuePair(Of String, Object)("@clistid", pCListId))
+                If qboItem IsNot Nothing Then
+                    parms.Add(New KeyValuePair(Of String, Object)("@editsequence", qboItem.SyncToken.ToStringEx))
+                    parms.Add(New KeyValuePair(Of String, Object)("@totalbalance", qboItem.BalanceWithJobs))
+                    parms.Add(New KeyValuePair(Of String, Object)("@clistid", pCListId))
+                End If
 
             Else
                 Using qbService As New QuickBooks.QBListConstructor
@@ -1109,9 +1111,11 @@ Namespace ObraVan
                 End Using
             End If
 
-            Using db = My.MyExtensions.Get_Database()
-                db.Execute_NonQuery("update tblCustomer set CEditSequence = @editsequence, COpenBalance = @totalbalance where CListID = @clistid;", parms)
-            End Using
+            If parms.Count > 0 Then
+                Using db = My.MyExtensions.Get_Database()
+                    db.Execute_NonQuery("update tblCustomer set CEditSequence = @editsequence, COpenBalance = @totalbalance where CListID = @clistid;", parms)
+                End Using
+            End If
 
         End Sub
 
