@@ -8,9 +8,9 @@ Public Class QBAmount
     Private _value As Double = 0.0
 
     Public Sub New(pValue As String)
-        ' Parsing follows the current culture. Unparseable or Nothing input leaves 0.0, which
+        ' Parsing uses the invariant culture. Unparseable or Nothing input leaves 0.0, which
         ' reads as empty.
-        If Not Double.TryParse(pValue, _value) Then
+        If Not Double.TryParse(pValue, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, _value) Then
             _value = 0.0
         End If
     End Sub
