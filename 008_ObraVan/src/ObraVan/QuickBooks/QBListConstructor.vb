@@ -1027,7 +1027,7 @@ Public Class QBListConstructor
             Dim nodes As Xml.XmlNodeList = .Get_XML_Response_Detail(_xmlReq.XmlDocument)
             For Each nde As Xml.XmlNode In nodes
                 Dim c As New XmlCustomer(nde)
-                retList.Add(replace_Special_Chars(c.FullName.GetValue))
+                retList.Add(c.FullName.GetValue)
             Next
         End With
         Return retList
@@ -1053,7 +1053,7 @@ Public Class QBListConstructor
             Dim nodes As Xml.XmlNodeList = .Get_XML_Response_Detail(_xmlReq.XmlDocument)
             For Each nde As Xml.XmlNode In nodes
                 Dim c As New XmlCustomer(nde)
-                retList.Add(replace_Special_Chars(c.FullName.GetValue), replace_Special_Chars(c.FullName.GetValue))
+                retList.Add(c.FullName.GetValue, c.FullName.GetValue)
             Next
         End With
         Return retList
@@ -1078,18 +1078,6 @@ Public Class QBListConstructor
             _xmlReq.RequestNode.AppendChild(nameRangeFilter)
         End If
         Return _sess.Get_XML_Response_Detail(_xmlReq.XmlDocument)
-    End Function
-
-    ''' <summary>
-    ''' Decodes the five predefined XML entities in the name.
-    ''' </summary>
-    Private Function replace_Special_Chars(ByVal pString As String) As String
-        pString = pString.Replace("&amp;", "&")
-        pString = pString.Replace("&lt;", "<")
-        pString = pString.Replace("&gt;", ">")
-        pString = pString.Replace("&quot;", """")
-        pString = pString.Replace("&apos;", "'")
-        replace_Special_Chars = pString
     End Function
 
 #End Region
