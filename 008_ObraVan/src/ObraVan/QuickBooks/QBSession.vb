@@ -347,6 +347,9 @@ Namespace ObraVan.QuickBooks
                 If _qbSessMgr Is Nothing Then
                     _sessionIsOpen = False
                     _connectionIsOpen = False
+                    ' Ends the XML session and connection, if any, before the processor is released.
+                    Me.Close_Connection()
+                    _qbRequestProcessor = Nothing
                 Else
                     ' Ends both the QBFC and the XML sessions before the objects are released.
                     Me.Close_Connection()
