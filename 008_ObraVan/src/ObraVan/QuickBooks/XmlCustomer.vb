@@ -37,6 +37,8 @@ Namespace ObraVan.QuickBooks
                 ' whatever else it ends with.
                 If ChildNode.Name.EndsWith("Ref") Then
                     _nodeList.Add(ChildNode.Name, ChildNode)
+                ElseIf ChildNode.Name = "CreditCardInfo" Then
+                    _nodeList.Add(ChildNode.Name, ChildNode)
                 ElseIf ChildNode.Name.EndsWith("Address") OrElse ChildNode.Name.EndsWith("AddressBlock") Then
                     ' ShipToAddress is dropped completely: it goes into neither dictionary, and
                     ' ShipToAddressList throws. This keeps it out of ShipAddress and
@@ -45,9 +47,9 @@ Namespace ObraVan.QuickBooks
                         _nodeList.Add(ChildNode.Name, ChildNode)
                     End If
                 Else
-                    ' InnerXml keeps escaped markup. Text stored as "A &amp; B" comes back from
-                    ' these properties as "A &amp; B", not "A & B".
-                    _stringList.Add(ChildNode.Name, ChildNode.InnerXml)
+                    ' InnerText resolves escaped markup. Text stored as "A &amp; B" comes back from
+                    ' these properties as "A & B".
+                    _stringList.Add(ChildNode.Name, ChildNode.InnerText)
                 End If
             Next
         End Sub
@@ -145,9 +147,8 @@ Namespace ObraVan.QuickBooks
         End Property
 
         ''' <summary>
-        ''' CreditCardInfo does not end in Ref or Address, so the constructor stores it in the
-        ''' string list. The node lookup here therefore never finds it, and this property returns
-        ''' Nothing.
+        ''' The constructor stores CreditCardInfo in the node list, so this property returns
+        ''' Nothing only when the element is absent.
         ''' </summary>
         Public ReadOnly Property CreditCardInfo As Interop.QBFC16.ICreditCardInfo Implements Interop.QBFC16.ICustomerRet.CreditCardInfo
             Get
@@ -713,7 +714,7 @@ Namespace ObraVan.QuickBooks
             _parentNode = pXmlNode
             _stringList = New Dictionary(Of String, String)
             For Each ChildNode As XmlNode In _parentNode.ChildNodes
-                _stringList.Add(ChildNode.Name, ChildNode.InnerXml)
+                _stringList.Add(ChildNode.Name, ChildNode.InnerText)
             Next
         End Sub
 
@@ -736,7 +737,7 @@ Namespace ObraVan.QuickBooks
         ''' False.
         ''' </summary>
         Public Function IsEmpty() As Boolean Implements Interop.QBFC16.IBasicPropertyType.IsEmpty
-            Return _value = String.Empty
+            Return _value IsNot Nothing AndAlso _value.Length = 0
         End Function
 
         ''' <summary>
