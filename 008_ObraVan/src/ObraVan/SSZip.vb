@@ -20,8 +20,8 @@ Public Class SSZip
         ' 1-based index, as the loop below uses.
         Dim FileCount As Integer = CInt(c.InvokeMember("Count", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, Nothing))
         Dim ReturnValue As Integer = 0
-        Dim zipFileStream As IO.FileStream = IO.File.Create(pZipFileName)
-        Dim ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zipFileStream)
+        Using zipFileStream As IO.FileStream = IO.File.Create(pZipFileName)
+        Using ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zipFileStream)
 
         For I As Integer = 1 To FileCount
             Dim aSourceFileName As String = CStr(c.InvokeMember("Item", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, New Object() {I}))
@@ -32,6 +32,8 @@ Public Class SSZip
         ZipStream.Finish()
         ZipStream.Close()
         zipFileStream.Close()
+        End Using
+        End Using
 
         Return ReturnValue
     End Function
@@ -39,7 +41,7 @@ Public Class SSZip
     Private Sub zip_File(pSourceFileName As String, pZos As ICSharpCode.SharpZipLib.Zip.ZipOutputStream)
         Dim aFI As New IO.FileInfo(pSourceFileName)
         If aFI.Exists = True Then
-            Dim StreamToZip As New IO.FileStream(pSourceFileName, IO.FileMode.Open)
+            Using StreamToZip As New IO.FileStream(pSourceFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             ' For an empty file the upper bound is -1, which gives a zero-length array. Files of 2
             ' GB or more overflow CInt.
             Dim fileContents(CInt(StreamToZip.Length - 1)) As Byte
@@ -56,6 +58,7 @@ Public Class SSZip
 
             pZos.PutNextEntry(zipEntry)
             pZos.Write(fileContents, 0, fileContents.Length)
+            End Using
         End If
 
     End Sub
