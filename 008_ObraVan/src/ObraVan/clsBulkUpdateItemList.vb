@@ -30,7 +30,7 @@ Namespace ObraVan
             Dim dsTemp As New DataSet
 
             Try
-                Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(XMLString)
+                Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(XMLString)
                 Dim stream As New IO.MemoryStream(bytes)
 
                 'Transforms and loads byte array to dataset
