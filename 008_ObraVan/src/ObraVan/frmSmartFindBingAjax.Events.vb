@@ -166,7 +166,7 @@ Partial Public Class frmSmartFindBingAjax
 
             If m_Loaded = False Then Exit Sub
 
-            Dim pt As Drawing.Point = mbaControl.PointToScreen(mbaControl.Location)
+            Dim pt As Drawing.Point = mbaControl.Parent.PointToScreen(mbaControl.Location)
             pt = Me.PointToClient(pt)
             mbaControl.Width = ClientSize.Width - pt.X - 10
 
@@ -632,7 +632,8 @@ Partial Public Class frmSmartFindBingAjax
         If PageIsInitializing Then
             Try
                 Dim tdt As DateTime = Now
-                While PageIsInitializing AndAlso (Now - tdt).TotalMilliseconds < 15000
+                While PageIsInitializing AndAlso (Now - tdt).TotalMilliseconds < 15000 AndAlso mbaControl.SRControl.JSIsLoaded = False AndAlso String.IsNullOrWhiteSpace(mbaControl.SRControl.SessionKey)
+                    Application.DoEvents()
                     Thread.Sleep(250)
                 End While
             Catch ex As Exception
