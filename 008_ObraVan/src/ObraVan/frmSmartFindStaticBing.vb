@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.Globalization
 
 Namespace ObraVan
 
@@ -406,7 +407,7 @@ Public Class frmSmartFindStaticBing : Inherits Form
                 Case "After Stop"
                     Dim vGeo As ObraVan.Utilities.GeoCoordinates = MyBing.CustomerGeocode(New Guid(vRow("AvailCustomerId").ToString), False, Nothing)
                     If vGeo IsNot Nothing Then
-                        Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & vGeo.Latitude & ", " & vGeo.Longitude & ")"
+                        Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & vGeo.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & vGeo.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                         Dim vScalar = pDb.Execute_Scalar_Decimal(vSql)
                         If vScalar <> -1 Then
                             If m_isKm Then
@@ -418,7 +419,7 @@ Public Class frmSmartFindStaticBing : Inherits Form
                     If Not IsDBNull(vRow("NextCustomerId")) Then
                         Dim vGeoNext As ObraVan.Utilities.GeoCoordinates = MyBing.CustomerGeocode(New Guid(vRow("NextCustomerId").ToString), False, Nothing)
                         If vGeoNext IsNot Nothing Then
-                            Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & vGeoNext.Latitude & ", " & vGeoNext.Longitude & ")"
+                            Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & vGeoNext.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & vGeoNext.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                             Dim vScalar = pDb.Execute_Scalar_Decimal(vSql)
                             If vScalar <> -1 Then
                                 If m_isKm Then
@@ -433,7 +434,7 @@ Public Class frmSmartFindStaticBing : Inherits Form
                 Case "Before Stop"
                     Dim vGeo As ObraVan.Utilities.GeoCoordinates = MyBing.CustomerGeocode(New Guid(vRow("AvailCustomerId").ToString), False, Nothing)
                     If vGeo IsNot Nothing Then
-                        Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & vGeo.Latitude & ", " & vGeo.Longitude & ")"
+                        Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & vGeo.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & vGeo.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                         Dim vScalar = pDb.Execute_Scalar_Decimal(vSql)
                         If vScalar <> -1 Then
                             If m_isKm Then
@@ -445,7 +446,7 @@ Public Class frmSmartFindStaticBing : Inherits Form
                     If Not IsDBNull(vRow("NextCustomerId")) Then
                         Dim vGeoPrev As ObraVan.Utilities.GeoCoordinates = MyBing.CustomerGeocode(New Guid(vRow("NextCustomerId").ToString), False, Nothing)
                         If vGeoPrev IsNot Nothing Then
-                            Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & vGeoPrev.Latitude & ", " & vGeoPrev.Longitude & ")"
+                            Dim vSql = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & vGeoPrev.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & vGeoPrev.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                             Dim vScalar = pDb.Execute_Scalar_Decimal(vSql)
                             If vScalar <> -1 Then
                                 If m_isKm Then
@@ -476,8 +477,8 @@ Public Class frmSmartFindStaticBing : Inherits Form
                                 vRow("AvailMilesToTarget") = vDR(0).DrivingMiles
                                 vRow("AvailMinsToTarget") = vDR(0).DrivingMinutes
                             End If
-                            vR.RemoveAfter(0)
                         End If
+                        vR.RemoveAfter(0)
                     End If
                     If Not IsDBNull(vRow("NextCustomerId")) Then
                         Dim vGeoNext As ObraVan.Utilities.GeoCoordinates = MyBing.CustomerGeocode(New Guid(vRow("NextCustomerId").ToString), False, Nothing)
@@ -489,8 +490,8 @@ Public Class frmSmartFindStaticBing : Inherits Form
                                     vRow("NextMilesToTarget") = vDR(0).DrivingMiles
                                     vRow("NextMinsToTarget") = vDR(0).DrivingMinutes
                                 End If
-                                vR.RemoveAfter(0)
                             End If
+                            vR.RemoveAfter(0)
                         End If
                     End If
                 Case "Before Stop"
@@ -504,8 +505,8 @@ Public Class frmSmartFindStaticBing : Inherits Form
                                     vRow("AvailMilesToTarget") = vDR(0).DrivingMiles
                                     vRow("AvailMinsToTarget") = vDR(0).DrivingMinutes
                                 End If
-                                vR.RemoveAfter(0)
                             End If
+                            vR.RemoveAfter(0)
                         End If
                     End If
                     Dim vGeo As ObraVan.Utilities.GeoCoordinates = MyBing.CustomerGeocode(New Guid(vRow("AvailCustomerId").ToString), False, Nothing)
@@ -517,8 +518,8 @@ Public Class frmSmartFindStaticBing : Inherits Form
                                 vRow("NextMilesToTarget") = vDR(0).DrivingMiles
                                 vRow("NextMinsToTarget") = vDR(0).DrivingMinutes
                             End If
-                            vR.RemoveAfter(0)
                         End If
+                        vR.RemoveAfter(0)
                     End If
 
             End Select
@@ -673,7 +674,7 @@ Public Class frmSmartFindStaticBing : Inherits Form
     Private Sub frmSmartFind_Resize(sender As Object, e As EventArgs) Handles MyBase.Resize
         If m_Loaded Then
             'Adjust map browser width based on form size
-            Dim point As Point = mBrowser.PointToScreen(mBrowser.Location)
+            Dim point As Point = mBrowser.Parent.PointToScreen(mBrowser.Location)
             point = Me.PointToClient(point)
             mBrowser.Width = Me.ClientSize.Width - point.X - 10
         End If
