@@ -48,10 +48,12 @@ Public Class qboSalesReceiptOperations
             If iAdd.PaymentMethodRef IsNot Nothing AndAlso iAdd.PaymentMethodRef.FullName.IsSet AndAlso Not String.IsNullOrWhiteSpace(iAdd.PaymentMethodRef.FullName.GetValue) Then
                 sl = CShort(QB_LIST_TYPE.Payment_Method).ToString
                 ' Single quotes are doubled so the name can sit inside the SQL literal. Top 1
-                ' takes the first row when names repeat. Unlike the class and item lookups, the
-                ' result is assigned without an empty check.
+                ' takes the first row when names repeat. As with the class and item lookups, an
+                ' empty result leaves PaymentMethodRef unset.
                 Dim paymentMethodListId As String = db.Execute_Scalar_String(String.Format("select top 1 QBListID from dbo.tblQBLists where ListType = {0} and QBName = '{1}'", sl, iAdd.PaymentMethodRef.FullName.GetValue.Replace("'", "''")))
-                qboRcpt.PaymentMethodRef.ObjectOrNew.Value = paymentMethodListId
+                If Not String.IsNullOrWhiteSpace(paymentMethodListId) Then
+                    qboRcpt.PaymentMethodRef.ObjectOrNew.Value = paymentMethodListId
+                End If
             End If
 
             QBConversion.QBConversion.QBStringToObject(iAdd.CheckNumber, qboRcpt.PaymentRefNum)
@@ -110,12 +112,15 @@ Public Class qboSalesReceiptOperations
                 End If
             End If
 
-            'qbo can only have one Line object per sales receipt on the header
-            If iAdd.ORSalesReceiptLineAddList IsNot Nothing AndAlso iAdd.ORSalesReceiptLineAddList.Count > 0 AndAlso iAdd.ORSalesReceiptLineAddList.GetAt(0) IsNot Nothing AndAlso iAdd.ORSalesReceiptLineAddList.GetAt(0).SalesReceiptLineAdd IsNot Nothing Then
-                ' Only the first QBFC line is copied. Any further lines are not sent.
+            'qbo holds all lines in one Line array on the header
+            If iAdd.ORSalesReceiptLineAddList IsNot Nothing AndAlso iAdd.ORSalesReceiptLineAddList.Count > 0 Then
+                ' Each QBFC line is copied to its own Line.
+                Dim lines As New List(Of Line)
+                For i As Integer = 0 To iAdd.ORSalesReceiptLineAddList.Count - 1
+                If iAdd.ORSalesReceiptLineAddList.GetAt(i) Is Nothing OrElse iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd Is Nothing Then Continue For
                 Dim lineItem As New Line
                 Dim detail As New SalesItemLineDetail
-                With iAdd.ORSalesReceiptLineAddList.GetAt(0).SalesReceiptLineAdd
+                With iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd
 
                     lineItem.DetailType = LineDetailTypeEnum.SalesItemLineDetail
                     lineItem.DetailTypeSpecified = True
@@ -138,11 +143,11 @@ Public Class qboSalesReceiptOperations
                     ' object attached here.
                     lineItem.AnyIntuitObject = detail
 
-                    Dim lines As New List(Of Line)
                     lines.Add(lineItem)
-                    qboRcpt.Line = lines.ToArray
 
                 End With
+                Next
+                If lines.Count > 0 Then qboRcpt.Line = lines.ToArray
             End If
 
             ' The returned Id is the one assigned online. The Id on qboRcpt is never set.
