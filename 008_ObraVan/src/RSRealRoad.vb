@@ -55,22 +55,34 @@ Public Class RSRealRoad
         Me.suri = New UriBuilder(RSRealRoadUrl)
         Me.endPoint = New EndpointAddress(Me.suri.Uri)
         Me.otClient = New RouteSavvyRealRoadClient(bind, endPoint)
-        Me.otClient.InnerChannel.OperationTimeout = OnTerraTimeout
-        Me.routeParam = New RouteParameter()
+        Try
+            Me.otClient.InnerChannel.OperationTimeout = OnTerraTimeout
+            Me.routeParam = New RouteParameter()
 
-        'Set up parameter to call geoptimize
-        Me.routeParam.AppId = RSKey
-        ' Start and end are the first and last kept stops. The first input is never set aside, but
-        ' the last one may be, and Reassemble restores it.
-        Me.routeParam.StartLocation = Me.RealInputLocations(0).LocationName
-        Me.routeParam.EndLocation = Me.RealInputLocations(Me.RealInputLocations.Count - 1).LocationName
-        Me.routeParam.RouteType = Me.RouteType
-        Me.routeParam.OptimizeType = Me.OptimizeType
-        If getRouteLegs Then
-            Me.OptimizeWithLegs()
-        Else
-            Me.OptimizeWithoutLegs()
-        End If
+            'Set up parameter to call geoptimize
+            Me.routeParam.AppId = RSKey
+            ' Start and end are the first and last kept stops. The first input is never set aside, but
+            ' the last one may be, and Reassemble restores it.
+            Me.routeParam.StartLocation = Me.RealInputLocations(0).LocationName
+            Me.routeParam.EndLocation = Me.RealInputLocations(Me.RealInputLocations.Count - 1).LocationName
+            Me.routeParam.RouteType = Me.RouteType
+            Me.routeParam.OptimizeType = Me.OptimizeType
+            If getRouteLegs Then
+                Me.OptimizeWithLegs()
+            Else
+                Me.OptimizeWithoutLegs()
+            End If
+        Finally
+            If Me.otClient.State = CommunicationState.Faulted Then
+                Me.otClient.Abort()
+            Else
+                Try
+                    Me.otClient.Close()
+                Catch
+                    Me.otClient.Abort()
+                End Try
+            End If
+        End Try
 
         'Now "reassemble" input locations
         Me.Reassemble()
