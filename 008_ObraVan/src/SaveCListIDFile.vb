@@ -162,10 +162,11 @@ Public Class SaveCListIDFile
             File.Delete(fullFname)
         End If
 
-        Dim st As StreamWriter = File.CreateText(fullFname)
-        st.WriteLine("This is only a test.")
-        st.Flush()
-        st.Close()
+        Using st As StreamWriter = File.CreateText(fullFname)
+            st.WriteLine("This is only a test.")
+            st.Flush()
+            st.Close()
+        End Using
         File.Delete(fullFname)
 
     End Sub
