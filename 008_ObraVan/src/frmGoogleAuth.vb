@@ -317,9 +317,12 @@ Public Class frmGoogleAuth
             details = wex.ToString
             ' wex.Response is Nothing when no HTTP response arrived; the empty Catch absorbs that
             ' and the Finally still shows the exception text.
-            Dim stream As IO.StreamReader = New IO.StreamReader(wex.Response.GetResponseStream())
-            Dim s As String = stream.ReadToEnd()
-            details &= vbCrLf & s
+            Using resp As Net.WebResponse = wex.Response
+               Using stream As IO.StreamReader = New IO.StreamReader(resp.GetResponseStream())
+                  Dim s As String = stream.ReadToEnd()
+                  details &= vbCrLf & s
+               End Using
+            End Using
 
          Catch
 
