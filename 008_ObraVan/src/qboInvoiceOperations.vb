@@ -292,6 +292,7 @@ Public Class qboInvoiceOperations
                                 taxItem = GetSalesTaxRef(db, invoice.TxnTaxDetail.TxnTaxCodeRef.Value)
                             End If
                         Else
+                            If invoice IsNot Nothing Then DeleteASTInvoice(ds, invoice)
                             Throw New SSException("AST test invoice is missing or it is missing expected tax information.  Please try again.")
                         End If
                     Else
@@ -827,7 +828,7 @@ Public Class qboInvoiceOperations
                       "from dbo.tblBatchInvoice bi join dbo.tblBatchInvoiceHistory bih on bi.BatchInvoiceId = bih.BatchInvoiceId " &
                       " join dbo.tblHistory h on bih.HistoryId = h.HistoryId join dbo.tblHistoryItem j on h.HistoryId = j.HistoryId " &
                       " where bi.BatchInvoiceId = @hid " &
-                      " order by IsNull(h.CompleteDate, h.ScheduledStart), h.CompleteStart, h.HistoryId, h.CJobDesc, j.JItemSortOrder, j.JItemRef;"
+                      " order by cast(datediff(day, 0, IsNull(h.CompleteDate, h.ScheduledStart)) as datetime), h.CompleteStart, h.HistoryId, h.CJobDesc, j.JItemSortOrder, j.JItemRef;"
             Case Else
                 Throw New Exception(String.Format("Unexpected tableName: '{0}'", tableName))
         End Select
