@@ -12,6 +12,7 @@ Public Class tmpCustomerSync
     Private m_CleanTableName As String
     Private m_Disposed As Boolean = False
     Private m_Connection As SqlClient.SqlConnection
+    Private Shared ReadOnly s_Random As New Random(Guid.NewGuid().GetHashCode())
 
     ''' <summary>
     ''' The connection must already be open, because both commands run here. It must also stay open
@@ -22,7 +23,9 @@ Public Class tmpCustomerSync
         ' The name is "tmpCustomerSync" plus a number from 100 to 99999998, since the upper bound
         ' of Next is exclusive. A draw of 4521 gives "tmpCustomerSync4521". Every constraint name
         ' below is built from it.
-        m_CleanTableName = "tmpCustomerSync" & New Random().Next(100, 99999999).ToString
+        SyncLock s_Random
+            m_CleanTableName = "tmpCustomerSync" & s_Random.Next(100, 99999999).ToString
+        End SyncLock
         ' The drop runs before the create so that a leftover table with the same name, such as one
         ' kept by KeepTmpCustomerSync, does not make CREATE TABLE fail.
         Using LCommand As New SqlClient.SqlCommand(delete_Table_Sql, m_Connection)
