@@ -220,9 +220,13 @@ Public MustInherit Class DataCollection
 					' Only the link value goes in as a parameter. The table and field names
 					' are joined into the SQL text.
 					parms.Add(New KeyValuePair(Of String, Object)("@parmValue", m_LinkValue))
-					Dim db As Database = New Database(DataObject.DATABASE_TYPE.MSSQL, m_ConnectionString)
-					Dim dt As DataTable = db.Execute_DataTable(selectSql, parms)
-					db.Dispose()
+					Dim db As Database = New Database(m_DatabaseType, m_ConnectionString)
+					Dim dt As DataTable = Nothing
+					Try
+						dt = db.Execute_DataTable(selectSql, parms)
+					Finally
+						db.Dispose()
+					End Try
 					' No row or a DBNull count both give 0, and that 0 is cached.
 					If (dt.Rows.Count = 0) Then
 						m_RetrievedCount = 0
