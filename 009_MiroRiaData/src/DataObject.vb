@@ -401,6 +401,12 @@ DoUpdate:
             End If
         Next
 
+        ' With no column to set there is nothing to write.
+        If sDelim.Length = 0 Then
+            pClass.List.Changed = False
+            Return
+        End If
+
         ' Both branches use the same WHERE. A guid id is passed as its string, read before the
         ' loop; a numeric id is passed as its stored value.
         If pClass.IdIsGuid Then
