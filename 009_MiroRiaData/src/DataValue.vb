@@ -68,7 +68,7 @@ Public Class DataValue : Implements IConvertible
     End Function
 
     Public Function ToByte() As Byte
-        Return Byte.Parse(DecimalValue)
+        Return Convert.ToByte(DecimalValue())
     End Function
 
     Public Function ToDate() As Date
@@ -90,6 +90,8 @@ Public Class DataValue : Implements IConvertible
     ''' with the current culture, e.g. "12.5" gives 12.5.
     ''' </summary>
     Private Function DecimalValue() As Decimal
+
+        If BaseValue Is Nothing Then Return 0
 
         Dim oType As Type = BaseValue.GetType
 
