@@ -184,7 +184,12 @@ Public Class Database
         ' CloseConnection is always added, so the connection opened here closes when the caller
         ' closes the reader. The caller owns the reader and must dispose it, or the connection
         ' stays open.
-        Return pCmd.ExecuteReader(CommandBehavior.CloseConnection Or pBehavior)
+        Try
+            Return pCmd.ExecuteReader(CommandBehavior.CloseConnection Or pBehavior)
+        Catch
+            cn.Dispose()
+            Throw
+        End Try
     End Function
 
     Public Function Execute_DataReader(pSQL As String, Optional pBehavior As CommandBehavior = CommandBehavior.Default) As IDataReader
@@ -446,13 +451,13 @@ Public Class Database
             Dim retryCnt As Integer = 1
 
             ' With retry on, any SqlException is retried, not only deadlocks, up to six attempts
-            ' with a 3-second wait after each failure. With retry off, the first failure is
-            ' rethrown.
+            ' with a 3-second wait after each failure but the last, which is rethrown. With retry
+            ' off, the first failure is rethrown.
             Do While retryCnt <= 6
                 Try
                     Return pCmd.ExecuteNonQuery()
                 Catch ex As System.Data.SqlClient.SqlException
-                    If retry = False Then Throw
+                    If retry = False OrElse retryCnt >= 6 Then Throw
                     Thread.Sleep(3000)
                 End Try
                 retryCnt += 1
@@ -848,10 +853,10 @@ Public Class Database
         Dim Path As String = "HKEY_LOCAL_MACHINE\SOFTWARE\ODBC\ODBC.INI\" & pDSN
         ' When a registry value is missing, the defaults are the passed database name, "(local)"
         ' and not trusted. An empty database then becomes master.
-        Dim Database As String = Microsoft.Win32.Registry.GetValue(Path, "Database", pDatabaseName).ToString()
-        Dim Server As String = Microsoft.Win32.Registry.GetValue(Path, "Server", "(local)").ToString()
-        Dim Driver As String = Microsoft.Win32.Registry.GetValue(Path, "Driver", "").ToString()
-        Dim Trusted As String = Microsoft.Win32.Registry.GetValue(Path, "Trusted_Connection", "false").ToString()
+        Dim Database As String = If(Microsoft.Win32.Registry.GetValue(Path, "Database", pDatabaseName), pDatabaseName).ToString()
+        Dim Server As String = If(Microsoft.Win32.Registry.GetValue(Path, "Server", "(local)"), "(local)").ToString()
+        Dim Driver As String = If(Microsoft.Win32.Registry.GetValue(Path, "Driver", ""), "").ToString()
+        Dim Trusted As String = If(Microsoft.Win32.Registry.GetValue(Path, "Trusted_Connection", "false"), "false").ToString()
 
         If Database.Length = 0 Then Database = "master"
 
