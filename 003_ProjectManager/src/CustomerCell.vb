@@ -71,7 +71,7 @@ Public Class CustomerCell
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         ' The cell owns its edit control and disposes it with itself.
-        If EditControl IsNot Nothing Then EditControl.Dispose()
+        If disposing AndAlso EditControl IsNot Nothing Then EditControl.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 
