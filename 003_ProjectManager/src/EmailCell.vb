@@ -67,7 +67,7 @@ Public Class EmailCell
     End Sub
 
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If EditControl IsNot Nothing Then
+        If disposing AndAlso EditControl IsNot Nothing Then
             EditControl.Dispose()
         End If
         MyBase.Dispose(disposing)
