@@ -92,7 +92,7 @@ Public Class EmployeeCell
             RemoveHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
             Me.HostGrid = Nothing
         End If
-        If Me.EditControl IsNot Nothing Then
+        If disposing AndAlso Me.EditControl IsNot Nothing Then
             Me.EditControl.Dispose()
         End If
         MyBase.Dispose(disposing)
