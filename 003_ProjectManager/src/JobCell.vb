@@ -57,7 +57,7 @@ Public Class JobCell
     End Sub
 
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If EditControl IsNot Nothing Then
+        If disposing AndAlso EditControl IsNot Nothing Then
             EditControl.Dispose()
         End If
         MyBase.Dispose(disposing)
