@@ -90,7 +90,7 @@ Public Class LocationCell
     End Sub
 
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If Not (Me.EditControl Is Nothing) Then Me.EditControl.Dispose()
+        If disposing AndAlso Not (Me.EditControl Is Nothing) Then Me.EditControl.Dispose()
         MyBase.Dispose(disposing)
     End Sub
 
