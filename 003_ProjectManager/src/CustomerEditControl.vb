@@ -212,6 +212,7 @@ Public Class CustomerEditControl
     Private Sub CustomerEditControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim Tip As New ToolTip
         Tip.SetToolTip(Me.btnSelect, "Select Customer")
+        AddHandler Me.Disposed, Sub(s As Object, a As EventArgs) Tip.Dispose()
         ItemToControls()
     End Sub
 
