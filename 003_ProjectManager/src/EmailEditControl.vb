@@ -244,6 +244,7 @@ Public Class EmailEditControl
     Private Sub EmailEditControl_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim toolTip1 As New ToolTip()
         toolTip1.SetToolTip(btnSelect, "Edit / Send Email")
+        AddHandler Me.Disposed, Sub(s As Object, a As EventArgs) toolTip1.Dispose()
         ItemToControls()
     End Sub
 
