@@ -211,6 +211,7 @@ Public Class EmployeeEditControl
     Private Sub EmployeeEditControl_Load(sender As Object, e As EventArgs) Handles Me.Load
         Dim toolTip1 As New ToolTip()
         toolTip1.SetToolTip(btnSelect, "Select Employee")
+        AddHandler Me.Disposed, Sub(s As Object, a As EventArgs) toolTip1.Dispose()
         ItemToControls()
     End Sub
 
