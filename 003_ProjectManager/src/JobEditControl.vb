@@ -349,6 +349,7 @@ Public Class JobEditControl
         ' Attach ToolTip to Edit button
         Dim tt As New ToolTip
         tt.SetToolTip(btnSelect, "Select Job")
+        AddHandler Me.Disposed, Sub(s As Object, a As EventArgs) tt.Dispose()
         ItemToControls()
     End Sub
 
