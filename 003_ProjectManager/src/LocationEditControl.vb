@@ -240,6 +240,7 @@ Public Class LocationEditControl
 
 
         tips.SetToolTip(Me.btnSelect, "Select Location")
+        AddHandler Me.Disposed, Sub(s As Object, a As EventArgs) tips.Dispose()
 
         ItemToControls()
     End Sub
