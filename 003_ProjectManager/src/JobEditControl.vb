@@ -275,7 +275,7 @@ Public Class JobEditControl
     Private Sub btnSelect_Click(sender As Object, e As System.EventArgs) Handles btnSelect.Click
         If Me.SyncCellWithGrid Then
             ' Show the Picklist dialog
-            Dim plDialog As New PickListDialog
+            Using plDialog As New PickListDialog
             ' Guid.Empty means no customer is linked, so every job is offered instead of that
             ' customer's jobs.
             If Me.PMC.LinkedCustomerId <> Guid.Empty Then
@@ -305,6 +305,7 @@ Public Class JobEditControl
                     End If
                 End If
             End If
+            End Using
         End If
     End Sub
 
