@@ -170,7 +170,7 @@ Public Class EmailEditControl
     Private Sub btnSelect_Click(sender As Object, e As EventArgs) Handles btnSelect.Click
         If SyncCellWithGrid() Then
 
-            Dim dlg As New EditEmailDialog
+            Using dlg As New EditEmailDialog
             dlg.Item = MyItem
             dlg.PMC = PMC
             If dlg.ShowDialog = DialogResult.OK Then
@@ -184,6 +184,7 @@ Public Class EmailEditControl
                     MyItem.NotifyOtherPropertyChanged()
                 End If
             End If
+            End Using
         End If
     End Sub
 
