@@ -252,4 +252,18 @@ Public Class Jobs
         End Using
     End Sub
 
+    <Fact>
+    Public Sub An_employee_cell_scrolled_out_of_view_hides_its_picker()
+        Dim readings = Enumerable.Range(1, 40).Select(Function(i) Front.Item(Guid.NewGuid().ToString(), PH, ItemType.TextItem, "Reading " & i, Nothing, i))
+        Using f As New Front("pm_scroll", Project({Front.Item(A, PH, ItemType.EmployeeItem, "Inspector", Nothing, 0)}.Concat(readings).ToArray()))
+            Dim items = Open(f, 1)
+            Dim picker = items.Controls.Cast(Of Control)().Single(Function(c) c.GetType().Name = "EmployeeEditControl")
+            Assert.True(picker.Visible)
+            ' The user turns the mouse wheel over the items, so the first row leaves the view.
+            items.GetType().GetMethod("OnMouseWheel", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(items, {New MouseEventArgs(MouseButtons.None, 0, 10, 10, -120)})
+            Front.Pump(300)
+            Assert.False(picker.Visible)
+        End Using
+    End Sub
+
 End Class
