@@ -266,4 +266,23 @@ Public Class Jobs
         End Using
     End Sub
 
+    <Fact>
+    Public Sub The_email_item_dialog_opens_for_a_customer_without_an_email_address()
+        Const TPL As String = "30000000-0000-0000-0000-000000000001"
+        Using f As New Front("pm_nomail", Front.Item(P, Nothing, ItemType.ProjectItem, "Pump Check", Nothing, 0, Front.Extra("CUSTOMERID", C)),
+                                          Front.Item(PH, P, ItemType.PhaseItem, "Inspect", Nothing, 0),
+                                          Front.Item(A, PH, ItemType.EmailItem, "Welcome", Nothing, 0, Front.Extra("TEMPLATEID", TPL, "TO", "office@acme.test")),
+                                          "INSERT INTO tblCustomer VALUES ('" & C & "', NULL, 0, 0, 'Acme', 1, 0, NULL)",
+                                          "INSERT INTO tblSetupEmailPJTemplate VALUES ('" & TPL & "', 'Welcome', 'office@test', 'Hello', '<p>Hi</p>')")
+            Dim items = Open(f, 1)
+            Dim shownTo As String = Nothing
+            f.Answer(Sub(d)
+                         shownTo = d.Controls.Find("txtTo", True)(0).Text
+                         Front.Click("btnCancel")(d)
+                     End Sub)
+            CType(items.Rows(0).Cells("PhaseItemValueColumn"), EmailCell).BeginEdit()
+            Assert.Equal("office@acme.test", shownTo)
+        End Using
+    End Sub
+
 End Class
