@@ -285,4 +285,13 @@ Public Class Jobs
         End Using
     End Sub
 
+    <Fact>
+    Public Sub A_stored_choice_that_is_no_longer_offered_is_cleared()
+        Dim choices = String.Join(NameValuePairs.SAFE_DELIMITER(0), {"Open", "Closed"})
+        Using f As New Front("pm_choice", Project(Front.Item(A, PH, ItemType.ChoiceItem, "State", "Close", 0, Front.Extra("CHOICES", choices))))
+            Dim items = Open(f, 1)
+            Assert.Null(items.Rows(0).Cells("PhaseItemValueColumn").Value)
+        End Using
+    End Sub
+
 End Class
