@@ -203,8 +203,8 @@ Public Class EmailEditControl
             If Not SubjectWasLoaded AndAlso MyItem IsNot Nothing AndAlso MyItem.TemplateId <> Nothing Then
                 SubjectWasLoaded = True
                 Dim dr As DataRow = MyItem.DL.GetSingleEmailTemplate(MyItem.TemplateId)
-                If dr IsNot Nothing AndAlso Not String.IsNullOrEmpty(dr("MsgSubject")) Then
-                    mSubject = dr("MsgSubject")
+                If dr IsNot Nothing AndAlso Not String.IsNullOrEmpty(dr("MsgSubject").ToString) Then
+                    mSubject = dr("MsgSubject").ToString
                 End If
             End If
             Return mSubject
