@@ -185,7 +185,7 @@ Public Class fnDateOnly
             ' Style 101 is mm/dd/yyyy. Characters 7-10 hold the year and 1-5 hold mm/dd, so
             ' this builds yyyy/mm/dd, which converts back to the same day at midnight.
             Sql.AppendLine("    Select @ResultVar = SubString(convert(varchar(25),@Date,101),7,4) +'/' + SubString(convert(varchar(25),@Date,101),1,5) ")
-            Sql.AppendLine("    return Convert(Datetime,@ResultVar)")
+            Sql.AppendLine("    return Convert(Datetime,@ResultVar,111)")
             Sql.AppendLine("end")
 
         End If
