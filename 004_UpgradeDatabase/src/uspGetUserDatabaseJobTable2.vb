@@ -61,7 +61,7 @@ Public Class uspGetUserDatabaseJobTable2
         _sql.AppendLine("    set @sql = N'insert into ' + @oltbl + ' (OfflineUserId, ' + @qidfld + ', RowVer)")
         _sql.AppendLine("    select @id, x.' + @qidfld + ', 0 ")
         _sql.AppendLine("    from ' + @qtbl + ' as x inner join ' + @qlnktbl + ' as z on x.' + @qfkfld + ' = z.' + @qlnkfld + '")
-        _sql.AppendLine("    inner join offline_tblCustomer as y on z.CustomerId = y.CustomerId")
+        _sql.AppendLine("    inner join offline_tblCustomer as y on z.CustomerId = y.CustomerId and y.OfflineUserId = @id")
         _sql.AppendLine("    where x.' + @qidfld + ' not in (select ' + @qidfld + ' from ' + @oltbl + ' where OfflineUserId = @id);'")
         _sql.AppendLine("")
         _sql.AppendLine("    -- get the new and updated records to send to user")
