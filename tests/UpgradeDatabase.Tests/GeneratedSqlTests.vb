@@ -1,0 +1,29 @@
+Imports UpgradeDatabase
+
+''' <summary>
+''' The procedures, functions and views that Create_Blank_Database puts in a new database, called
+''' as the front end calls them, on one blank database (the SQL Server stand-in).
+''' </summary>
+Public Class GeneratedSqlTests
+    Implements IClassFixture(Of GeneratedSqlTests.BlankDb)
+
+    Public Class BlankDb
+        Public ReadOnly Db As Database = Jobs.Blank_Database("ud_gensql", False)
+    End Class
+
+    Private ReadOnly m_Db As Database
+
+    Public Sub New(blank As BlankDb)
+        m_Db = blank.Db
+    End Sub
+
+    <Fact>
+    Public Sub uspCustomerLevels_ends_at_a_parent_that_is_gone()
+        ' A location whose parent customer was removed counts itself and the missing parent.
+        m_Db.Execute_Sql("insert tblCustomer (CustomerId, ParentId, CName, CIsActive, RecordType) values ('6f1c2a52-0b7e-4c1b-9e55-2d0f3c4b5a61', '0d7e5b3a-1c2f-4e6d-8a9b-7c6d5e4f3a21', 'Adams Barn', -1, 1)")
+        Using dt = m_Db.Execute_DataTable("exec uspCustomerLevels @customerid = '6f1c2a52-0b7e-4c1b-9e55-2d0f3c4b5a61'")
+            Assert.Equal(2, CInt(dt.Rows(0)(0)))
+        End Using
+    End Sub
+
+End Class
