@@ -26,4 +26,17 @@ Public Class GeneratedSqlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub vwReportProspectJobItems_leaves_out_the_items_of_a_deleted_prospect_job()
+        m_Db.Execute_Sql("insert tblCustomer (CustomerId, CName, CIsActive, RecordType) values ('3a5e7c9b-1d2f-4a6b-8c0d-9e8f7a6b5c41', 'Baker', -1, 10)")
+        m_Db.Execute_Sql("insert tblCustomer (CustomerId, ParentId, CName, CIsActive, RecordType, Deleted) values ('3a5e7c9b-1d2f-4a6b-8c0d-9e8f7a6b5c42', '3a5e7c9b-1d2f-4a6b-8c0d-9e8f7a6b5c41', 'Baker Roof', -1, 12, 0)")
+        m_Db.Execute_Sql("insert tblCustomer (CustomerId, ParentId, CName, CIsActive, RecordType, Deleted) values ('3a5e7c9b-1d2f-4a6b-8c0d-9e8f7a6b5c43', '3a5e7c9b-1d2f-4a6b-8c0d-9e8f7a6b5c41', 'Baker Shed', -1, 12, -1)")
+        For Each job In {"42", "43"}
+            m_Db.Execute_Sql("insert tblJobItem (CustomerId, JItemRef, JItemPrintOnWO, JItemGroupType) values ('3a5e7c9b-1d2f-4a6b-8c0d-9e8f7a6b5c" & job & "', 'Gutters', -1, 'GroupSub')")
+        Next
+        Using dt = m_Db.Execute_DataTable("select [Job Name] from vwReportProspectJobItems where [Prospect Name] = 'Baker'")
+            Assert.Equal({"Baker Roof"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToArray)
+        End Using
+    End Sub
+
 End Class
