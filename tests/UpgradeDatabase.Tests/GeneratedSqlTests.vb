@@ -39,4 +39,11 @@ Public Class GeneratedSqlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub fnNamedValue_returns_the_value_of_the_whole_name()
+        ' "A" is only the start of the names AB and ABC, which come first.
+        Assert.Equal("2", m_Db.Execute_DataTable("select dbo.fnNamedValue(N'AB=1;A=2', N';', N'=', N'A', null)").Rows(0)(0).ToString)
+        Assert.Equal("2", m_Db.Execute_DataTable("select dbo.fnNamedValue(N'X=0;ABC=1;A=2', N';', N'=', N'A', null)").Rows(0)(0).ToString)
+    End Sub
+
 End Class
