@@ -46,4 +46,9 @@ Public Class GeneratedSqlTests
         Assert.Equal("2", m_Db.Execute_DataTable("select dbo.fnNamedValue(N'X=0;ABC=1;A=2', N';', N'=', N'A', null)").Rows(0)(0).ToString)
     End Sub
 
+    <Fact>
+    Public Sub fnTimeOnly_writes_a_time_after_midnight_as_12_AM()
+        Assert.Equal("12:15 AM", m_Db.Execute_DataTable("select dbo.fnTimeOnly('2026-12-14 00:15')").Rows(0)(0).ToString)
+    End Sub
+
 End Class
