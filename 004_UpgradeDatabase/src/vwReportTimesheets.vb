@@ -303,12 +303,9 @@ Public Class vwReportTimesheets
             ' job's own flag.
             output.AppendLine("Select c1.CName As [Customer Name], h.CName As [Job Name], dbo.fnFormatYesNo(c1.CIsActive) As Active, h.CClass As Class, h.CCompanyName As Company, h.CSalutation As Salutation, ")
             output.AppendLine("h.CFirstName As [First Name], h.CMiddleName As [Middle Name], h.CLastName As [Last Name], h.CBAddr1 As [Bill Address 1], h.CBAddr2 As [Bill Address 2], ")
-            ' This uses plain + concatenation rather than dbo.fnFormatCityStateZip. Under the
-            ' default CONCAT_NULL_YIELDS_NULL setting, a NULL city, state or zip makes the whole
-            ' value NULL; a city and zip with a NULL state give NULL.
-            output.AppendLine("h.CBAddr3 As [Bill Address 3], h.CBAddr4 As [Bill Address 4], h.CBCity + ' ' + h.CBState + ' ' + h.CBPostalCode AS [Bill Address City State Zip], h.CBCity AS [Bill City], h.CBState AS [Bill State], ")
+            output.AppendLine("h.CBAddr3 As [Bill Address 3], h.CBAddr4 As [Bill Address 4], dbo.fnFormatCityStateZip(h.CBCity, h.CBState, h.CBPostalCode) AS [Bill Address City State Zip], h.CBCity AS [Bill City], h.CBState AS [Bill State], ")
             output.AppendLine("h.CBPostalCode AS [Bill Zip Code], h.CBCountry AS [Bill Country], h.CSAddr1 AS [Service Address 1], h.CSAddr2 AS [Service Address 2], ")
-            output.AppendLine("h.CSAddr3 AS [Service Address 3], h.CSAddr4 AS [Service Address 4], h.CSCity + ' ' + h.CSState + ' ' + h.CSPostalCode AS [Service Address City State Zip], h.CSCity As [Service City], ")
+            output.AppendLine("h.CSAddr3 AS [Service Address 3], h.CSAddr4 AS [Service Address 4], dbo.fnFormatCityStateZip(h.CSCity, h.CSState, h.CSPostalCode) AS [Service Address City State Zip], h.CSCity As [Service City], ")
             output.AppendLine("h.CSState As [Service State], h.CSPostalCode As [Service Zip Code], h.CSCountry As [Service Country], h.CPhone As Phone, h.CAltPhone As [Alternate Phone], ")
             output.AppendLine("c1.SMSNumber AS [SMS Number], dbo.fnFormatYesNo(c1.SMSOptedIn) AS [SMS Opted In], ")
             output.AppendLine("h.CFax As Fax, h.CEMail As [Billing E-Mail], h.CSEMail As [Service E-Mail], h.CContact As Contact, h.CAltContact As [Alternate Contact], h.CTypeRef As Type, h.CTermsRef As Terms, ")
@@ -375,9 +372,9 @@ Public Class vwReportTimesheets
             output.AppendLine("--History records overtime minutes")
             output.AppendLine("Select c1.CName As [Customer Name], h.CName As [Job Name], dbo.fnFormatYesNo(c1.CIsActive) As Active, h.CClass As Class, h.CCompanyName As Company, h.CSalutation As Salutation, ")
             output.AppendLine("h.CFirstName As [First Name], h.CMiddleName As [Middle Name], h.CLastName As [Last Name], h.CBAddr1 As [Bill Address 1], h.CBAddr2 As [Bill Address 2], ")
-            output.AppendLine("h.CBAddr3 As [Bill Address 3], h.CBAddr4 As [Bill Address 4], h.CBCity + ' ' + h.CBState + ' ' + h.CBPostalCode AS [Bill Address City State Zip], h.CBCity AS [Bill City], h.CBState AS [Bill State], ")
+            output.AppendLine("h.CBAddr3 As [Bill Address 3], h.CBAddr4 As [Bill Address 4], dbo.fnFormatCityStateZip(h.CBCity, h.CBState, h.CBPostalCode) AS [Bill Address City State Zip], h.CBCity AS [Bill City], h.CBState AS [Bill State], ")
             output.AppendLine("h.CBPostalCode AS [Bill Zip Code], h.CBCountry AS [Bill Country], h.CSAddr1 AS [Service Address 1], h.CSAddr2 AS [Service Address 2], ")
-            output.AppendLine("h.CSAddr3 AS [Service Address 3], h.CSAddr4 AS [Service Address 4], h.CSCity + ' ' + h.CSState + ' ' + h.CSPostalCode AS [Service Address City State Zip], h.CSCity As [Service City], ")
+            output.AppendLine("h.CSAddr3 AS [Service Address 3], h.CSAddr4 AS [Service Address 4], dbo.fnFormatCityStateZip(h.CSCity, h.CSState, h.CSPostalCode) AS [Service Address City State Zip], h.CSCity As [Service City], ")
             output.AppendLine("h.CSState As [Service State], h.CSPostalCode As [Service Zip Code], h.CSCountry As [Service Country], h.CPhone As Phone, h.CAltPhone As [Alternate Phone], ")
             output.AppendLine("c1.SMSNumber AS [SMS Number], dbo.fnFormatYesNo(c1.SMSOptedIn) AS [SMS Opted In], ")
             output.AppendLine("h.CFax As Fax, h.CEMail As [Billing E-Mail], h.CSEMail As [Service E-Mail], h.CContact As Contact, h.CAltContact As [Alternate Contact], h.CTypeRef As Type, h.CTermsRef As Terms, ")
@@ -422,9 +419,9 @@ Public Class vwReportTimesheets
             output.AppendLine("--History records double time minutes")
             output.AppendLine("Select c1.CName As [Customer Name], h.CName As [Job Name], dbo.fnFormatYesNo(c1.CIsActive) As Active, h.CClass As Class, h.CCompanyName As Company, h.CSalutation As Salutation, ")
             output.AppendLine("h.CFirstName As [First Name], h.CMiddleName As [Middle Name], h.CLastName As [Last Name], h.CBAddr1 As [Bill Address 1], h.CBAddr2 As [Bill Address 2], ")
-            output.AppendLine("h.CBAddr3 As [Bill Address 3], h.CBAddr4 As [Bill Address 4], h.CBCity + ' ' + h.CBState + ' ' + h.CBPostalCode AS [Bill Address City State Zip], h.CBCity AS [Bill City], h.CBState AS [Bill State], ")
+            output.AppendLine("h.CBAddr3 As [Bill Address 3], h.CBAddr4 As [Bill Address 4], dbo.fnFormatCityStateZip(h.CBCity, h.CBState, h.CBPostalCode) AS [Bill Address City State Zip], h.CBCity AS [Bill City], h.CBState AS [Bill State], ")
             output.AppendLine("h.CBPostalCode AS [Bill Zip Code], h.CBCountry AS [Bill Country], h.CSAddr1 AS [Service Address 1], h.CSAddr2 AS [Service Address 2], ")
-            output.AppendLine("h.CSAddr3 AS [Service Address 3], h.CSAddr4 AS [Service Address 4], h.CSCity + ' ' + h.CSState + ' ' + h.CSPostalCode AS [Service Address City State Zip], h.CSCity As [Service City], ")
+            output.AppendLine("h.CSAddr3 AS [Service Address 3], h.CSAddr4 AS [Service Address 4], dbo.fnFormatCityStateZip(h.CSCity, h.CSState, h.CSPostalCode) AS [Service Address City State Zip], h.CSCity As [Service City], ")
             output.AppendLine("h.CSState As [Service State], h.CSPostalCode As [Service Zip Code], h.CSCountry As [Service Country], h.CPhone As Phone, h.CAltPhone As [Alternate Phone], ")
             output.AppendLine("c1.SMSNumber AS [SMS Number], dbo.fnFormatYesNo(c1.SMSOptedIn) AS [SMS Opted In], ")
             output.AppendLine("h.CFax As Fax, h.CEMail As [Billing E-Mail], h.CSEMail As [Service E-Mail], h.CContact As Contact, h.CAltContact As [Alternate Contact], h.CTypeRef As Type, h.CTermsRef As Terms, ")
