@@ -1,0 +1,34 @@
+Imports UpgradeDatabase
+
+''' <summary>
+''' What the procedures and views that the upgrade creates give back to the front end, on a blank
+''' database on the SQL Server stand-in (stubs/SqlServer).
+''' </summary>
+Public Class ScheduleAndReportTests
+    Implements IClassFixture(Of BlankDatabase)
+
+    Private ReadOnly db As Database
+
+    Public Sub New(blank As BlankDatabase)
+        db = blank.Db
+    End Sub
+
+    <Fact>
+    Public Sub GetScheduler_gives_a_custom_date_row_its_own_duration()
+        Dim demo = db.Execute_Scalar_Integer("select UserId from tblUser where UInitial = 'DEMO'")
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType, CJobStatus, SchedUserId, SchedDate, SchedStart, SchedEnd) values ('Baker', -1, 2, 1, " & demo & ", '2026-12-14', 540, 600)")
+        Dim id = db.Execute_DataTable("select CustomerId from tblCustomer where CName = 'Baker'").Rows(0)(0).ToString
+        db.Execute_Sql("insert tblJobCustomDates (CustomerId, CustomDate, CustomStart, CustomEnd, CustomUserId) values ('" & id & "', '2026-12-15', 480, 720, " & demo & ")")
+        Using dt = db.Execute_DataTable("exec uspGetScheduler @StartDate = '12/15/2026', @EndDate = '12/15/2026', @TechString = '" & demo & "'")
+            Dim row = dt.Select("CName = 'Baker'").Single()
+            Assert.Equal(#2026-12-15 08:00#, CDate(row("SchedStart")))
+            Assert.Equal(240, CInt(row("Duration")))
+        End Using
+    End Sub
+
+End Class
+
+''' <summary>One blank database with the demo data, shared by the cases of a class.</summary>
+Public Class BlankDatabase
+    Public ReadOnly Db As Database = Jobs.Blank_Database("ud_sql_results", True)
+End Class
