@@ -26,6 +26,18 @@ Public Class ScheduleAndReportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ReportJobs_shows_the_whole_job_total_due_on_a_job_with_no_payment()
+        db.Execute_Sql("insert tblItemList (FullName, ListType) values ('Labor', 0)")
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType) values ('Adams', -1, 0)")
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType, CJobStatus, ParentId) select 'Roof', -1, 2, 1, CustomerId from tblCustomer where CName = 'Adams'")
+        db.Execute_Sql("insert tblJobItem (CustomerId, JItemRef, JItemQuantity, JItemRate, JItemAmount, JItemPrintOnWO) select CustomerId, 'Labor', 1, 150, 150, -1 from tblCustomer where CName = 'Roof'")
+        Using dt = db.Execute_DataTable("select [Job Total], [Total Due] from vwReportJobs where [Job Name] = 'Roof'")
+            Assert.Equal(150D, CDec(dt.Rows(0)("Job Total")))
+            Assert.Equal(150D, CDec(dt.Rows(0)("Total Due")))
+        End Using
+    End Sub
+
 End Class
 
 ''' <summary>One blank database with the demo data, shared by the cases of a class.</summary>
