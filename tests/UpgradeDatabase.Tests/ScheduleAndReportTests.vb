@@ -38,6 +38,14 @@ Public Class ScheduleAndReportTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ReportJobItems_leaves_out_the_items_of_a_deleted_job()
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType) values ('Carter', -1, 0)")
+        db.Execute_Sql("insert tblCustomer (CName, CIsActive, RecordType, CJobStatus, Deleted, ParentId) select 'Fence', -1, 2, 1, -1, CustomerId from tblCustomer where CName = 'Carter'")
+        db.Execute_Sql("insert tblJobItem (CustomerId, JItemRef, JItemAmount, JItemPrintOnWO, JItemGroupType) select CustomerId, 'Posts', 80, -1, 'GroupSub' from tblCustomer where CName = 'Fence'")
+        Assert.Equal(0, db.Execute_Scalar_Integer("select count(*) from vwReportJobItems where [Job Name] = 'Fence'"))
+    End Sub
+
 End Class
 
 ''' <summary>One blank database with the demo data, shared by the cases of a class.</summary>
