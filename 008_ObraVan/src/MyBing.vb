@@ -174,7 +174,7 @@ Public Module MyBing
     Public Function CenterPointRoadMapUrl(gcord As ObraVan.Utilities.GeoCoordinates, zoom As Integer, wPixels As Integer, hPixels As Integer) As String
         Return System.Uri.EscapeUriString(String.Format("{0}/{1},{2}/{3}?mapSize={4},{5}&key={6}", _
                 MyBing.BingRestUrl & "/Imagery/Map/Road", _
-                gcord.Latitude.ToString(), gcord.Longitude.ToString(), _
+                gcord.Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture), gcord.Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture), _
                 zoom.ToString(), wPixels.ToString(), hPixels.ToString(), BingKey))
     End Function
 
@@ -223,7 +223,7 @@ Public Module MyBing
             If (rwayp.Length > 0) Then
                 rwayp.Append("&")
             End If
-            rwayp.AppendFormat("wp.{0}={1},{2}", _
+            rwayp.AppendFormat(System.Globalization.CultureInfo.InvariantCulture, "wp.{0}={1},{2}", _
                         i, _
                         gc.Latitude, _
                         gc.Longitude)
