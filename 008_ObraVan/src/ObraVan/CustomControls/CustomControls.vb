@@ -232,7 +232,9 @@ Public Class MultiColumnComboBox
             ' and the Catch draws the item's ToString instead.
             box = CType(Me.Items(e.Index), ListViewItem)
             If Columns < 2 Then
-                e.Graphics.DrawString(box.Text, e.Font, New SolidBrush(e.ForeColor), rectangle.Left, rectangle.Top)
+                Using brush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(box.Text, e.Font, brush, rectangle.Left, rectangle.Top)
+                End Using
             Else
                 Dim vsbw As Integer = CInt(IIf(Items.Count > MaxDropDownItems, System.Windows.Forms.SystemInformation.VerticalScrollBarWidth, 0))
                 Dim width As Integer = rectangle.Left
