@@ -44,7 +44,9 @@ Namespace ObraVan.CustomControls
 
                 ' If more than one column, do it this way...
                 If Columns < 2 Then
-                    e.Graphics.DrawString(lListItem.Text, e.Font, New SolidBrush(e.ForeColor), lBounds.Left, lBounds.Top)
+                    Using lBrush As New SolidBrush(e.ForeColor)
+                        e.Graphics.DrawString(lListItem.Text, e.Font, lBrush, lBounds.Left, lBounds.Top)
+                    End Using
                 Else
 
                     Dim x As Integer = lBounds.Left
