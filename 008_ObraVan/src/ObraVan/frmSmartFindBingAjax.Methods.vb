@@ -2,6 +2,7 @@ Imports ObraVan.ObraVan.DataClasses
 Imports ObraVan.ObraVan.Utilities
 Imports System.Text
 Imports System.Data.SqlClient
+Imports System.Globalization
 Imports MiroRia.Data
 Imports MapPoint
 Imports ObraVan.ObraVan.CustomControls
@@ -481,7 +482,7 @@ Partial Public Class frmSmartFindBingAjax
                     If custB IsNot Nothing Then
                         ' The arguments go latitude, longitude, latitude, longitude. Note that
                         ' this method receives the start point longitude first.
-                        Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & custB.Latitude & ", " & custB.Longitude & ")"
+                        Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & custB.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & custB.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                         Dim dist As Decimal = pDb.Execute_Scalar_Decimal(commandText)
                         ' A result of -1 is skipped, which leaves the column's value from the
                         ' procedure.
@@ -496,7 +497,7 @@ Partial Public Class frmSmartFindBingAjax
                         Dim custA As GeoCoordinates = MyBing.CustomerGeocode(New Guid(tblRow("NextCustomerId").ToString), False, mbaControl.SRControl.SessionKey)
 
                         If custA IsNot Nothing Then
-                            Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & custA.Latitude & ", " & custA.Longitude & ")"
+                            Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & custA.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & custA.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                             Dim dist As Decimal = pDb.Execute_Scalar_Decimal(commandText)
                             If dist <> -1 Then
                                 If m_isKm Then dist = dist * 1.609344
@@ -512,7 +513,7 @@ Partial Public Class frmSmartFindBingAjax
                     Dim custB As GeoCoordinates = MyBing.CustomerGeocode(New Guid(tblRow("AvailCustomerId").ToString), False, mbaControl.SRControl.SessionKey)
 
                     If custB IsNot Nothing Then
-                        Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & custB.Latitude & ", " & custB.Longitude & ")"
+                        Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & custB.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & custB.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                         Dim dist As Decimal = pDb.Execute_Scalar_Decimal(commandText)
                         If dist <> -1 Then
                             If m_isKm Then dist = dist * 1.609344
@@ -524,7 +525,7 @@ Partial Public Class frmSmartFindBingAjax
                         Dim custA As GeoCoordinates = MyBing.CustomerGeocode(New Guid(tblRow("NextCustomerId").ToString), False, mbaControl.SRControl.SessionKey)
 
                         If custA IsNot Nothing Then
-                            Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat & ", " & pStartLon & ", " & custA.Latitude & ", " & custA.Longitude & ")"
+                            Dim commandText As String = "select dbo.fnGpsDistanceBetweenPoints(" & pStartLat.ToString(CultureInfo.InvariantCulture) & ", " & pStartLon.ToString(CultureInfo.InvariantCulture) & ", " & custA.Latitude.ToString(CultureInfo.InvariantCulture) & ", " & custA.Longitude.ToString(CultureInfo.InvariantCulture) & ")"
                             Dim dist As Decimal = pDb.Execute_Scalar_Decimal(commandText)
                             If dist <> -1 Then
                                 If m_isKm Then dist = dist * 1.609344
