@@ -573,11 +573,10 @@ Partial Public Class frmSmartFindBingAjax
                                     tblRow("AvailMinsToTarget") = data(0).DrivingMinutes
                                 End If
 
-                                ' Drops every waypoint after index 0 so that the next query is
-                                ' again a single leg from the start.
-                                route.RemoveAfter(0)
-
                             End If
+                            ' Drops every waypoint after index 0 so that the next query is
+                            ' again a single leg from the start.
+                            route.RemoveAfter(0)
 
                         End If
 
@@ -594,9 +593,8 @@ Partial Public Class frmSmartFindBingAjax
                                         tblRow("NextMinsToTarget") = data(0).DrivingMinutes
                                     End If
 
-                                    route.RemoveAfter(0)
-
                                 End If
+                                route.RemoveAfter(0)
 
                             End If
 
@@ -620,9 +618,8 @@ Partial Public Class frmSmartFindBingAjax
                                         tblRow("AvailMinsToTarget") = data(0).DrivingMinutes
                                     End If
 
-                                    route.RemoveAfter(0)
-
                                 End If
+                                route.RemoveAfter(0)
 
                             End If
                         End If
@@ -638,9 +635,8 @@ Partial Public Class frmSmartFindBingAjax
                                     tblRow("NextMinsToTarget") = data(0).DrivingMinutes
                                 End If
 
-                                route.RemoveAfter(0)
-
                             End If
+                            route.RemoveAfter(0)
                         End If
 
                 End Select
