@@ -151,6 +151,26 @@ Public Class QuickBooksOnlineTests
     End Sub
 
     <Fact>
+    Public Sub SendSalesReceipt_SendsEveryLineOfTheReceipt()
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        Dim rcpt = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendSalesReceiptAddRq()
+        rcpt.CustomerRef.ListID.SetValue("1")
+        For Each l In {Tuple.Create("Labor", 170), Tuple.Create("Filter", 30)}
+            Dim line = rcpt.ORSalesReceiptLineAddList.Append().SalesReceiptLineAdd
+            line.ItemRef.FullName.SetValue(l.Item1)
+            line.Amount.SetValue(l.Item2)
+        Next
+        Dim txnId As String = Nothing
+
+        qbf.SendSalesReceipt(rcpt, txnId)
+
+        Dim receipt = Stored("SalesReceipt").Single()
+        Assert.Equal(txnId, receipt("Id").ToString)
+        Assert.Equal({"20", "21"}, receipt("Line").Select(Function(l) l("AnyIntuitObject")("ItemRef")("Value").ToString))
+        Assert.Equal(200D, CDec(receipt("TotalAmt")))
+    End Sub
+
+    <Fact>
     Public Sub SendTimeActivity_NamesTheEmployeeAndTheHours()
         Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
         Dim tt = New Interop.QBFC16.QBSessionManager().CreateMsgSetRequest("US", 16, 0).AppendTimeTrackingAddRq()
