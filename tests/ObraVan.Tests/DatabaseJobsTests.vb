@@ -33,6 +33,17 @@ Public Class DatabaseJobsTests
     End Sub
 
     <Fact>
+    Public Sub SSCopyXML_KeepsTheAccentsOfTheItemNames()
+        Dim db As New SqlDatabase(BulkTable)
+        Dim copy As Object = CreateObject("ObraVan.SSCopyXML")
+        copy.ConnectionString = db.OdbcConnectionString
+
+        Assert.True(CBool(copy.CopyXML("<QBXML><QBXMLMsgsRs><ItemServiceQueryRs><ItemServiceRet><FullName>Café</FullName><IsActive>true</IsActive>" &
+            "<SalesOrPurchase><Desc>Déjà vu</Desc><Price>5</Price></SalesOrPurchase></ItemServiceRet></ItemServiceQueryRs></QBXMLMsgsRs></QBXML>", "ServiceType")))
+        Assert.Equal("Déjà vu", CStr(db.Execute("select [Desc] from tblBulkUpdateItemList where FullName = @p0", "Café")))
+    End Sub
+
+    <Fact>
     Public Sub SaveCListIDFile_SavesUnderTheImagesFolderWithoutOverwriting()
         Dim images = IO.Path.Combine(IO.Path.GetTempPath(), "ObraVanImages_" & Guid.NewGuid().ToString("N"))
         Dim db As New SqlDatabase("CREATE TABLE tblSetup (ImagesDir nvarchar(255) NULL)")
