@@ -51,6 +51,15 @@ Public Class QuickBooksDesktopTests
     End Sub
 
     <Fact>
+    Public Sub SyncAllCustomers_KeepsAnAmpersandInTheName()
+        IO.File.WriteAllText(mCompanyFile, IO.File.ReadAllText(mCompanyFile).Replace("<FullName>Acme</FullName>", "<FullName>Acme &amp; Sons</FullName>"))
+        Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+        qbf.SyncAllCustomers(False, False)
+
+        Assert.Equal("Acme & Sons", CStr(mDb.Execute("select CFullName from tblCustomer where CListID = '80000001-1'")))
+    End Sub
+
+    <Fact>
     Public Sub GetServiceItems_CopiesTheCompanyFilesItemsToTheBulkUpdateList()
         mDb.Execute("CREATE TABLE [dbo].[tblBulkUpdateItemList]([Id] [uniqueidentifier] NOT NULL DEFAULT (newid()), [FullName] [nvarchar](255) NOT NULL, " &
             "[Desc] [nvarchar](max) NULL, [Price] [decimal](18, 7) NOT NULL, [SalesTaxCodeRef] [nvarchar](50) NULL, [ListType] [smallint] NOT NULL, [Class] nvarchar(255) NULL, " &
