@@ -60,6 +60,20 @@ Public Class QuickBooksDesktopTests
     End Sub
 
     <Fact>
+    Public Sub SyncAllCustomers_ReadsTheBalanceUnderACommaDecimalCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim qbf As Object = CreateObject("ObraVan.QBFunctions")
+            qbf.SyncAllCustomers(False, False)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+
+        Assert.Equal(125.5D, CDec(mDb.Execute("select COpenBalance from tblCustomer where CListID = '80000001-1'")))
+    End Sub
+
+    <Fact>
     Public Sub GetServiceItems_CopiesTheCompanyFilesItemsToTheBulkUpdateList()
         mDb.Execute("CREATE TABLE [dbo].[tblBulkUpdateItemList]([Id] [uniqueidentifier] NOT NULL DEFAULT (newid()), [FullName] [nvarchar](255) NOT NULL, " &
             "[Desc] [nvarchar](max) NULL, [Price] [decimal](18, 7) NOT NULL, [SalesTaxCodeRef] [nvarchar](50) NULL, [ListType] [smallint] NOT NULL, [Class] nvarchar(255) NULL, " &
