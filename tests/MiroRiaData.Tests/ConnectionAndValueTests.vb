@@ -83,4 +83,28 @@ Public Class OdbcExecuteTests
         Assert.Equal({"Belt", "Filter"}, t.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray())
         IO.File.Delete(file)
     End Sub
+
+    Private Class Row
+        Inherits DataClass
+        Public Sub New()
+            m_TableName = "tblRow"
+            m_IdField = "Id"
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub DataObject_Save_Of_An_Unchanged_Record_Writes_Nothing()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
+        Dim cs As String = "Driver=SQLite3;Database=" & file
+        Dim db As New Database(DataObject.DATABASE_TYPE.ODBC, cs)
+        db.Execute_NonQuery("create table tblRow (Id varchar(36) primary key, Name varchar(50))")
+        Dim id As Guid = Guid.NewGuid()
+        db.Execute_NonQuery("insert into tblRow (Id, Name) values ('" & id.ToString() & "', 'kept')")
+        Dim dob As New DataObject(DataObject.DATABASE_TYPE.ODBC, cs)
+        Dim r As New Row()
+        dob.Get_One_Object_By_ID(r, id)
+        dob.Save_Object(r, "tester")
+        Assert.Equal("kept", db.Execute_Scalar_String("select Name from tblRow"))
+        IO.File.Delete(file)
+    End Sub
 End Class
