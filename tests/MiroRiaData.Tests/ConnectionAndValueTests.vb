@@ -107,4 +107,28 @@ Public Class OdbcExecuteTests
         Assert.Equal("kept", db.Execute_Scalar_String("select Name from tblRow"))
         IO.File.Delete(file)
     End Sub
+
+    Private Class Rows
+        Inherits DataCollection
+        Public Sub New(cs As String)
+            MyBase.New(DataObject.DATABASE_TYPE.ODBC, cs)
+            TableName = "tblRow"
+            LinkField = "Name"
+            LinkValue = "kept"
+        End Sub
+        Public Overrides Sub Add(pList As DataList)
+            List.Add(pList)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub DataCollection_Count_Queries_Through_Its_Own_Database_Type()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".db")
+        Dim cs As String = "Driver=SQLite3;Database=" & file
+        Dim db As New Database(DataObject.DATABASE_TYPE.ODBC, cs)
+        db.Execute_NonQuery("create table tblRow (Id varchar(36) primary key, Name varchar(50))")
+        db.Execute_NonQuery("insert into tblRow (Id, Name) values ('a', 'kept'), ('b', 'kept'), ('c', 'other')")
+        Assert.Equal(2, New Rows(cs).Count)
+        IO.File.Delete(file)
+    End Sub
 End Class
