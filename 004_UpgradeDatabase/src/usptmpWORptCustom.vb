@@ -40,12 +40,12 @@ Public Class usptmpWORptCustom
             x.AppendLine("--By definition, whatever happens regarding the @tmpTable create/recreate will happen to @tmpView and @tmpViewSummary in parallel along with some existence checking to promote stability.")
             ' Suppresses the row-count messages from the delete statements.
             x.AppendLine("set nocount on; ")
-            x.AppendLine("declare @script nvarchar(max), @crlf nvarchar(2), @hasfield bit, @field nvarchar(256)")
+            x.AppendLine("declare @script nvarchar(max), @crlf nvarchar(2), @hasfield bit, @field nvarchar(256), @objName nvarchar(1100)")
             ' With @workstation N'WS1' the objects are tmpWORptCustomWS1, tmpWORptCustomWS1Record
             ' and tmpWORptCustomWS1View plus its suffixed views. The longest derived name,
             ' tmpWORptCustom + workstation + ViewCustomWorkOrderHistoryServicedEquip, is 53
-            ' characters plus the workstation. A workstation name must therefore stay within 75
-            ' characters to fit the 128-character identifier limit.
+            ' characters plus the workstation. QUOTENAME returns NULL for input over 128
+            ' characters, so a workstation name must stay within 75 characters.
             x.AppendLine("select @crlf = CHAR(13) + CHAR(10), @field = N'Ver13', @tmpTable = N'tmpWORptCustom' + @workstation, @tmpView = N'tmpWORptCustom' + @workstation + N'View'")
             x.AppendLine("")
             ' Existing tables that carry the current marker column are only emptied, never
@@ -54,20 +54,19 @@ Public Class usptmpWORptCustom
             x.AppendLine("if object_id(@tmpTable) is null")
             x.AppendLine("    select @docreate = 1")
             x.AppendLine("else begin")
-            ' The two VB literals join into one T-SQL line. For a @tmpTable of tmpWORptCustomWS1
-            ' the executed text is: select @res = case when COL_LENGTH('dbo.tmpWORptCustomWS1',
-            ' 'Ver13') IS NOT NULL then 1 else 0 end. COL_LENGTH gives NULL when the column is
+            ' The object and column names are passed as parameters rather than concatenated, and
+            ' the object name is dbo-qualified and quoted. COL_LENGTH gives NULL when the column is
             ' absent, so a table built under an older marker reads as 0 and is rebuilt.
-            x.AppendLine("    select @script = N'select @res = case when COL_LENGTH(''dbo." + "' + @tmpTable + N''', ''' + @field + N''') IS NOT NULL then 1 else 0 end'")
-            x.AppendLine("    exec sp_executesql @script, N'@res bit OUTPUT', @res = @hasfield OUTPUT")
+            x.AppendLine("    select @objName = N'dbo.' + quotename(@tmpTable), @script = N'select @res = case when COL_LENGTH(@obj, @col) IS NOT NULL then 1 else 0 end'")
+            x.AppendLine("    exec sp_executesql @script, N'@obj nvarchar(1100), @col nvarchar(256), @res bit OUTPUT', @obj = @objName, @col = @field, @res = @hasfield OUTPUT")
             x.AppendLine("    if IsNull(@hasfield, 0) = 1")
             x.AppendLine("        select @docreate = 0")
             x.AppendLine("    else begin")
             ' Both tables are dropped together so that the rebuild under @docreate recreates them
             ' as a pair under the same marker.
-            x.AppendLine("        select @script = N'drop table ' + @tmpTable")
+            x.AppendLine("        select @script = N'drop table ' + quotename(@tmpTable)")
             x.AppendLine("        exec sp_executesql @script")
-            x.AppendLine("		select @script = N'drop table ' + @tmpTable + 'Record'")
+            x.AppendLine("		select @script = N'drop table ' + quotename(@tmpTable + 'Record')")
             x.AppendLine("		exec sp_executesql @script")
             x.AppendLine("        select @docreate = 1")
             x.AppendLine("    end")
@@ -76,60 +75,61 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @docreate = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("      N'CREATE TABLE dbo.tmpWORptCustom(' + @crlf")
-            x.AppendLine("    + N'Id uniqueidentifier NOT NULL CONSTRAINT DF_tmpWORptCustom_Id DEFAULT (newid()),' + @crlf")
+            x.AppendLine("      N'CREATE TABLE dbo.[tmpWORptCustom](' + @crlf")
+            x.AppendLine("    + N'Id uniqueidentifier NOT NULL CONSTRAINT [DF_tmpWORptCustom_Id] DEFAULT (newid()),' + @crlf")
             x.AppendLine("    + N'CustomerId uniqueidentifier NOT NULL,' + @crlf")
             ' The view keeps only rows where Include is not 0. A row inserted without Include
             ' takes -1 and is reported; it drops out only when Include is set to 0.
-            x.AppendLine("    + N'[Include] smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_Include DEFAULT (-1),' + @crlf")
-            x.AppendLine("    + N'Src smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_Source DEFAULT (0),' + @crlf")
-            x.AppendLine("    + N'Balance decimal(18, 4) NOT NULL CONSTRAINT DF_tmpWORptCustom_Balance DEFAULT (0),' + @crlf")
-            x.AppendLine("    + N'SchedUserId int NOT NULL CONSTRAINT DF_tmpWORptCustom_SchedUserId DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'[Include] smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_Include] DEFAULT (-1),' + @crlf")
+            x.AppendLine("    + N'Src smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_Source] DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'Balance decimal(18, 4) NOT NULL CONSTRAINT [DF_tmpWORptCustom_Balance] DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'SchedUserId int NOT NULL CONSTRAINT [DF_tmpWORptCustom_SchedUserId] DEFAULT (0),' + @crlf")
             x.AppendLine("    + N'SchedDate datetime NULL,' + @crlf")
-            x.AppendLine("    + N'SchedStart smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_SchedStart DEFAULT (0),' + @crlf")
-            x.AppendLine("    + N'SchedEnd smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_SchedEnd DEFAULT (0),' + @crlf")
-            x.AppendLine("    + N'Sort smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_Sort DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'SchedStart smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_SchedStart] DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'SchedEnd smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_SchedEnd] DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'Sort smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_Sort] DEFAULT (0),' + @crlf")
             x.AppendLine("    + N'RecordId uniqueidentifier NULL,' + @crlf")
             x.AppendLine("    + N'HistoryId uniqueidentifier NULL,' + @crlf")
             x.AppendLine("    + N'BatchInvoiceId uniqueidentifier NULL,' + @crlf")
             x.AppendLine("    + N'ContractId uniqueidentifier NULL,' + @crlf")
-            x.AppendLine("    + N'ReminderEmailed smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_ReminderEmailed DEFAULT (0),' + @crlf")
-            x.AppendLine("    + N'ReminderMessaged smallint NOT NULL CONSTRAINT DF_tmpWORptCustom_ReminderMessaged DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'ReminderEmailed smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_ReminderEmailed] DEFAULT (0),' + @crlf")
+            x.AppendLine("    + N'ReminderMessaged smallint NOT NULL CONSTRAINT [DF_tmpWORptCustom_ReminderMessaged] DEFAULT (0),' + @crlf")
             x.AppendLine("    + N'SchedJobReminderEmailDate datetime NULL,' + @crlf")
             x.AppendLine("    + N'SchedJobReminderMessageDate datetime NULL,' + @crlf")
             ' A timestamp (rowversion) column is set by the server, so inserts must leave it out
             ' of their column list. The same holds for the Record table.
             x.AppendLine("    + N'RowVer timestamp NOT NULL,' + @crlf")
             x.AppendLine("    + @field + N' bit NULL,' + @crlf")
-            x.AppendLine("    + N'CONSTRAINT PK_tmpWORptCustom PRIMARY KEY CLUSTERED (Id ASC) ' + @crlf")
+            x.AppendLine("    + N'CONSTRAINT [PK_tmpWORptCustom] PRIMARY KEY CLUSTERED (Id ASC) ' + @crlf")
             x.AppendLine("    + N'WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON) ON [PRIMARY]' + @crlf")
             x.AppendLine("    + N') ON [PRIMARY]' + @crlf")
-            x.AppendLine("    + N'CREATE NONCLUSTERED INDEX IX_tmpWORptCustom_CustomerId ON dbo.tmpWORptCustom (CustomerId ASC) ON [PRIMARY];' + @crlf")
+            x.AppendLine("    + N'CREATE NONCLUSTERED INDEX [IX_tmpWORptCustom_CustomerId] ON dbo.[tmpWORptCustom] (CustomerId ASC) ON [PRIMARY];' + @crlf")
             ' Every CustomerId written here must exist in tblCustomer. While rows remain, the
             ' referenced customers cannot be deleted. WITH CHECK validates existing rows, and the
             ' following CHECK CONSTRAINT keeps the key enabled.
-            x.AppendLine("    + N'ALTER TABLE dbo.tmpWORptCustom WITH CHECK ADD CONSTRAINT FK_tmpWORptCustom_tblCustomer FOREIGN KEY(CustomerId)' + @crlf")
+            x.AppendLine("    + N'ALTER TABLE dbo.[tmpWORptCustom] WITH CHECK ADD CONSTRAINT [FK_tmpWORptCustom_tblCustomer] FOREIGN KEY(CustomerId)' + @crlf")
             x.AppendLine("    + N'REFERENCES dbo.tblCustomer (CustomerId);' + @crlf")
-            x.AppendLine("    + N'ALTER TABLE dbo.tmpWORptCustom CHECK CONSTRAINT FK_tmpWORptCustom_tblCustomer;' + @crlf")
+            x.AppendLine("    + N'ALTER TABLE dbo.[tmpWORptCustom] CHECK CONSTRAINT [FK_tmpWORptCustom_tblCustomer];' + @crlf")
             x.AppendLine("")
             ' The template is written with the bare name and then renamed as a whole. This also
             ' renames the DF_, PK_, IX_ and FK_ names, for example DF_tmpWORptCustom_Id to
             ' DF_tmpWORptCustomWS1_Id. Constraint names must be unique within the schema, so
             ' tables for two workstations could not coexist otherwise. The text tblCustomer does
-            ' not contain the searched name and is left as is.
-            x.AppendLine("    set @script = replace(@script, N'tmpWORptCustom', @tmpTable)")
+            ' not contain the searched name and is left as is. Each ] is doubled because the
+            ' names sit inside brackets.
+            x.AppendLine("    set @script = replace(@script, N'tmpWORptCustom', replace(@tmpTable, N']', N']]'))")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end else begin")
             ' A kept table is emptied, so on return both tables always exist with no rows.
-            x.AppendLine("    select @script = N'delete ' + @tmpTable")
+            x.AppendLine("    select @script = N'delete ' + quotename(@tmpTable)")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
             x.AppendLine("")
             x.AppendLine("if @docreate = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("      N'CREATE TABLE dbo.tmpWORptCustomRecord(' + @crlf")
-            x.AppendLine("    + N'Id uniqueidentifier NOT NULL CONSTRAINT DF_tmpWORptCustomRecord_Id DEFAULT (newid()),' + @crlf")
+            x.AppendLine("      N'CREATE TABLE dbo.[tmpWORptCustomRecord](' + @crlf")
+            x.AppendLine("    + N'Id uniqueidentifier NOT NULL CONSTRAINT [DF_tmpWORptCustomRecord_Id] DEFAULT (newid()),' + @crlf")
             x.AppendLine("    + N'CustomerId uniqueidentifier NOT NULL,' + @crlf")
             x.AppendLine("    + N'ParentId uniqueidentifier NULL,' + @crlf")
             x.AppendLine("    + N'CListID nvarchar(50) NULL,' + @crlf")
@@ -323,17 +323,17 @@ Public Class usptmpWORptCustom
             ' The existence check reads the marker on the main table only, so this copy is never
             ' consulted.
             x.AppendLine("    + @field + N' bit NULL,' + @crlf")
-            x.AppendLine("    + N'CONSTRAINT PK_tmpWORptCustomRecord PRIMARY KEY CLUSTERED (Id ASC) ' + @crlf")
+            x.AppendLine("    + N'CONSTRAINT [PK_tmpWORptCustomRecord] PRIMARY KEY CLUSTERED (Id ASC) ' + @crlf")
             x.AppendLine("    + N'WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON) ON [PRIMARY]' + @crlf")
             x.AppendLine("    + N') ON [PRIMARY]' + @crlf")
-            x.AppendLine("    + N'CREATE NONCLUSTERED INDEX IX_tmpWORptCustomRecord_CustomerId ON dbo.tmpWORptCustomRecord (CustomerId ASC) ON [PRIMARY];' + @crlf")
+            x.AppendLine("    + N'CREATE NONCLUSTERED INDEX [IX_tmpWORptCustomRecord_CustomerId] ON dbo.[tmpWORptCustomRecord] (CustomerId ASC) ON [PRIMARY];' + @crlf")
             x.AppendLine("")
             ' Same renaming as for the main table. The searched text includes the Record suffix,
             ' so PK_tmpWORptCustomRecord becomes PK_tmpWORptCustomWS1Record.
-            x.AppendLine("    set @script = replace(@script, N'tmpWORptCustomRecord', @tmpTable + 'Record')")
+            x.AppendLine("    set @script = replace(@script, N'tmpWORptCustomRecord', replace(@tmpTable + 'Record', N']', N']]'))")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end else begin")
-            x.AppendLine("    select @script = N'delete ' + @tmpTable + 'Record'")
+            x.AppendLine("    select @script = N'delete ' + quotename(@tmpTable + 'Record')")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
             x.AppendLine("")
@@ -347,7 +347,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView)")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -360,7 +360,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("      N'CREATE VIEW dbo.' + @tmpView + ' AS' + @crlf")
+            x.AppendLine("      N'CREATE VIEW dbo.' + quotename(@tmpView) + ' AS' + @crlf")
             x.AppendLine("    + N'SELECT c.CustomerId, c.ParentId, c.CustomerLink, c.ParentLink, c.CName, c.CClass, c.CBAddr1, c.CBAddr2, c.CBAddr3, c.CBCity, c.CBState, c.CBPostalCode' + @crlf")
             x.AppendLine("    + N', c.CSAddr1, c.CSAddr2, c.CSAddr3, c.CSCity, c.CSState, c.CSPostalCode, c.CPhone, c.CAltPhone, c.CFax, c.CEMail, c.CContact, c.CAltContact' + @crlf")
             x.AppendLine("    + N', c.CTypeRef, c.CTermsRef, c.CSalesRepRef, c.CItemSalesTaxRef, c.CJobDesc, c.CJobTypeRef, c.CJobInvoice, c.CJobInstructions' + @crlf")
@@ -395,7 +395,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("    + N', m.MCampaign CMktgCampaign' + @crlf")
             x.AppendLine("    + N', dbo.fnRoundToNearest(jt.Total, 0.01) Subtotal' + @crlf")
             x.AppendLine("    + N', dbo.fnRoundToNearest(jt.SalesTaxAmount, 0.01) SalesTax' + @crlf")
-            x.AppendLine("    + N'FROM dbo.' + @tmpTable + ' w JOIN dbo.tblCustomer c ON w.CustomerId = c.CustomerId' + @crlf")
+            x.AppendLine("    + N'FROM dbo.' + quotename(@tmpTable) + ' w JOIN dbo.tblCustomer c ON w.CustomerId = c.CustomerId' + @crlf")
             x.AppendLine("    + N'LEFT JOIN dbo.tblUser u ON w.SchedUserId = u.UserId' + @crlf")
             x.AppendLine("    + N'LEFT JOIN dbo.tblJobItem j ON c.CustomerID = j.CustomerID' + @crlf")
             x.AppendLine("    + N'LEFT JOIN dbo.tblSalesTax t ON c.CItemSalesTaxRef = t.CItemSalesTaxRef' + @crlf")
@@ -416,7 +416,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrders'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrders')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -428,9 +428,9 @@ Public Class usptmpWORptCustom
             x.AppendLine("    set @script = ")
             ' SELECT * binds to the Record table's columns at creation time. This is one reason
             ' the view is rebuilt whenever the tables are rebuilt.
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrders AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrders') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT * ' + @crlf")
-            x.AppendLine("	+ N'FROM dbo.' + @tmpTable + 'Record' + @crlf")
+            x.AppendLine("	+ N'FROM dbo.' + quotename(@tmpTable + 'Record') + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
@@ -441,7 +441,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderParentId'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderParentId')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -454,9 +454,9 @@ Public Class usptmpWORptCustom
             ' Grouping turns the record rows into distinct CListID and ParentId pairs. This view
             ' reads CustomWorkOrders, so it must be created after that view and before the
             ' equipment view that reads it.
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderParentId AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderParentId') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT CListID, ParentId ' + @crlf")
-            x.AppendLine("	+ N'FROM dbo.' + @tmpView + 'CustomWorkOrders ' + @crlf")
+            x.AppendLine("	+ N'FROM dbo.' + quotename(@tmpView + 'CustomWorkOrders') + ' ' + @crlf")
             x.AppendLine("	+ N'GROUP BY CListID, ParentId ' + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
@@ -468,7 +468,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderEquipment'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderEquipment')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -478,7 +478,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderEquipment AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderEquipment') + ' AS' + @crlf")
             ' Equipment is matched on the record's ParentId, so equipment belonging to the parent
             ' is listed for each distinct CListID and ParentId pair. This view depends on Record
             ' table contents, not on the main table.
@@ -490,7 +490,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("	+ N'  e.EUDF5 AS FirstOfEUDF5, e.EUDF6 AS FirstOfEUDF6, e.EUDF7 AS FirstOfEUDF7, ' + @crlf")
             x.AppendLine("	+ N'  e.EUDF8 AS FirstOfEUDF8, e.EUDF9 AS FirstOfEUDF9, e.EUDF10 AS FirstOfEUDF10, ' + @crlf")
             x.AppendLine("	+ N'  e.EUDF11 AS FirstOfEUDF11, e.EUDF12 AS FirstOfEUDF12 ' + @crlf")
-            x.AppendLine("	+ N'FROM dbo.' + @tmpView + 'CustomWorkOrderParentId AS tmp INNER JOIN tblEquipment AS e ON tmp.ParentId = e.CustomerId ' + @crlf")
+            x.AppendLine("	+ N'FROM dbo.' + quotename(@tmpView + 'CustomWorkOrderParentId') + ' AS tmp INNER JOIN tblEquipment AS e ON tmp.ParentId = e.CustomerId ' + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
@@ -501,7 +501,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderServicedEquipment'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderServicedEquipment')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -511,7 +511,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderServicedEquipment AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderServicedEquipment') + ' AS' + @crlf")
             ' The doubled quotes become '' and ' ' in the view. Under the default
             ' CONCAT_NULL_YIELDS_NULL setting, the CASE yields NULL when the equipment type has no
             ' u.UDFn, and that makes the whole column NULL; otherwise the value gets a trailing
@@ -533,7 +533,7 @@ Public Class usptmpWORptCustom
             ' Grouping by CustomerId lists each customer once. Without it, a customer with several
             ' main-table rows would repeat every serviced-equipment row. The same subquery serves
             ' the job-assign, history, asset-usage, correspondence and contract views.
-            x.AppendLine("	+ N'  (SELECT CustomerId FROM dbo.' + @tmpTable + ' GROUP BY CustomerId) AS w ON s.CustomerId = w.CustomerId LEFT OUTER JOIN' + @crlf")
+            x.AppendLine("	+ N'  (SELECT CustomerId FROM dbo.' + quotename(@tmpTable) + ' GROUP BY CustomerId) AS w ON s.CustomerId = w.CustomerId LEFT OUTER JOIN' + @crlf")
             x.AppendLine("	+ N'  vwEquipmentGroup AS g ON e.EGroupId = g.Id LEFT OUTER JOIN' + @crlf")
             x.AppendLine("	+ N'  tblSetupEquipmentType AS t ON e.ETypeId = t.Id LEFT OUTER JOIN' + @crlf")
             x.AppendLine("	+ N'  tblSetupUDFByType AS u ON e.ETypeId = u.TypeId' + @crlf")
@@ -548,7 +548,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderHistoryServicedEquip'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderHistoryServicedEquip')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -558,7 +558,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderHistoryServicedEquip AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderHistoryServicedEquip') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT s.Id, s.HistoryId, s.EquipmentId, s.Note, COALESCE(s.SEUDF1, '''') + CASE WHEN (u.UDF1 IS NOT NULL) THEN '' '' END AS SEUDF1, COALESCE(s.SEUDF2, '''') + CASE WHEN (u.UDF2 IS NOT NULL) THEN '' '' END AS SEUDF2, ' + @crlf")
             x.AppendLine("	+ N'  COALESCE(s.SEUDF3, '''') + CASE WHEN (u.UDF3 IS NOT NULL) THEN '' '' END AS SEUDF3, COALESCE(s.SEUDF4, '''') + CASE WHEN (u.UDF4 IS NOT NULL) THEN '' '' END AS SEUDF4, ' + @crlf")
             x.AppendLine("	+ N'  COALESCE(s.SEUDF5, '''') + CASE WHEN (u.UDF5 IS NOT NULL) THEN '' '' END AS SEUDF5, COALESCE(s.SEUDF6, '''') + CASE WHEN (u.UDF6 IS NOT NULL) THEN '' '' END AS SEUDF6, ' + @crlf")
@@ -574,7 +574,7 @@ Public Class usptmpWORptCustom
             ' The main table is joined directly on HistoryId without grouping. Main-table rows
             ' with a NULL HistoryId match nothing, and each row sharing a HistoryId yields its own
             ' copy.
-            x.AppendLine("	+ N'  dbo.' + @tmpTable + ' AS w ON s.HistoryId = w.HistoryId LEFT OUTER JOIN' + @crlf")
+            x.AppendLine("	+ N'  dbo.' + quotename(@tmpTable) + ' AS w ON s.HistoryId = w.HistoryId LEFT OUTER JOIN' + @crlf")
             x.AppendLine("	+ N'  vwEquipmentGroup AS g ON e.EGroupId = g.Id LEFT OUTER JOIN' + @crlf")
             x.AppendLine("	+ N'  tblSetupEquipmentType AS t ON e.ETypeId = t.Id LEFT OUTER JOIN' + @crlf")
             x.AppendLine("	+ N'  tblSetupUDFByType AS u ON e.ETypeId = u.TypeId' + @crlf")
@@ -588,7 +588,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderJobAssigns'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderJobAssigns')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -598,14 +598,14 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderJobAssigns AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderJobAssigns') + ' AS' + @crlf")
             ' Yields one row per user assigned to each listed customer.
             x.AppendLine("	+ N'SELECT c.CListID, u.UInitial AS SchedUser ' + @crlf")
             x.AppendLine("	+ N'FROM tblCustomer AS c INNER JOIN tblJobAssigns AS j ON c.CustomerId = j.CustomerId ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblUser AS u ON u.UserId = j.UserId ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN ' + @crlf")
             x.AppendLine("	+ N'(SELECT CustomerId ' + @crlf")
-            x.AppendLine("	+ N' FROM dbo.' + @tmpTable + ' AS tmp ' + @crlf")
+            x.AppendLine("	+ N' FROM dbo.' + quotename(@tmpTable) + ' AS tmp ' + @crlf")
             x.AppendLine("	+ N' GROUP BY CustomerId) AS tmp ON c.CustomerId = tmp.CustomerId ' + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
@@ -617,7 +617,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderHistory'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderHistory')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -627,7 +627,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderHistory AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderHistory') + ' AS' + @crlf")
             ' A view may carry ORDER BY only together with TOP. TOP 100 counts across all listed
             ' customers together, not per customer: three customers still yield at most 100
             ' history rows in total, the latest by CompleteDate and then CompleteStart. History is
@@ -645,7 +645,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("	+ N'  h.JUDF1, h.JUDF2, h.JUDF3, h.JUDF4, h.JUDF5, h.JUDF6, h.JUDF7, h.JUDF8, h.JUDF9, h.JUDF10, h.JUDF11, h.JUDF12, ' + @crlf")
             x.AppendLine("	+ N'  h.CJobBillType, h.CJobBillTypePosted, h.TmTravelStart, h.TmTravelEnd, h.TmTravelMins, h.TmJobStart, h.TmJobEnd, ' + @crlf")
             x.AppendLine("	+ N'  h.TmJobMins, h.TmOtherStart, h.TmOtherEnd, h.TmOtherMins, h.TmOtherDesc ' + @crlf")
-            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + @tmpTable + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
+            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + quotename(@tmpTable) + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblCustomer AS c ON tmp.CustomerId = c.CustomerId ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblHistory AS h ON c.ParentId = h.ParentId ' + @crlf")
             x.AppendLine("	+ N'ORDER BY h.CompleteDate DESC, h.CompleteStart DESC ' + @crlf")
@@ -659,7 +659,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderHistoryItem'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderHistoryItem')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -669,7 +669,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderHistoryItem AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderHistoryItem') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT hi.Id, hi.HistoryId, ' + @crlf")
             x.AppendLine("	+ N'  tmp.CListID, hi.HistoryId AS HCounter, hi.Id AS JICounter, hi.JItemRef, hi.JItemDesc, ' + @crlf")
             x.AppendLine("	+ N'  hi.JItemQuantity, hi.JItemRate, hi.JItemAmount, hi.JItemSalesTaxCode, hi.JItemClass, ' + @crlf")
@@ -680,7 +680,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("	+ N'  hi.JItemUDF7, hi.JItemUDF8, hi.JItemUDF9, hi.JItemUDF10, hi.JItemUDF11, hi.JItemUDF12 ' + @crlf")
             ' This view reads the history view, so items come only from the at most 100 histories
             ' it selects. The history view must therefore be created before this one.
-            x.AppendLine("	+ N'FROM ((dbo.' + @tmpView + 'CustomWorkOrderHistory AS tmp INNER JOIN tblHistoryItem AS hi ON tmp.HistoryId = hi.HistoryId) ' + @crlf")
+            x.AppendLine("	+ N'FROM ((dbo.' + quotename(@tmpView + 'CustomWorkOrderHistory') + ' AS tmp INNER JOIN tblHistoryItem AS hi ON tmp.HistoryId = hi.HistoryId) ' + @crlf")
             x.AppendLine("	+ N'  LEFT JOIN tblSalesTax AS tax ON tmp.CItemSalesTaxRef = tax.CItemSalesTaxRef) ' + @crlf")
             x.AppendLine("	+ N'  LEFT JOIN tblQBTaxCodes AS tc ON hi.JItemSalesTaxCode = tc.TaxCode ' + @crlf")
             x.AppendLine("")
@@ -693,7 +693,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderAssetUsage'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderAssetUsage')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -703,7 +703,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderAssetUsage AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderAssetUsage') + ' AS' + @crlf")
             ' The inner join to tblAssets leaves out usage rows whose AssetId has no asset.
             x.AppendLine("	+ N'SELECT au.Id AS UCounter, c.CListID, au.AssetId, a.AName AS FirstOfAssetID, au.ULocation AS FirstOfULocation, ' + @crlf")
             x.AppendLine("	+ N'  au.UNotes AS FirstOfUNotes, au.UServiced AS FirstOfUServiced, ' + @crlf")
@@ -711,7 +711,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("	+ N'  au.AUUDF4 AS FirstOfAUUDF4, au.AUUDF5 AS FirstOfAUUDF5, au.AUUDF6 AS FirstOfAUUDF6, ' + @crlf")
             x.AppendLine("	+ N'  au.AUUDF7 AS FirstOfAUUDF7, au.AUUDF8 AS FirstOfAUUDF8, au.AUUDF9 AS FirstOfAUUDF9, ' + @crlf")
             x.AppendLine("	+ N'  au.AUUDF10 AS FirstOfAUUDF10, au.AUUDF11 AS FirstOfAUUDF11, au.AUUDF12 AS FirstOfAUUDF12 ' + @crlf")
-            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + @tmpTable + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
+            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + quotename(@tmpTable) + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblCustomer AS c ON tmp.CustomerId = c.CustomerId ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblAssetUsage AS au ON tmp.CustomerId = au.CustomerId ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblAssets AS a ON au.AssetId = a.AssetId ' + @crlf")
@@ -725,7 +725,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderAssets'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderAssets')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -735,11 +735,11 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderAssets AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderAssets') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT a.* ' + @crlf")
             ' This view reads the asset-usage view, so it must be created after it. a.* fixes the
             ' tblAssets column list at creation time.
-            x.AppendLine("	+ N'FROM (SELECT AssetId FROM dbo.' + @tmpView + 'CustomWorkOrderAssetUsage AS tmp GROUP BY AssetId) AS tmp INNER JOIN tblAssets AS a ON tmp.AssetId = a.AssetId ' + @crlf")
+            x.AppendLine("	+ N'FROM (SELECT AssetId FROM dbo.' + quotename(@tmpView + 'CustomWorkOrderAssetUsage') + ' AS tmp GROUP BY AssetId) AS tmp INNER JOIN tblAssets AS a ON tmp.AssetId = a.AssetId ' + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
@@ -750,7 +750,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderCorrespondence'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderCorrespondence')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -760,12 +760,12 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderCorrespondence AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderCorrespondence') + ' AS' + @crlf")
             ' Correspondence is matched on the customer itself, not on its parent.
             x.AppendLine("	+ N'SELECT j.CListID, c.CustomerId, c.Id, c.Id AS XCounter, ' + @crlf")
             x.AppendLine("	+ N'  c.XType, c.XAssignedTo, c.XDescription, c.XNotes, c.XFileName, ' + @crlf")
             x.AppendLine("	+ N'  c.XDueDate, c.XDueTime, c.XDueEnd, c.XComplete ' + @crlf")
-            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + @tmpTable + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
+            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + quotename(@tmpTable) + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblCustomer AS j ON tmp.CustomerId = j.CustomerId ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblCorrespondence AS c ON tmp.CustomerId = c.CustomerId ' + @crlf")
             x.AppendLine("")
@@ -778,7 +778,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderContract'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderContract')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -788,12 +788,12 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderContract AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderContract') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT c.Id, c.CustomerId, c.ContractName, c.ContractType, c.InceptionDate, c.ContractExpiry, c.WarrantyExpiry, ' + @crlf")
             x.AppendLine("	+ N'  c.LastRenewed, c.Status, c.MonthsBetweenBills, c.ContractLengthMonths, c.ContractAmount, c.BillAmount, c.MinAmountForInvoice, ' + @crlf")
             x.AppendLine("	+ N'  c.LastInvoice, c.RenewalAmount, c.EarlyDiscount, c.Notes, c.Salesperson, c.QBLineItem, c.CreateDate, c.CreatedBy, ' + @crlf")
             x.AppendLine("	+ N'  c.LastUpdated , c.LastUpdatedBy ' + @crlf")
-            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + @tmpTable + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
+            x.AppendLine("	+ N'FROM (SELECT CustomerId FROM dbo.' + quotename(@tmpTable) + ' AS tmp GROUP BY CustomerId) AS tmp ' + @crlf")
             x.AppendLine("	+ N'INNER JOIN tblCustomer AS j ON tmp.CustomerId = j.CustomerId ' + @crlf")
             ' Contracts are matched through the customer's ParentId, not its own CustomerId.
             x.AppendLine("	+ N'INNER JOIN tblContract AS c ON j.ParentId = c.CustomerId ' + @crlf")
@@ -807,7 +807,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderContractEquipment'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderContractEquipment')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -819,9 +819,9 @@ Public Class usptmpWORptCustom
             x.AppendLine("    set @script = ")
             ' This view and the contract-job view read the contract view, so they must come after
             ' it.
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderContractEquipment AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderContractEquipment') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT e.Id, e.ContractId, e.EquipmentId ' + @crlf")
-            x.AppendLine("	+ N'FROM dbo.' + @tmpView + 'CustomWorkOrderContract AS c INNER JOIN tblContractEquipment AS e ON c.Id = e.ContractId ' + @crlf")
+            x.AppendLine("	+ N'FROM dbo.' + quotename(@tmpView + 'CustomWorkOrderContract') + ' AS c INNER JOIN tblContractEquipment AS e ON c.Id = e.ContractId ' + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
@@ -832,7 +832,7 @@ Public Class usptmpWORptCustom
             x.AppendLine("else begin")
             x.AppendLine("    if @docreate = 1")
             x.AppendLine("    begin")
-            x.AppendLine("        select @script = N'drop view ' + @tmpView + 'CustomWorkOrderContractJob'")
+            x.AppendLine("        select @script = N'drop view ' + quotename(@tmpView + 'CustomWorkOrderContractJob')")
             x.AppendLine("        exec sp_executesql @script")
             x.AppendLine("        select @doView = 1")
             x.AppendLine("    end else")
@@ -842,10 +842,10 @@ Public Class usptmpWORptCustom
             x.AppendLine("if @doView = 1")
             x.AppendLine("begin")
             x.AppendLine("    set @script = ")
-            x.AppendLine("	N'CREATE VIEW dbo.' + @tmpView + 'CustomWorkOrderContractJob AS' + @crlf")
+            x.AppendLine("	N'CREATE VIEW dbo.' + quotename(@tmpView + 'CustomWorkOrderContractJob') + ' AS' + @crlf")
             x.AppendLine("	+ N'SELECT j.Id, j.ContractId, j.CustomerId, j.VisitsIncluded, ' + @crlf")
             x.AppendLine("	+ N'  j.OverageAmountPerVisit, j.QBLineItem ' + @crlf")
-            x.AppendLine("	+ N'FROM dbo.' + @tmpView + 'CustomWorkOrderContract AS c INNER JOIN tblContractJob AS j ON c.Id = j.ContractId ' + @crlf")
+            x.AppendLine("	+ N'FROM dbo.' + quotename(@tmpView + 'CustomWorkOrderContract') + ' AS c INNER JOIN tblContractJob AS j ON c.Id = j.ContractId ' + @crlf")
             x.AppendLine("")
             x.AppendLine("    exec sp_executesql @script")
             x.AppendLine("end")
