@@ -145,14 +145,14 @@ Partial Public Class AssetEditControl
     Private Sub btnSelect_Click(sender As Object, e As EventArgs) Handles btnSelect.Click
         If SyncCellWithGrid() Then
             Using dlg As New PickListDialog
-            dlg.UnfilteredPickList = My.SimpleLists.GetAssetList(PMC.DL)
-            dlg.Text = "Select Asset"
-            dlg.ActiveFilterVisible = False
-            If dlg.ShowDialog() = DialogResult.OK Then
-                If Not dlg.SelectedItem.Equals(Nothing) Then
-                    UpdateSaveAsset(dlg.SelectedItem.Key, dlg.SelectedItem.Value.Name)
+                dlg.UnfilteredPickList = My.SimpleLists.GetAssetList(PMC.DL)
+                dlg.Text = "Select Asset"
+                dlg.ActiveFilterVisible = False
+                If dlg.ShowDialog() = DialogResult.OK Then
+                    If Not dlg.SelectedItem.Equals(Nothing) Then
+                        UpdateSaveAsset(dlg.SelectedItem.Key, dlg.SelectedItem.Value.Name)
+                    End If
                 End If
-            End If
             End Using
         End If
     End Sub

@@ -166,17 +166,17 @@ Public Class CustomerEditControl
         If SyncCellWithGrid() = False Then Exit Sub
 
         Using dlg As New PickListDialog
-        ' The customer list is reloaded each time the dialog opens.
-        dlg.UnfilteredPickList = My.SimpleLists.GetCustomerList(PMC.DL)
-        dlg.ActiveFilterVisible = True
-        dlg.Text = "Select Customer"
-        Dim rslt As DialogResult = dlg.ShowDialog
-        If rslt = Windows.Forms.DialogResult.OK Then
-            If Not dlg.SelectedItem.Equals(Nothing) Then
-                ' The label is not set here. It refreshes when the item raises ValueChanged.
-                UpdateSaveCustomer(dlg.SelectedItem.Key, dlg.SelectedItem.Value.Name)
+            ' The customer list is reloaded each time the dialog opens.
+            dlg.UnfilteredPickList = My.SimpleLists.GetCustomerList(PMC.DL)
+            dlg.ActiveFilterVisible = True
+            dlg.Text = "Select Customer"
+            Dim rslt As DialogResult = dlg.ShowDialog
+            If rslt = Windows.Forms.DialogResult.OK Then
+                If Not dlg.SelectedItem.Equals(Nothing) Then
+                    ' The label is not set here. It refreshes when the item raises ValueChanged.
+                    UpdateSaveCustomer(dlg.SelectedItem.Key, dlg.SelectedItem.Value.Name)
+                End If
             End If
-        End If
         End Using
     End Sub
 

@@ -171,19 +171,19 @@ Public Class EmailEditControl
         If SyncCellWithGrid() Then
 
             Using dlg As New EditEmailDialog
-            dlg.Item = MyItem
-            dlg.PMC = PMC
-            If dlg.ShowDialog = DialogResult.OK Then
-                Subject = dlg.Subject
-                MyItem.NotifyOtherPropertyChanged()
-            Else
-                ' A cancelled dialog may still have saved the item. In that case the new subject
-                ' is kept and listeners are notified.
-                If dlg.SavedItemInDialog Then
+                dlg.Item = MyItem
+                dlg.PMC = PMC
+                If dlg.ShowDialog = DialogResult.OK Then
                     Subject = dlg.Subject
                     MyItem.NotifyOtherPropertyChanged()
+                Else
+                    ' A cancelled dialog may still have saved the item. In that case the new subject
+                    ' is kept and listeners are notified.
+                    If dlg.SavedItemInDialog Then
+                        Subject = dlg.Subject
+                        MyItem.NotifyOtherPropertyChanged()
+                    End If
                 End If
-            End If
             End Using
         End If
     End Sub

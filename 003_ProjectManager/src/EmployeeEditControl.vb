@@ -165,16 +165,16 @@ Public Class EmployeeEditControl
         ' The picker opens only when the cell could be made current.
         If SyncCellWithGrid() Then
             Using Picker As New PickListDialog
-            Picker.UnfilteredPickList = My.SimpleLists.GetEmployeeList(ParentControl.DL)
-            Picker.ActiveFilterVisible = True
-            Picker.Text = "Select Employee"
-            Dim r As DialogResult = Picker.ShowDialog
-            If r = DialogResult.OK Then
-                If Not Picker.SelectedItem.Equals(Nothing) Then
-                    ' The list key is a Guid, converted to the Int32 id stored on the item.
-                    UpdateSaveEmployee(My.Globals.GuidToInt32(Picker.SelectedItem.Key), Picker.SelectedItem.Value.Name)
+                Picker.UnfilteredPickList = My.SimpleLists.GetEmployeeList(ParentControl.DL)
+                Picker.ActiveFilterVisible = True
+                Picker.Text = "Select Employee"
+                Dim r As DialogResult = Picker.ShowDialog
+                If r = DialogResult.OK Then
+                    If Not Picker.SelectedItem.Equals(Nothing) Then
+                        ' The list key is a Guid, converted to the Int32 id stored on the item.
+                        UpdateSaveEmployee(My.Globals.GuidToInt32(Picker.SelectedItem.Key), Picker.SelectedItem.Value.Name)
+                    End If
                 End If
-            End If
             End Using
         End If
     End Sub

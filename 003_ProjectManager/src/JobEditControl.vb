@@ -276,35 +276,35 @@ Public Class JobEditControl
         If Me.SyncCellWithGrid Then
             ' Show the Picklist dialog
             Using plDialog As New PickListDialog
-            ' Guid.Empty means no customer is linked, so every job is offered instead of that
-            ' customer's jobs.
-            If Me.PMC.LinkedCustomerId <> Guid.Empty Then
-                plDialog.UnfilteredPickList = My.SimpleLists.GetCustomerJobList(Me.PMC.LinkedCustomerId,
-                                                                            Me.PMC.DL)
-            Else
-                plDialog.UnfilteredPickList = My.SimpleLists.GetJobList(Me.PMC.DL)
-            End If
+                ' Guid.Empty means no customer is linked, so every job is offered instead of that
+                ' customer's jobs.
+                If Me.PMC.LinkedCustomerId <> Guid.Empty Then
+                    plDialog.UnfilteredPickList = My.SimpleLists.GetCustomerJobList(Me.PMC.LinkedCustomerId,
+                                                                                Me.PMC.DL)
+                Else
+                    plDialog.UnfilteredPickList = My.SimpleLists.GetJobList(Me.PMC.DL)
+                End If
 
-            plDialog.ActiveFilterVisible = True
-            plDialog.ButtonNewVisible = True
-            plDialog.Text = "Select Job"
-            If plDialog.ShowDialog = DialogResult.OK Then
-                If plDialog.CreateNew Then
-                    ' Clears the cell first, so it shows "(none)" until the create reply arrives.
-                    Me.ClearContents()
-                    ' Picklist has OK'd a create new record action.
-                    ' Ask PMC to start a new record create dialog. 
-                    ' Response comes to PMC.InteropUserControl_MessageReceived, via
-                    ' PMC.NewRecordStart_Sub, for the NewRecord message type.
-                    ' The reply contains the assigned ID for the record that's being created.
-                    Me.MyMsgId = Guid.NewGuid()
-                    Me.PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.CreateNewJob, Me.MyMsgId, String.Empty)
-                Else    'The picklist selected an item, if any.
-                    If plDialog.SelectedItem.Key <> Guid.Empty Then
-                        Me.UpdateSaveJob(plDialog.SelectedItem.Key, plDialog.SelectedItem.Value.Name)
+                plDialog.ActiveFilterVisible = True
+                plDialog.ButtonNewVisible = True
+                plDialog.Text = "Select Job"
+                If plDialog.ShowDialog = DialogResult.OK Then
+                    If plDialog.CreateNew Then
+                        ' Clears the cell first, so it shows "(none)" until the create reply arrives.
+                        Me.ClearContents()
+                        ' Picklist has OK'd a create new record action.
+                        ' Ask PMC to start a new record create dialog. 
+                        ' Response comes to PMC.InteropUserControl_MessageReceived, via
+                        ' PMC.NewRecordStart_Sub, for the NewRecord message type.
+                        ' The reply contains the assigned ID for the record that's being created.
+                        Me.MyMsgId = Guid.NewGuid()
+                        Me.PMC.InteropUserControl_SendMsg(My.Globals.InteropMsgType.CreateNewJob, Me.MyMsgId, String.Empty)
+                    Else    'The picklist selected an item, if any.
+                        If plDialog.SelectedItem.Key <> Guid.Empty Then
+                            Me.UpdateSaveJob(plDialog.SelectedItem.Key, plDialog.SelectedItem.Value.Name)
+                        End If
                     End If
                 End If
-            End If
             End Using
         End If
     End Sub

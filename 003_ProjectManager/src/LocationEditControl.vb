@@ -176,26 +176,26 @@ Public Class LocationEditControl
         End If
 
         Using pickListdialog As New PickListDialog
-        ' A Guid compared with Nothing tests against Guid.Empty. The site list is limited only
-        ' when a customer is linked.
-        If PMC.LinkedCustomerId <> Nothing Then
-            pickListdialog.UnfilteredPickList = My.SimpleLists.GetCustomerLocationList(PMC.LinkedCustomerId, PMC.DL)
-        Else
-            pickListdialog.UnfilteredPickList = My.SimpleLists.GetLocationList(PMC.DL)
-        End If
-        pickListdialog.ActiveFilterVisible = True
-        pickListdialog.Text = "Select Location"
-
-        If pickListdialog.ShowDialog = DialogResult.OK Then
-
-            ' Nothing is saved when the dialog returns OK but the selection equals Nothing.
-            If pickListdialog.SelectedItem.Equals(Nothing) Then
-                Exit Sub
+            ' A Guid compared with Nothing tests against Guid.Empty. The site list is limited only
+            ' when a customer is linked.
+            If PMC.LinkedCustomerId <> Nothing Then
+                pickListdialog.UnfilteredPickList = My.SimpleLists.GetCustomerLocationList(PMC.LinkedCustomerId, PMC.DL)
+            Else
+                pickListdialog.UnfilteredPickList = My.SimpleLists.GetLocationList(PMC.DL)
             End If
+            pickListdialog.ActiveFilterVisible = True
+            pickListdialog.Text = "Select Location"
 
-            UpdateSaveLocation(pickListdialog.SelectedItem.Key, pickListdialog.SelectedItem.Value.Name)
+            If pickListdialog.ShowDialog = DialogResult.OK Then
 
-        End If
+                ' Nothing is saved when the dialog returns OK but the selection equals Nothing.
+                If pickListdialog.SelectedItem.Equals(Nothing) Then
+                    Exit Sub
+                End If
+
+                UpdateSaveLocation(pickListdialog.SelectedItem.Key, pickListdialog.SelectedItem.Value.Name)
+
+            End If
         End Using
     End Sub
 

@@ -82,24 +82,24 @@ Public Class PJDAL
 
         Using Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
 
-        Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
+            Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
 
-        Dim l As New PickListStruct
+            Dim l As New PickListStruct
 
 
-        Do While Reader.Read
+            Do While Reader.Read
 
-            ' A NULL name becomes Nothing. UIsActive is cast with no DBNull check, so it must not
-            ' be NULL.
-            l.Name = IIf(IsDBNull(Reader.Item(1)), Nothing, Reader.Item(1))
-            l.Active = Reader.Item(2)
+                ' A NULL name becomes Nothing. UIsActive is cast with no DBNull check, so it must not
+                ' be NULL.
+                l.Name = IIf(IsDBNull(Reader.Item(1)), Nothing, Reader.Item(1))
+                l.Active = Reader.Item(2)
 
-            ' UserId goes through My.Globals.Int32ToGuid so that this list is keyed by Guid like
-            ' the other pick lists.
-            retItemList.Add(New KeyValuePair(Of Guid, PickListStruct)(My.Globals.Int32ToGuid(Reader.Item(0)), l))
+                ' UserId goes through My.Globals.Int32ToGuid so that this list is keyed by Guid like
+                ' the other pick lists.
+                retItemList.Add(New KeyValuePair(Of Guid, PickListStruct)(My.Globals.Int32ToGuid(Reader.Item(0)), l))
 
-        Loop
-        Return retItemList
+            Loop
+            Return retItemList
         End Using
     End Function
 
@@ -108,20 +108,20 @@ Public Class PJDAL
 
         Using Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
 
-        Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
+            Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
 
-        Dim l As New PickListStruct
+            Dim l As New PickListStruct
 
-        Do While Reader.Read
+            Do While Reader.Read
 
-            l.Name = IIf(IsDBNull(Reader.Item(1)), Nothing, Reader.Item(1))
-            ' tblAssets has no active column in this query, so every asset is listed as active.
-            l.Active = True
+                l.Name = IIf(IsDBNull(Reader.Item(1)), Nothing, Reader.Item(1))
+                ' tblAssets has no active column in this query, so every asset is listed as active.
+                l.Active = True
 
-            retItemList.Add(New KeyValuePair(Of Guid, PickListStruct)(Reader.Item(0), l))
+                retItemList.Add(New KeyValuePair(Of Guid, PickListStruct)(Reader.Item(0), l))
 
-        Loop
-        Return retItemList
+            Loop
+            Return retItemList
         End Using
     End Function
     ''' <summary>
@@ -168,23 +168,23 @@ Public Class PJDAL
 
         Using Reader As IDataReader = SSDB.Execute_DataReader(Command, CommandBehavior.Default)
 
-        Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
+            Dim retItemList As New ListEx(Of KeyValuePair(Of Guid, PickListStruct))(5, 250)
 
-        Do While Reader.Read
+            Do While Reader.Read
 
-            ' Declared inside the loop so each row starts from a fresh value.
-            Dim l As PickListStruct
+                ' Declared inside the loop so each row starts from a fresh value.
+                Dim l As PickListStruct
 
-            l.Name = IIf(IsDBNull(Reader.Item(1)), Nothing, Reader.Item(1))
-            ' CIsActive and CJobStatus are cast with no DBNull check, so NULL in either fails the
-            ' load.
-            l.Active = Reader.Item(2)
-            l.Status = Reader.Item(3)
+                l.Name = IIf(IsDBNull(Reader.Item(1)), Nothing, Reader.Item(1))
+                ' CIsActive and CJobStatus are cast with no DBNull check, so NULL in either fails the
+                ' load.
+                l.Active = Reader.Item(2)
+                l.Status = Reader.Item(3)
 
-            retItemList.Add(New KeyValuePair(Of Guid, PickListStruct)(Reader.Item(0), l))
+                retItemList.Add(New KeyValuePair(Of Guid, PickListStruct)(Reader.Item(0), l))
 
-        Loop
-        Return retItemList
+            Loop
+            Return retItemList
         End Using
     End Function
 
