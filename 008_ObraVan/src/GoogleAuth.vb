@@ -138,27 +138,27 @@ Public Class GoogleAuth
 	Private Async Function GetAccessTokenFromRefreshTokenAsync(refreshToken As String) As Task(Of String)
 		Using httpClient = New HttpClient()
 
-		' Builds the Token request
-		Dim tokenRequest = New Dictionary(Of String, String) From {
-			{"client_id", My.GCIClientId},
-			{"client_secret", My.GCIClientSecret},
-			{"refresh_token", refreshToken},
-			{"grant_type", "refresh_token"}
-		}
-		Dim content = New FormUrlEncodedContent(tokenRequest)
+			' Builds the Token request
+			Dim tokenRequest = New Dictionary(Of String, String) From {
+				{"client_id", My.GCIClientId},
+				{"client_secret", My.GCIClientSecret},
+				{"refresh_token", refreshToken},
+				{"grant_type", "refresh_token"}
+			}
+			Dim content = New FormUrlEncodedContent(tokenRequest)
 
-		' Performs the token request.
-		Using response As HttpResponseMessage = Await httpClient.PostAsync("https://oauth2.googleapis.com/token", content)
+			' Performs the token request.
+			Using response As HttpResponseMessage = Await httpClient.PostAsync("https://oauth2.googleapis.com/token", content)
 
-		If response.IsSuccessStatusCode Then
-			' Gets the response 
-			Dim responseString As String = Await response.Content.ReadAsStringAsync()
-			Dim tRecs = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(responseString)
-			If tRecs.ContainsKey("access_token") Then
-				Return tRecs.Item("access_token")
-			End If
-		End If
-		End Using
+				If response.IsSuccessStatusCode Then
+					' Gets the response 
+					Dim responseString As String = Await response.Content.ReadAsStringAsync()
+					Dim tRecs = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(responseString)
+					If tRecs.ContainsKey("access_token") Then
+						Return tRecs.Item("access_token")
+					End If
+				End If
+			End Using
 		End Using
 		Return Nothing
 	End Function

@@ -117,35 +117,35 @@ Public Class qboSalesReceiptOperations
                 ' Each QBFC line is copied to its own Line.
                 Dim lines As New List(Of Line)
                 For i As Integer = 0 To iAdd.ORSalesReceiptLineAddList.Count - 1
-                If iAdd.ORSalesReceiptLineAddList.GetAt(i) Is Nothing OrElse iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd Is Nothing Then Continue For
-                Dim lineItem As New Line
-                Dim detail As New SalesItemLineDetail
-                With iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd
+                    If iAdd.ORSalesReceiptLineAddList.GetAt(i) Is Nothing OrElse iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd Is Nothing Then Continue For
+                    Dim lineItem As New Line
+                    Dim detail As New SalesItemLineDetail
+                    With iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd
 
-                    lineItem.DetailType = LineDetailTypeEnum.SalesItemLineDetail
-                    lineItem.DetailTypeSpecified = True
+                        lineItem.DetailType = LineDetailTypeEnum.SalesItemLineDetail
+                        lineItem.DetailTypeSpecified = True
 
-                    If .ItemRef IsNot Nothing AndAlso .ItemRef.FullName.IsSet AndAlso Not String.IsNullOrWhiteSpace(.ItemRef.FullName.GetValue) Then
-                        ' Items are looked up by FullName in tblItemList, not in tblQBLists.
-                        Dim itemListId As String = db.Execute_Scalar_String_Fast(String.Format("select top 1 ListId from dbo.tblItemList where FullName = '{0}'", .ItemRef.FullName.GetValue.Replace("'", "''")))
-                        If Not String.IsNullOrWhiteSpace(itemListId) Then
-                            detail.ItemRef.ObjectOrNew.Value = itemListId
+                        If .ItemRef IsNot Nothing AndAlso .ItemRef.FullName.IsSet AndAlso Not String.IsNullOrWhiteSpace(.ItemRef.FullName.GetValue) Then
+                            ' Items are looked up by FullName in tblItemList, not in tblQBLists.
+                            Dim itemListId As String = db.Execute_Scalar_String_Fast(String.Format("select top 1 ListId from dbo.tblItemList where FullName = '{0}'", .ItemRef.FullName.GetValue.Replace("'", "''")))
+                            If Not String.IsNullOrWhiteSpace(itemListId) Then
+                                detail.ItemRef.ObjectOrNew.Value = itemListId
+                            End If
                         End If
-                    End If
 
-                    QBConversion.QBConversion.QBStringToObject(.Desc, lineItem.Description)
-                    ' The Specified flags follow the conversion results, so a quantity or amount
-                    ' that is not set is left out of the request.
-                    detail.QtySpecified = QBConversion.QBConversion.QBQuanToObject(.Quantity, detail.Qty)
-                    lineItem.AmountSpecified = QBConversion.QBConversion.QBAmountToObject(.Amount, lineItem.Amount)
+                        QBConversion.QBConversion.QBStringToObject(.Desc, lineItem.Description)
+                        ' The Specified flags follow the conversion results, so a quantity or amount
+                        ' that is not set is left out of the request.
+                        detail.QtySpecified = QBConversion.QBConversion.QBQuanToObject(.Quantity, detail.Qty)
+                        lineItem.AmountSpecified = QBConversion.QBConversion.QBAmountToObject(.Amount, lineItem.Amount)
 
-                    ' DetailType was set to SalesItemLineDetail above, so it matches the detail
-                    ' object attached here.
-                    lineItem.AnyIntuitObject = detail
+                        ' DetailType was set to SalesItemLineDetail above, so it matches the detail
+                        ' object attached here.
+                        lineItem.AnyIntuitObject = detail
 
-                    lines.Add(lineItem)
+                        lines.Add(lineItem)
 
-                End With
+                    End With
                 Next
                 If lines.Count > 0 Then qboRcpt.Line = lines.ToArray
             End If

@@ -93,14 +93,14 @@ Public Class CYLEREXGoogle
         Try
             Dim winhwnd = New HWndToIWin32Window(accessHWnd)
             Using frmGAuth As New frmGoogleAuth
-            frmGAuth.ShowDialog(winhwnd)
-            If frmGAuth.DialogResult <> DialogResult.OK _
-                OrElse Not frmGAuth.Authorized Then Return False
-            mRefreshToken = frmGAuth.RefreshToken
-            mCalendarId = frmGAuth.CalendarId
-            mAccount = frmGAuth.Account
-            mCalendarName = frmGAuth.CalendarName
-            Return True
+                frmGAuth.ShowDialog(winhwnd)
+                If frmGAuth.DialogResult <> DialogResult.OK _
+                    OrElse Not frmGAuth.Authorized Then Return False
+                mRefreshToken = frmGAuth.RefreshToken
+                mCalendarId = frmGAuth.CalendarId
+                mAccount = frmGAuth.Account
+                mCalendarName = frmGAuth.CalendarName
+                Return True
             End Using
         Catch ex As Exception
             ' Any exception is reported through CYLEREXGoogleError and the call returns False rather
@@ -563,15 +563,15 @@ Public Class SSFonts
     Public Function FontListForComboBox() As String Implements ISSFonts.FontListForComboBox
 
         Using lInstalledFontCollection As New System.Drawing.Text.InstalledFontCollection
-        Dim lFontList As String = String.Empty
-        For Each lFontFamily In lInstalledFontCollection.Families
-            If lFontList = String.Empty Then
-                lFontList = lFontFamily.Name
-            Else
-                lFontList &= ";" & lFontFamily.Name
-            End If
-        Next
-        Return (lFontList)
+            Dim lFontList As String = String.Empty
+            For Each lFontFamily In lInstalledFontCollection.Families
+                If lFontList = String.Empty Then
+                    lFontList = lFontFamily.Name
+                Else
+                    lFontList &= ";" & lFontFamily.Name
+                End If
+            Next
+            Return (lFontList)
         End Using
 
     End Function

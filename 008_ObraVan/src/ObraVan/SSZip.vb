@@ -21,18 +21,18 @@ Public Class SSZip
         Dim FileCount As Integer = CInt(c.InvokeMember("Count", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, Nothing))
         Dim ReturnValue As Integer = 0
         Using zipFileStream As IO.FileStream = IO.File.Create(pZipFileName)
-        Using ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zipFileStream)
+            Using ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(zipFileStream)
 
-        For I As Integer = 1 To FileCount
-            Dim aSourceFileName As String = CStr(c.InvokeMember("Item", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, New Object() {I}))
-            zip_File(aSourceFileName, ZipStream)
-            ReturnValue += 1
-        Next
+                For I As Integer = 1 To FileCount
+                    Dim aSourceFileName As String = CStr(c.InvokeMember("Item", Reflection.BindingFlags.InvokeMethod Or Reflection.BindingFlags.GetProperty, Nothing, pSourceFileNameCollection, New Object() {I}))
+                    zip_File(aSourceFileName, ZipStream)
+                    ReturnValue += 1
+                Next
 
-        ZipStream.Finish()
-        ZipStream.Close()
-        zipFileStream.Close()
-        End Using
+                ZipStream.Finish()
+                ZipStream.Close()
+                zipFileStream.Close()
+            End Using
         End Using
 
         Return ReturnValue
@@ -42,22 +42,22 @@ Public Class SSZip
         Dim aFI As New IO.FileInfo(pSourceFileName)
         If aFI.Exists = True Then
             Using StreamToZip As New IO.FileStream(pSourceFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-            ' For an empty file the upper bound is -1, which gives a zero-length array. Files of 2
-            ' GB or more overflow CInt.
-            Dim fileContents(CInt(StreamToZip.Length - 1)) As Byte
-            StreamToZip.Read(fileContents, 0, CInt(StreamToZip.Length))
-            StreamToZip.Close()
+                ' For an empty file the upper bound is -1, which gives a zero-length array. Files of 2
+                ' GB or more overflow CInt.
+                Dim fileContents(CInt(StreamToZip.Length - 1)) As Byte
+                StreamToZip.Read(fileContents, 0, CInt(StreamToZip.Length))
+                StreamToZip.Close()
 
-            ' Only the file name is stored. The folder is dropped, so two sources with the same
-            ' name produce the same entry name.
-            Dim zipEntry As ICSharpCode.SharpZipLib.Zip.ZipEntry = New ICSharpCode.SharpZipLib.Zip.ZipEntry(aFI.Name)
-            zipEntry.CompressionMethod = ICSharpCode.SharpZipLib.Zip.CompressionMethod.Deflated
-            zipEntry.Size = fileContents.Length
-            ' The entry is stamped with the time of zipping, not the file's own modified time.
-            zipEntry.DateTime = DateTime.Now
+                ' Only the file name is stored. The folder is dropped, so two sources with the same
+                ' name produce the same entry name.
+                Dim zipEntry As ICSharpCode.SharpZipLib.Zip.ZipEntry = New ICSharpCode.SharpZipLib.Zip.ZipEntry(aFI.Name)
+                zipEntry.CompressionMethod = ICSharpCode.SharpZipLib.Zip.CompressionMethod.Deflated
+                zipEntry.Size = fileContents.Length
+                ' The entry is stamped with the time of zipping, not the file's own modified time.
+                zipEntry.DateTime = DateTime.Now
 
-            pZos.PutNextEntry(zipEntry)
-            pZos.Write(fileContents, 0, fileContents.Length)
+                pZos.PutNextEntry(zipEntry)
+                pZos.Write(fileContents, 0, fileContents.Length)
             End Using
         End If
 
