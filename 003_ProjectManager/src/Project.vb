@@ -594,8 +594,6 @@ Public Class Project
             NewPJi.ILabel = NewLabel
             NewPJi.Save()
             DL.DeleteItem(ProjItem.Id)
-        Catch
-            Throw
         Finally
             PJItems = NewPJItems
             ProjectPreReqs = NewPreReqs
