@@ -48,14 +48,14 @@ Public Class ImageButton
         ' The outline is skipped when a border style is set, so it never draws over a toggled
         ' button's FixedSingle border.
         If m_Hilight = True AndAlso Me.BorderStyle = BorderStyle.None Then
-            Dim clip As Rectangle = Me.ClientRectangle
+            Dim client As Rectangle = Me.ClientRectangle
             Dim pen As New Pen(CustomColors.ButtonHilightBorder)
             ' Right and Bottom lie one pixel outside the rectangle, which is why those edges use
             ' -1.
-            e.Graphics.DrawLine(pen, clip.Left, clip.Top, clip.Right - 1, clip.Top)
-            e.Graphics.DrawLine(pen, clip.Left, clip.Top, clip.Left, clip.Bottom - 1)
-            e.Graphics.DrawLine(pen, clip.Left, clip.Bottom - 1, clip.Right - 1, clip.Bottom - 1)
-            e.Graphics.DrawLine(pen, clip.Right - 1, clip.Top, clip.Right - 1, clip.Bottom - 1)
+            e.Graphics.DrawLine(pen, client.Left, client.Top, client.Right - 1, client.Top)
+            e.Graphics.DrawLine(pen, client.Left, client.Top, client.Left, client.Bottom - 1)
+            e.Graphics.DrawLine(pen, client.Left, client.Bottom - 1, client.Right - 1, client.Bottom - 1)
+            e.Graphics.DrawLine(pen, client.Right - 1, client.Top, client.Right - 1, client.Bottom - 1)
             pen.Dispose()
         End If
     End Sub
