@@ -10,7 +10,6 @@ Public Class AssetCell
 
     Private ReadOnly EditControl As AssetEditControl = Nothing
     Private EditControlAdded As Boolean
-    Private HostGrid As DataGridView
 
     Protected Overrides Sub OnLeave(rowIndex As Integer, throughMouseClick As Boolean)
         MyBase.OnLeave(rowIndex, throughMouseClick)
@@ -53,10 +52,8 @@ Public Class AssetCell
                 EditControl.EditingControlDataGridView = Me.DataGridView
             End If
             Me.DataGridView.Controls.Add(EditControl)
-            Me.HostGrid = Me.DataGridView
-            AddHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
         End If
-        ' The control is hidden when the grid scrolls and shown again once the cell repaints.
+        ' The grid hides the control when it scrolls (MainProjectForm); each repaint shows it again.
         EditControl.Visible = True
         ' Repositioned on every paint to follow scrolling and resizing, inset 1 pixel per
         ' side. Example: a 100x30 cell at (10,20) gives a control at (11,21) sized 98x28.
@@ -64,20 +61,10 @@ Public Class AssetCell
         EditControl.Size = New Size(cellBounds.Size.Width - 2, cellBounds.Size.Height - 2)
     End Sub
 
-    Private Sub HostGrid_Scroll(sender As Object, e As ScrollEventArgs)
-        If EditControl IsNot Nothing AndAlso Not EditControl.IsDisposed Then
-            EditControl.Visible = False
-        End If
-    End Sub
-
     ''' <summary>
     ''' The hosted control belongs to this cell and is disposed with it.
     ''' </summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If Me.HostGrid IsNot Nothing Then
-            RemoveHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
-            Me.HostGrid = Nothing
-        End If
         If disposing AndAlso EditControl IsNot Nothing Then
             EditControl.Dispose()
         End If

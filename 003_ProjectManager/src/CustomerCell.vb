@@ -10,7 +10,6 @@ Public Class CustomerCell
     Private ReadOnly EditControl As CustomerEditControl = Nothing
 
     Private EditControlAdded As Boolean
-    Private HostGrid As DataGridView
     ''' <summary>
     ''' Forwards leave so the control drops its selection colours.
     ''' </summary>
@@ -62,10 +61,8 @@ Public Class CustomerCell
             EditControlAdded = True
             If Me.DataGridView IsNot Nothing Then EditControl.EditingControlDataGridView = Me.DataGridView
             Me.DataGridView.Controls.Add(EditControl)
-            Me.HostGrid = Me.DataGridView
-            AddHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
         End If
-        ' The control is hidden when the grid scrolls and shown again once the cell repaints.
+        ' The grid hides the control when it scrolls (MainProjectForm); each repaint shows it again.
         EditControl.Visible = True
         ' Every paint moves the control inside the cell with a 1-pixel inset. A 100x40 cell at
         ' (10,20) gives a 98x38 control at (11,21).
@@ -74,17 +71,7 @@ Public Class CustomerCell
 
     End Sub
 
-    Private Sub HostGrid_Scroll(sender As Object, e As ScrollEventArgs)
-        If EditControl IsNot Nothing AndAlso Not EditControl.IsDisposed Then
-            EditControl.Visible = False
-        End If
-    End Sub
-
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        If Me.HostGrid IsNot Nothing Then
-            RemoveHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
-            Me.HostGrid = Nothing
-        End If
         ' The cell owns its edit control and disposes it with itself.
         If disposing AndAlso EditControl IsNot Nothing Then EditControl.Dispose()
         MyBase.Dispose(disposing)

@@ -8,7 +8,6 @@ Public Class EmailCell
 
     Private ReadOnly EditControl As EmailEditControl = Nothing
     Private EditControlAdded As Boolean
-    Private HostGrid As DataGridView
 
     ''' <summary>
     ''' Passing Me lets the hosted control recognise the call as coming from the cell and restore
@@ -59,10 +58,8 @@ Public Class EmailCell
                 EditControl.EditingControlDataGridView = DataGridView
             End If
             DataGridView.Controls.Add(EditControl)
-            HostGrid = DataGridView
-            AddHandler HostGrid.Scroll, AddressOf HostGrid_Scroll
         End If
-        ' The control is hidden when the grid scrolls and shown again once the cell repaints.
+        ' The grid hides the control when it scrolls (MainProjectForm); each repaint shows it again.
         EditControl.Visible = True
         ' The control is moved and sized on every paint so it follows scrolling and resizing. The
         ' one-pixel inset keeps the grid lines visible: a 200x70 cell at (10,20) gets a 198x68
@@ -71,17 +68,7 @@ Public Class EmailCell
         EditControl.Size = New Size(cellBounds.Size.Width - 2, cellBounds.Size.Height - 2)
     End Sub
 
-    Private Sub HostGrid_Scroll(sender As Object, e As ScrollEventArgs)
-        If EditControl IsNot Nothing AndAlso Not EditControl.IsDisposed Then
-            EditControl.Visible = False
-        End If
-    End Sub
-
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If HostGrid IsNot Nothing Then
-            RemoveHandler HostGrid.Scroll, AddressOf HostGrid_Scroll
-            HostGrid = Nothing
-        End If
         If disposing AndAlso EditControl IsNot Nothing Then
             EditControl.Dispose()
         End If

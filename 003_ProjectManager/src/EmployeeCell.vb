@@ -12,7 +12,6 @@ Public Class EmployeeCell
 
     Private ReadOnly EditControl As EmployeeEditControl = Nothing
     Private EditControlAdded As Boolean
-    Private HostGrid As DataGridView
 
     Protected Overrides Sub OnLeave(ByVal rowIndex As Integer, ByVal throughMouseClick As Boolean)
         MyBase.OnLeave(rowIndex, throughMouseClick)
@@ -66,10 +65,8 @@ Public Class EmployeeCell
             If Me.DataGridView IsNot Nothing Then EditControl.EditingControlDataGridView = Me.DataGridView
             ' Add the control to the DataGridView's Controls collection if it hasn't already been added
             Me.DataGridView.Controls.Add(EditControl)
-            Me.HostGrid = Me.DataGridView
-            AddHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
         End If
-        ' The control is hidden when the grid scrolls and shown again once the cell repaints.
+        ' The grid hides the control when it scrolls (MainProjectForm); each repaint shows it again.
         EditControl.Visible = True
 
         ' Position the editing control over the cell
@@ -78,20 +75,10 @@ Public Class EmployeeCell
         EditControl.Size = New Size(cellBounds.Size.Width - 2, cellBounds.Size.Height - 2)
     End Sub
 
-    Private Sub HostGrid_Scroll(sender As Object, e As ScrollEventArgs)
-        If EditControl IsNot Nothing AndAlso Not EditControl.IsDisposed Then
-            EditControl.Visible = False
-        End If
-    End Sub
-
     ''' <summary>
     ''' The cell owns its edit control and disposes it with itself.
     ''' </summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If Me.HostGrid IsNot Nothing Then
-            RemoveHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
-            Me.HostGrid = Nothing
-        End If
         If disposing AndAlso Me.EditControl IsNot Nothing Then
             Me.EditControl.Dispose()
         End If

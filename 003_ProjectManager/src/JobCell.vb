@@ -7,7 +7,6 @@ Public Class JobCell
     Implements IPJCellInterface
     Private ReadOnly EditControl As JobEditControl = Nothing
     Private EditControlAdded As Boolean
-    Private HostGrid As DataGridView
     ''' <summary>
     ''' Forwards focus changes so the hosted control can switch its highlight colors.
     ''' </summary>
@@ -50,10 +49,8 @@ Public Class JobCell
                 EditControl.EditingControlDataGridView = DataGridView
             End If
             DataGridView.Controls.Add(EditControl)
-            HostGrid = DataGridView
-            AddHandler HostGrid.Scroll, AddressOf HostGrid_Scroll
         End If
-        ' The control is hidden when the grid scrolls and shown again once the cell repaints.
+        ' The grid hides the control when it scrolls (MainProjectForm); each repaint shows it again.
         EditControl.Visible = True
         ' Inset 1 px inside the cell borders. For example, a cell at (100,40) sized 200x30 gives
         ' the control (101,41) sized 198x28.
@@ -61,17 +58,7 @@ Public Class JobCell
         EditControl.Size = New Size(cellBounds.Size.Width - 2, cellBounds.Size.Height - 2)
     End Sub
 
-    Private Sub HostGrid_Scroll(sender As Object, e As ScrollEventArgs)
-        If EditControl IsNot Nothing AndAlso Not EditControl.IsDisposed Then
-            EditControl.Visible = False
-        End If
-    End Sub
-
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If HostGrid IsNot Nothing Then
-            RemoveHandler HostGrid.Scroll, AddressOf HostGrid_Scroll
-            HostGrid = Nothing
-        End If
         If disposing AndAlso EditControl IsNot Nothing Then
             EditControl.Dispose()
         End If

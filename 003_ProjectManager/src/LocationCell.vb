@@ -12,7 +12,6 @@ Public Class LocationCell
     ''' </summary>
     Private ReadOnly EditControl As LocationEditControl = Nothing
     Private EditControlAdded As Boolean
-    Private HostGrid As DataGridView
 
     ''' <summary>
     ''' Passes OnLeave call to EditControl
@@ -82,10 +81,8 @@ Public Class LocationCell
                 EditControl.EditingControlDataGridView = Me.DataGridView
             End If
             Me.DataGridView.Controls.Add(EditControl)
-            Me.HostGrid = Me.DataGridView
-            AddHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
         End If
-        ' The control is hidden when the grid scrolls and shown again once the cell repaints.
+        ' The grid hides the control when it scrolls (MainProjectForm); each repaint shows it again.
         EditControl.Visible = True
 
         ' Leaves a 1-pixel margin inside the cell. A cell at (100,40) sized 200x30 gives the
@@ -94,17 +91,7 @@ Public Class LocationCell
         EditControl.Size = New Size(cellBounds.Size.Width - 2, cellBounds.Size.Height - 2)
     End Sub
 
-    Private Sub HostGrid_Scroll(sender As Object, e As ScrollEventArgs)
-        If EditControl IsNot Nothing AndAlso Not EditControl.IsDisposed Then
-            EditControl.Visible = False
-        End If
-    End Sub
-
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If Me.HostGrid IsNot Nothing Then
-            RemoveHandler Me.HostGrid.Scroll, AddressOf HostGrid_Scroll
-            Me.HostGrid = Nothing
-        End If
         If disposing AndAlso Not (Me.EditControl Is Nothing) Then Me.EditControl.Dispose()
         MyBase.Dispose(disposing)
     End Sub

@@ -782,6 +782,15 @@ Public Class MainProjectForm
     Private Sub PhaseItemsGrid_SelectionChanged(sender As Object, e As EventArgs) Handles PhaseItemsGrid.SelectionChanged
         UpdatePhaseItemButtons()
     End Sub
+    ''' <summary>
+    ''' The controls that the item cells host are hidden when the grid scrolls, so none stays over
+    ''' the rows scrolled in; each cell shows its own again when it repaints.
+    ''' </summary>
+    Private Sub PhaseItemsGrid_Scroll(sender As Object, e As ScrollEventArgs) Handles PhaseItemsGrid.Scroll
+        For Each hosted As Control In PhaseItemsGrid.Controls
+            If TypeOf hosted Is IDataGridViewEditingControl AndAlso hosted IsNot PhaseItemsGrid.EditingControl Then hosted.Visible = False
+        Next
+    End Sub
     Private Sub PhasesGrid_SelectionChanged(sender As Object, e As EventArgs) Handles PhasesGrid.SelectionChanged
         UpdatePhaseButtons()
     End Sub
