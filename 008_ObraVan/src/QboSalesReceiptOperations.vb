@@ -117,10 +117,11 @@ Public Class qboSalesReceiptOperations
                 ' Each QBFC line is copied to its own Line.
                 Dim lines As New List(Of Line)
                 For i As Integer = 0 To iAdd.ORSalesReceiptLineAddList.Count - 1
-                    If iAdd.ORSalesReceiptLineAddList.GetAt(i) Is Nothing OrElse iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd Is Nothing Then Continue For
+                    Dim lineAdd = iAdd.ORSalesReceiptLineAddList.GetAt(i)
+                    If lineAdd Is Nothing OrElse lineAdd.SalesReceiptLineAdd Is Nothing Then Continue For
                     Dim lineItem As New Line
                     Dim detail As New SalesItemLineDetail
-                    With iAdd.ORSalesReceiptLineAddList.GetAt(i).SalesReceiptLineAdd
+                    With lineAdd.SalesReceiptLineAdd
 
                         lineItem.DetailType = LineDetailTypeEnum.SalesItemLineDetail
                         lineItem.DetailTypeSpecified = True
