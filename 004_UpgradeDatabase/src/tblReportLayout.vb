@@ -928,7 +928,7 @@ Public Class tblReportLayout
                   "'Fixed', NULL, NULL, NULL, 'Currency', NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, " &
                   "'Job Status', '=', 'Completed', NULL, 0, NULL, '=', NULL, NULL, 0, NULL, '=', NULL, NULL, 0, NULL, '=', NULL, NULL, " &
-                  "'([Job Status] = '''')', NULL, NULL, NULL);")
+                  "'([Job Status] = ''Completed'')', NULL, NULL, NULL);")
 
 
     m_Target.Execute_Sql(SB.ToString)

@@ -142,6 +142,8 @@ Public Class Jobs
         conv.TargetDb = db
         Assert.True(conv.Insert_Default_Reports())
         Assert.True(db.Execute_Scalar_Integer("select count(*) from tblReportLayout") > 0)
+        ' A stock "=" criterion and its stored filter name the same value.
+        Assert.Equal(0, db.Execute_Scalar_Integer("select count(*) from tblReportLayout where fld1Op = '=' and replace(fltr1, ' ', '') <> replace('([' + fld1 + ']=''' + fld1Val1 + ''')', ' ', '')"))
     End Sub
 
     <Fact>
