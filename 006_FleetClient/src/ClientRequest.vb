@@ -18,6 +18,11 @@ Public Class ClientRequest
     Private m_MdeFolder As String
     Protected m_DownloadedFiles As DownloadedFiles
     ''' <summary>
+    ''' The attachments put in the upload (customer CListID and file), recorded in
+    ''' offline_Attachments only once the server's reply has been applied.
+    ''' </summary>
+    Private m_SentAttachments As New List(Of KeyValuePair(Of String, IO.FileInfo))
+    ''' <summary>
     ''' Records in every upload file are split with UploadedFile.RecordDelimiter. Fields in the
     ''' login file use m_FieldDelim, while table files use UploadedFile.FieldDelimiter.
     ''' </summary>
@@ -67,8 +72,8 @@ Public Class ClientRequest
         lstDataFiles.Add(get_User_Info(temp_files))
         '// Get all data for requester
         lstDataFiles.AddRange(get_Changed_Data(temp_files))
-        ' This call also writes offline_Attachments rows before anything is sent. A file listed
-        ' here is not picked again later unless its size or write time changes.
+        ' A file listed here and recorded after a sync is not picked again later unless its size
+        ' or write time changes.
         lstAttachments = get_Changed_Attachments()
 
         '// Zip the data and attachment files then encrypt the zip file
@@ -129,9 +134,12 @@ Public Class ClientRequest
                 Dim params As New List(Of KeyValuePair(Of String, Object))
                 params.Add(New KeyValuePair(Of String, Object)("@dir", AppAttachmentFolder))
                 db.Execute_NonQuery(sql, params)
-                ' These three steps run only after the reply has been applied. If processing
-                ' throws, the change log and IsNew flags are kept, so the same changes are
-                ' gathered again next time.
+                ' These steps run only after the reply has been applied. If processing or the
+                ' upload fails, the change log, IsNew flags and attachment list are kept, so the
+                ' same changes and files are gathered again next time.
+                For Each sent As KeyValuePair(Of String, IO.FileInfo) In m_SentAttachments
+                    Me.update_Attachment_List(db, sent.Key, sent.Value)
+                Next
                 set_IsNew(db)
                 sql = "delete from USysChangedRecords"
                 db.Execute_NonQuery(sql)
@@ -359,7 +367,7 @@ Public Class ClientRequest
                                     If include Then
                                         lst.Add(ClistId & "\" & row("XFileName").ToString)
                                         Dim fi As New IO.FileInfo(folder)
-                                        Me.update_Attachment_List(db, ClistId, fi)
+                                        m_SentAttachments.Add(New KeyValuePair(Of String, IO.FileInfo)(ClistId, fi))
                                     End If
                                 End If
                             End If

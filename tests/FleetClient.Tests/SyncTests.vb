@@ -73,11 +73,15 @@ Public Class SyncTests
     End Sub
 
     <Fact>
-    Public Sub A_short_answer_from_the_server_leaves_the_change_log()
+    Public Sub A_short_answer_from_the_server_leaves_the_change_log_and_the_attachment_unsent()
         OfflineDb.Reset()
-        OfflineDb.Add_Customer(Guid.NewGuid(), "CX", "Refused", Guid.NewGuid(), "none.jpg")
+        OfflineDb.Add_Customer(Guid.NewGuid(), "CX", "Refused", Guid.NewGuid(), "photo.jpg")
+        Directory.CreateDirectory(Path.Combine(m_Root, "A", "Attachments", "CX"))
+        File.WriteAllBytes(Path.Combine(m_Root, "A", "Attachments", "CX", "photo.jpg"), {1, 2, 3})
         Sync("fleet1", "wrong password", Path.Combine(m_Root, "A"))
         Assert.Equal("2", OfflineDb.Scalar("select count(*) from USysChangedRecords"))
+        ' No stored size and time, so the photo goes with the next sync.
+        Assert.Equal("0", OfflineDb.Scalar("select count(*) from offline_Attachments"))
     End Sub
 
     <Fact>
