@@ -51,6 +51,16 @@ Public Class QuickBooksDesktopTests
     End Sub
 
     <Fact>
+    Public Sub XmlCustomer_ReadsTheSalesTaxCountryByName()
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml("<CustomerRet><ListID>80000003-1</ListID><SalesTaxCountry>Canada</SalesTaxCountry></CustomerRet>")
+        Dim country = New Global.ObraVan.ObraVan.QuickBooks.XmlCustomer(doc.DocumentElement).SalesTaxCountry
+
+        Assert.True(country.IsSet())
+        Assert.Equal(Interop.QBFC16.ENSalesTaxCountry.stcCanada, country.GetValue())
+    End Sub
+
+    <Fact>
     Public Sub SyncAllCustomers_KeepsAnAmpersandInTheName()
         IO.File.WriteAllText(mCompanyFile, IO.File.ReadAllText(mCompanyFile).Replace("<FullName>Acme</FullName>", "<FullName>Acme &amp; Sons</FullName>"))
         Dim qbf As Object = CreateObject("ObraVan.QBFunctions")

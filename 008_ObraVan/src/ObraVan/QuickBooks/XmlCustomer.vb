@@ -503,9 +503,9 @@ Namespace ObraVan.QuickBooks
         Public ReadOnly Property SalesTaxCountry As Interop.QBFC16.IQBENSalesTaxCountryType Implements Interop.QBFC16.ICustomerRet.SalesTaxCountry
             Get
                 If _stringList.ContainsKey("SalesTaxCountry") Then
-                    Return New QBString(_stringList.Item("SalesTaxCountry"))
+                    Return New QBENSalesTaxCountry(_stringList.Item("SalesTaxCountry"))
                 Else
-                    Return New QBString(String.Empty)
+                    Return New QBENSalesTaxCountry(String.Empty)
                 End If
             End Get
         End Property
