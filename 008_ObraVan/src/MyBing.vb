@@ -196,7 +196,7 @@ Public Module MyBing
             If (ppcoords.Length > 0) Then
                 ppcoords.Append("&")
             End If
-            ppcoords.AppendFormat("pp={0},{1}", gc.Latitude.ToString(), gc.Longitude.ToString())
+            ppcoords.AppendFormat("pp={0},{1}", gc.Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture), gc.Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture))
         Next
         Return System.Uri.EscapeUriString(String.Format("{0}?{1}&mapSize={2},{3}&key={4}", _
                                      MyBing.BingRestUrl & "/Imagery/Map/Road", _

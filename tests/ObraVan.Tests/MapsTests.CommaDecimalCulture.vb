@@ -34,4 +34,19 @@ Partial Public Class MapsTests
         Assert.Equal({39.8017, -89.6437}, point(q("wp.2")))
         Assert.Equal({39.775, -89.64}, point(q("wp.3")))
     End Sub
+
+    <Fact>
+    Public Sub PushPinRoadMapUrlGet_UnderACommaDecimalCulture_WritesEachPinWithADecimalPoint()
+        Dim pin As New Global.ObraVan.ObraVan.Utilities.GeoCoordinates With {.Latitude = 39.775D, .Longitude = -89.64D}
+        Dim userCulture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        Dim url As String
+        Try
+            url = Global.ObraVan.MyBing.PushPinRoadMapUrlGet(New List(Of Global.ObraVan.ObraVan.Utilities.GeoCoordinates) From {pin}, 400, 300)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = userCulture
+        End Try
+
+        Assert.Equal("39.775,-89.64", Web.HttpUtility.ParseQueryString(New Uri(url).Query)("pp"))
+    End Sub
 End Class
