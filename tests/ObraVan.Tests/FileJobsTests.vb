@@ -47,7 +47,8 @@ Public Class FileJobsTests
         f.FullPathAndName = Path.Combine(mFolder, "copy.txt")
         Assert.Equal(1, CInt(f.Delete(True)))
         Assert.False(File.Exists(Path.Combine(mFolder, "copy.txt")))
-        ' A missing source renames nothing.
+        ' A missing source renames and copies nothing.
         Assert.Equal(0, CInt(f.Rename("other.txt", True)))
+        Assert.Equal(0, CInt(f.CopyFile(Path.Combine(mFolder, "other.txt"), True)))
     End Sub
 End Class

@@ -276,7 +276,7 @@ Public Class SSFile
         ByVal pSilent As Boolean) As Int32 _
         Implements ISSFile.CopyFile
 
-        ' When the source file is missing nothing is copied.
+        ' When the source file is missing nothing is copied and 0 is returned, as Rename does.
         If IO.File.Exists(m_FullPathAndName) Then
             If pSilent Then
                 ' Without dialogs an existing target is not overwritten and raises an exception.
@@ -288,9 +288,11 @@ Public Class SSFile
                     Microsoft.VisualBasic.FileIO.UIOption.AllDialogs, _
                     Microsoft.VisualBasic.FileIO.UICancelOption.ThrowException)
             End If
-        End If
 
-        Return 1
+            Return 1
+        Else
+            Return 0
+        End If
 
     End Function
 
