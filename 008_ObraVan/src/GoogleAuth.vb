@@ -28,6 +28,10 @@ Public Class GoogleAuth
 
 	Private Const AuthorizationEndpoint As String = "https://accounts.google.com/o/oauth2/v2/auth"
 	Private Const CalScope As String = "https://www.googleapis.com/auth/calendar"
+	''' <summary>
+	''' How long the loopback listener waits for the browser's redirect before the sign-in fails.
+	''' </summary>
+	Friend Shared ReadOnly SignInTimeout As TimeSpan = TimeSpan.FromMinutes(5)
 	Private Const GmailScope As String = "https://www.googleapis.com/auth/gmail.send"
 
 
@@ -189,8 +193,14 @@ Public Class GoogleAuth
 		System.Diagnostics.Process.Start(authorizationRequest)
 
 
-		' Waits for the OAuth authorization response.
-		Dim context As HttpListenerContext = Await lsnr.GetContextAsync
+		' Waits for the OAuth authorization response. A sign-in left unfinished stops the listener
+		' and fails.
+		Dim waitContext As Task(Of HttpListenerContext) = lsnr.GetContextAsync
+		If Await Task.WhenAny(waitContext, Task.Delay(SignInTimeout)) IsNot waitContext Then
+			lsnr.Stop()
+			Throw New TimeoutException("The sign-in was not finished in the browser.")
+		End If
+		Dim context As HttpListenerContext = waitContext.Result
 
 		' Responds to the request
 		Dim response As HttpListenerResponse = context.Response

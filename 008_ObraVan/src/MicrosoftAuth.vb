@@ -17,8 +17,11 @@ Public Class MicrosoftAuth
             Dim authUrlString As String = "https://login.microsoftonline.com/common/oauth2/v2.0/authorize?client_id="
             System.Diagnostics.Process.Start($"{authUrlString}{Enc.EncryptionMethods.MSClientId}&response_type=code&redirect_uri={Uri.EscapeDataString(redirectUri)}&scope={String.Join(" ", SSEncrypt.MicrosoftAuth.Scopes)}")
 
-            ' Blocks until the browser is redirected back to the listener.
-            Dim context As System.Net.HttpListenerContext = System.Threading.Tasks.Task.Run(Function() httpListener.GetContextAsync()).Result
+            ' Blocks until the browser is redirected back to the listener, or fails when the
+            ' sign-in is left unfinished.
+            Dim waitContext = System.Threading.Tasks.Task.Run(Function() httpListener.GetContextAsync())
+            If Not waitContext.Wait(GoogleAuth.SignInTimeout) Then Throw New TimeoutException("The sign-in was not finished in the browser.")
+            Dim context As System.Net.HttpListenerContext = waitContext.Result
             ' Nothing when the redirect carries no code, such as an error response.
             Dim code = context.Request.QueryString.Get("code")
 
